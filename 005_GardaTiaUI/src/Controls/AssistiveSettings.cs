@@ -1,0 +1,64 @@
+using System;
+using System.Windows.Forms;
+using System.Xml;
+
+namespace GardaTia.UI.Controls
+{
+    public partial class AssistiveSettings : UserControl
+    {
+        XmlNode _xmlData = null;
+
+        public AssistiveSettings()
+        {
+            InitializeComponent();
+        }
+
+        public XmlNode XmlData
+        {
+            get { return _xmlData; }
+            set { _xmlData = value;
+            }
+        }
+
+        private void btnSetting_Click(object sender, EventArgs e)
+        {
+			// Texts are read by position (child 3 for showFeedback, 4 for showHint, 5 for
+			// showLookup), and only when the node has more children than that index and its first
+			// child is CDATA.
+			frmQASettings x = new frmQASettings();
+			
+			// Each flag attribute must be present whenever its child exists, since its Value is
+			// read without a null check.
+			if(_xmlData.ChildNodes.Count>3)
+				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
+					if(_xmlData.Attributes["showFeedback"].Value.ToLower().Equals("true"))
+					{
+						x.ShowFeedback = true;
+						x.FeedbackText = _xmlData.ChildNodes[3].Value;
+					}
+					
+			if(_xmlData.ChildNodes.Count>4)
+				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
+					if(_xmlData.Attributes["showHint"].Value.ToLower().Equals("true"))
+					{
+						x.ShowFeedback = true;
+						x.FeedbackText = _xmlData.ChildNodes[4].Value;
+					}
+					
+			if(_xmlData.ChildNodes.Count>5)
+				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
+					if(_xmlData.Attributes["showLookup"].Value.ToLower().Equals("true"))
+					{
+						x.ShowFeedback = true;
+						x.FeedbackText = _xmlData.ChildNodes[5].Value;
+					}
+					
+			if (x.ShowDialog() == DialogResult.OK)
+			{
+				// do nothing
+			}
+
+        }
+
+    }
+}

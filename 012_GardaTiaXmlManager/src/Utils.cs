@@ -1,0 +1,184 @@
+using System;
+using System.IO;
+
+namespace GardaTia.XmlManager
+{
+	public class Utils
+	{
+
+		private static string ENCRYPTION_PASSWORD = "<ENCRYPTION_PASSWORD>";
+
+		public static bool EncryptXML(string pstrFilePath)
+		{
+			StreamReader xmlFile;
+			StreamWriter enXmlFile;
+			string xmlFileData = string.Empty;
+			string encrXmlFileData = string.Empty;
+
+			try
+			{
+				// If the file exists
+				if (File.Exists(pstrFilePath))
+				{
+					// Open the file to encrypt
+					xmlFile = File.OpenText(pstrFilePath);
+
+					// Read Xml file data
+					xmlFileData = xmlFile.ReadToEnd();
+
+					// Encrypt Xml file data
+					encrXmlFileData = EncryptActivityXML(xmlFileData);
+
+					// Close Xml file
+					xmlFile.Close();
+
+					// Delete the original file
+					File.Delete(pstrFilePath);
+
+					// Create a new encrypted file
+					enXmlFile = File.CreateText(pstrFilePath);
+
+					// Write the encrypted data to the file
+					enXmlFile.Write(encrXmlFileData);
+
+					// Close Xml file
+					enXmlFile.Close();
+				}
+
+				return true;
+			}
+			catch (Exception)
+			{
+				return false;
+			}
+			finally
+			{
+				GC.Collect();
+			}
+		}
+
+		private static string EncryptActivityXML(string pstrEncryptedData)
+		{
+			CAPICOM.EncryptedData objEncryptedData = null;
+			string encryptedData = string.Empty;
+			try
+			{
+				// Create a new encrypted data object
+				objEncryptedData = new CAPICOM.EncryptedData();
+
+				if (objEncryptedData != null)
+				{
+					// Set the encryption algorithm name
+					objEncryptedData.Algorithm.Name = CAPICOM.CAPICOM_ENCRYPTION_ALGORITHM.CAPICOM_ENCRYPTION_ALGORITHM_RC2;
+
+					// Set the key length
+					objEncryptedData.Algorithm.KeyLength = CAPICOM.CAPICOM_ENCRYPTION_KEY_LENGTH.CAPICOM_ENCRYPTION_KEY_LENGTH_40_BITS;
+
+					// Set the data to encrypt
+					objEncryptedData.Content = pstrEncryptedData;
+
+					// Set the encryption password
+					objEncryptedData.SetSecret(ENCRYPTION_PASSWORD, CAPICOM.CAPICOM_SECRET_TYPE.CAPICOM_SECRET_PASSWORD);
+
+					// Encrypt the data
+					encryptedData = objEncryptedData.Encrypt(CAPICOM.CAPICOM_ENCODING_TYPE.CAPICOM_ENCODE_BASE64);
+				}
+			}
+			catch (Exception ex)
+			{
+				throw ex;
+			}
+			finally
+			{
+				objEncryptedData = null;
+
+				GC.Collect();
+			}
+			return encryptedData;
+		}
+
+		public static bool DecryptXML(string pstrFilePath)
+		{
+			StreamReader se_xmlFile;
+			StreamWriter de_xmlFile;
+			string se_xmlFileData = string.Empty;
+			string de_xmlFileData = string.Empty;
+
+			try
+			{
+				if (File.Exists(pstrFilePath))
+				{
+					// Open the file to decrypt
+					se_xmlFile = File.OpenText(pstrFilePath);
+
+					// Read Xml file data
+					se_xmlFileData = se_xmlFile.ReadToEnd();
+
+					// Decrypt Xml file data
+					de_xmlFileData = DecryptActivityXML(se_xmlFileData);
+
+					// Close Xml file
+					se_xmlFile.Close();
+
+					// Delete the encrypted file
+					File.Delete(pstrFilePath);
+
+					// Create the decrypted file
+					de_xmlFile = File.CreateText(pstrFilePath);
+
+					// Write the decrypted data to the file
+					de_xmlFile.Write(de_xmlFileData);
+
+					// Close Xml file
+					de_xmlFile.Close();
+				}
+
+				return true;
+			}
+			catch (Exception)
+			{
+				return false;
+			}
+		}
+
+		private static string DecryptActivityXML(string pstrEncryptedData)
+		{
+			CAPICOM.EncryptedData objEncryptedData = null;
+			string decryptedString = string.Empty;
+
+			try
+			{
+				// Create a new encrypted data object
+				objEncryptedData = new CAPICOM.EncryptedData();
+
+				if (objEncryptedData != null)
+				{
+					// Set the encryption algorithm name
+					objEncryptedData.Algorithm.Name = CAPICOM.CAPICOM_ENCRYPTION_ALGORITHM.CAPICOM_ENCRYPTION_ALGORITHM_RC2;
+
+					// Set the key length
+					objEncryptedData.Algorithm.KeyLength = CAPICOM.CAPICOM_ENCRYPTION_KEY_LENGTH.CAPICOM_ENCRYPTION_KEY_LENGTH_56_BITS;
+
+					// Set the secret
+					objEncryptedData.SetSecret(ENCRYPTION_PASSWORD, CAPICOM.CAPICOM_SECRET_TYPE.CAPICOM_SECRET_PASSWORD);
+
+					// Decrypt the data
+					objEncryptedData.Decrypt(pstrEncryptedData);
+
+					// Decrypted content
+					decryptedString = objEncryptedData.Content;
+				}
+			}
+			catch (Exception ex)
+			{
+				throw ex;
+			}
+			finally
+			{
+				objEncryptedData = null;
+			}
+
+			return decryptedString;
+		}
+	}
+}
