@@ -29,7 +29,7 @@ namespace AddinSetupCustomAction
         private System.Windows.Forms.Label lblProgLabel;
         private System.Windows.Forms.Button btnOK;
         private System.Windows.Forms.Button btnCancel;
-        private System.Windows.Forms.IContainer components = null;
+        private System.ComponentModel.IContainer components = null;
 
         protected override void Dispose(bool disposing)
         {
@@ -204,7 +204,7 @@ namespace AddinSetupCustomAction
                             RegistryKey rKeyHLM = Registry.LocalMachine.OpenSubKey("SOFTWARE", true);
 
                             //First create the section
-                            RegistryKey subSection = rKeyHLM.CreateSubKey("NORTHWIND SOFTWARE");
+                            RegistryKey subSection = rKeyHLM.CreateSubKey("Northwind Software");
                             //First create the protection key and set the values
                             RegistryKey appProtectKey = subSection.CreateSubKey(appName);
                             string strKeyvalue = "";

@@ -524,7 +524,7 @@ Public Class RPathManager
         Dim lobjRegKey As RegistryKey
         Dim llsApp As String, lsMeta As String
         Try
-            lobjRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Daldania Knowledge Products\YawnBuster", True)
+            lobjRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Northwind Software\YawnBuster", True)
             lsMeta = CType(lobjRegKey.GetValue("IMPackMetaDataPath"), String)
             llsApp = CType(lobjRegKey.GetValue("ApplicationPath"), String)
             'Load XML document
@@ -573,8 +573,8 @@ Public Class RPathManager
 
                     If Not (IsNothing(lobjAttribute)) Then
                         If Not (IsNothing(lobjNewPackNode)) Then
-                            'TEST WHETHER THE NEW PACK IS THE ONLY NODE IN THE XML
-                            If lobjNewPackNode.ParentNode.ChildNodes.Count = 1 Then
+                            'TEST WHETHER THE PACKS SECTION IS EMPTY
+                            If lobjPacksNode.ChildNodes.Count = 0 Then
                                 lblnDocEmpty = True
 
                             End If
@@ -1045,9 +1045,9 @@ Public Class RPathManager
         Try
 
             Dim lblnIsPackOldVersion As Boolean
-            Dim lobjPackKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Daldania Knowledge Products\" & prmsPackName, False)
+            Dim lobjPackKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Northwind Software\" & prmsPackName, False)
 
-            Dim lobjPackVersionKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Daldania Knowledge Products\" & prmsPackName & "\1.0", False)
+            Dim lobjPackVersionKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Northwind Software\" & prmsPackName & "\1.0", False)
 
             If Not (IsNothing(lobjPackKey)) Then
                 If Not (IsNothing(lobjPackVersionKey)) Then
@@ -1155,7 +1155,7 @@ Public Class RPathManager
     ''' <remarks></remarks>
     Public Function IsPackExistsInRegistry(ByVal prmsPackName As String) As Boolean
         Try
-            Dim lobjRegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Daldania Knowledge Products\" & prmsPackName, False)
+            Dim lobjRegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Northwind Software\" & prmsPackName, False)
             If IsPackOldVersion(prmsPackName) Then Return False
             If Not (IsNothing(lobjRegistryKey)) Then
                 Return True
@@ -1234,7 +1234,7 @@ Public Class RPathManager
             If StrComp(lsInstallerName.ToLower, ResourceHandler.GetString("Software_Core_Pack_Name"), CompareMethod.Text) <> 0 Then
                 'First, get the name of the pack to a variable.
                 lsProdName = Environment.GetCommandLineArgs()(3)
-                gsApplicationStartupPath = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\Daldania Group\" & lsProdName & "\"
+                gsApplicationStartupPath = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\Contoso Interactive\" & lsProdName & "\"
             End If
 
             'Check PACKINFO.xml exists in Packs folder in all users folder

@@ -1,7 +1,7 @@
 Partial Friend Module Register
     Private _PathManager As RPathManager
     Private _TrialFilePath As String
-    Private Const ENCRYPTION_PASSWORD As String = "YOUR_ENCRYPTION_PASSWORD"
+    Private Const ENCRYPTION_PASSWORD As String = "<encryption-password>"
     Private Const CLASSNAME As String = "Register"
 
     Function main() As Integer
@@ -198,6 +198,7 @@ Partial Friend Module Register
             Next
 
             EncryptFile()
+            lsAttributes = Environment.GetCommandLineArgs(2)
             If StrComp(lsAttributes.ToLower, _
                       RPathManager.GetStringForBrilanix("Software_Core_Pack_Name"), _
                       CompareMethod.Text) = 0 Then

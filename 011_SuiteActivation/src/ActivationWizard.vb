@@ -1,4 +1,4 @@
-Imports Interop.CAPICOM
+Imports CAPICOM
 Imports System.IO
 Imports Microsoft.VisualBasic.FileIO
 Imports Microsoft.VisualBasic

@@ -588,7 +588,7 @@ Public Class ActivationWizardHandler
                                                 End If
                                             End If
                                             'create file only if the pack is validated
-                                            Utils.CreateFile(_PackInfoArr(iCount - 1))
+                                            CreateFile(_PackInfoArr(iCount - 1))
                                             'If serial key is not present before saved it will save else it won't.
                                             If _FileObj.IsFileEntryPresent("SerialKey") = False Then
                                                 _FileObj.UpdateFileEntry("SerialKey", _ValidateObj.gsSerialKey)

@@ -163,7 +163,7 @@ Public Class Utils
 
     End Function
     Public Shared Function GetBelrivoPath() As String
-        Const SECTION1 As String = "SOFTWARE\RENSALIO\"
+        Dim SECTION1 As String = GetStringForBrilanix("Registry_Key_Path") & "\"
 
         Dim lsApplicationName As Object = GetStringForBrilanix("ApplicationName")
         Dim bRet As Boolean
@@ -188,7 +188,7 @@ Public Class Utils
         Dim oRegKey As Microsoft.Win32.RegistryKey
         Dim sAppVersion As String
         Try
-            oRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\RENSALIO\" + GetStringForBrilanix("ApplicationName"), False)
+            oRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(GetStringForBrilanix("Registry_Key_Path") + "\" + GetStringForBrilanix("ApplicationName"), False)
             If Not IsNothing(oRegKey) Then
                 sAppVersion = CStr(oRegKey.GetValue("Version"))
                 Return sAppVersion

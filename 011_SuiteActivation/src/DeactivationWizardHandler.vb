@@ -459,14 +459,14 @@ Public Class DeactivationWizardHandler
         sResponseCode = Utils.GetString(sData)
         MsgBox(sResponseCode, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Utils.GetString(1026))
         _ActivationForm.tbResponse.Text = ""
-        _FileObj.DeleteFileEntry("ActivationRequest")
+        _FileObj.DeleteFileEntry("DeactivationRequest")
         Return False
 
       Else
         sResponseCode = Utils.GetString("INVALID_KEY")
         MsgBox(sResponseCode, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Utils.GetString(1026))
         _ActivationForm.tbResponse.Text = ""
-        _FileObj.DeleteFileEntry("ActivationRequest")
+        _FileObj.DeleteFileEntry("DeactivationRequest")
         Return False
 
       End If
@@ -654,7 +654,7 @@ Public Class DeactivationWizardHandler
 
                       End If
 
-                      Utils.DeleteFile(CType(_PackInfoArr(iIndex - 1), String))
+                      DeleteFile(CType(_PackInfoArr(iIndex - 1), String))
                       Dim strTempPackStatus As String
                       strTempPackStatus = (CStr("False"))
                       _FileObj.UpdateFileEntry(CType(_PackInfoArr(iIndex - 1), String), strTempPackStatus)

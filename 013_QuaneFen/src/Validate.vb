@@ -201,7 +201,7 @@ Public NotInheritable Class Validate
             strrowtoupdate = Replace(strrowtoupdate, vbLf & vbCr, "")
             If StrComp(strrowtoupdate, "-1", CompareMethod.Text) <> 0 Then
                 strChar = "1.4=" & mglngRemainingCount - 1 & "-2"
-                strChar = Encrypt(strChar)
+                strChar = Utils.Encrypt(strChar)
                 LicenseFileData(EnmLicenseFileSequence.EnmCountRemaining) = strChar
                 update = True
             End If
@@ -516,7 +516,7 @@ Public NotInheritable Class Validate
 
 
             strLicenseFilePath = LicenseFilePath
-            strLicenseBakFilePath = AllUsersApplicationDataPath & "\" & GetStringForBrilanix("ApplicationName") & "\Interactivities\EABlicense_bak.dat"
+            strLicenseBakFilePath = AllUsersApplicationDataPath & "\" & SuiteActivation.Utils.GetStringForBrilanix("ApplicationName") & "\Interactivities\EABlicense_bak.dat"
             If File.Exists(strLicenseFilePath) Then
                 File.Copy(strLicenseFilePath, strLicenseBakFilePath, True)
                 File.Delete(strLicenseFilePath)
@@ -614,7 +614,7 @@ Public NotInheritable Class Validate
                 strYear = Today.Year
 
                 strChar = "1.5=" & CStr(strMonth) & "/" & CStr(strDay) & "/" & CStr(strYear) & "-2"
-                strChar = Encrypt(strChar)
+                strChar = Utils.Encrypt(strChar)
                 prmsAry(EnmLicenseFileSequence.EnmInstalldate) = strChar
                 ChangedInLicense = True
             End If
@@ -638,7 +638,7 @@ Public NotInheritable Class Validate
             System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
             System.Threading.Thread.CurrentThread.CurrentUICulture = New CultureInfo("en-US")
             'Fetching the Installdate from registry
-            strStartDate = GetStringValue("SOFTWARE\Daldania Knowledge Products\" & GetStringForBrilanix("ApplicationName"), "ActivityBuilderKey")
+            strStartDate = GetStringValue(SuiteActivation.Utils.GetStringForBrilanix("Registry_Key_Path") & "\" & SuiteActivation.Utils.GetStringForBrilanix("ApplicationName"), "ActivityBuilderKey")
             aryStartDate = Split(strStartDate, "-")
             Dim dtStartDate As Date = New Date(CInt(aryStartDate(2)), CInt(aryStartDate(0)), CInt(aryStartDate(1)))
             Dim dtEndDate As Date = Today
@@ -839,7 +839,7 @@ Public NotInheritable Class Validate
             Dim LineFromLicense As String
             Dim blnValidLicense As Boolean
             blnLicenseExists = False
-            strFileName = AllUsersApplicationDataPath & "\" & GetStringForBrilanix("ApplicationName") & "\Interactivities\" & GetStringForBrilanix("Software_EABFileName")
+            strFileName = AllUsersApplicationDataPath & "\" & SuiteActivation.Utils.GetStringForBrilanix("ApplicationName") & "\Interactivities\" & SuiteActivation.Utils.GetStringForBrilanix("Software_EABFileName")
             'If abcd.eab file exists in interactivities folder... 
             If Not File.Exists(strFileName) Then
                 Return False

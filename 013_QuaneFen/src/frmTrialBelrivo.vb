@@ -156,7 +156,7 @@ Public Class frmTrialBelrivo
 
             Select Case mgMainInvokeType
 
-                Case MainInvokeType.PowerPoint
+                Case TrialOptions.enumTrialAll
 
                     Dim objSuitact As SuiteActivation.FileManager = Nothing
                     objSuitact = New SuiteActivation.FileManager
@@ -230,7 +230,7 @@ Public Class frmTrialBelrivo
 
                     End If
 
-                Case MainInvokeType.Quiz_Production
+                Case TrialOptions.enumTrialCount
 
                     ' Zero or a negative count is treated as no uses left.
                     If mglngRemainingCount > 0 Then
@@ -256,7 +256,7 @@ Public Class frmTrialBelrivo
                         Me.picClose.Visible = True
                     End If
 
-                Case MainInvokeType.Engage
+                Case TrialOptions.enumTrialDays
 
                     If (mglngRemainingDays) >= 0 Then
 
@@ -392,7 +392,7 @@ Public Class frmTrialBelrivo
 
             Select Case mgMainInvokeType
 
-                Case MainInvokeType.PowerPoint
+                Case TrialOptions.enumTrialAll
                     ' The PowerPoint mode needs days left and uses left. Engage checks only days,
                     ' and Quiz_Production checks only uses.
                     If mglngRemainingDays >= 0 And mglngRemainingCount > 0 Then
@@ -409,7 +409,7 @@ Public Class frmTrialBelrivo
                         Me.Dispose()
                     End If
 
-                Case MainInvokeType.Quiz_Production
+                Case TrialOptions.enumTrialCount
                     If mglngRemainingCount > 0 Then
 
                         Me.Tag = "OK"
@@ -422,7 +422,7 @@ Public Class frmTrialBelrivo
                         Me.Dispose()
                     End If
 
-                Case MainInvokeType.Engage
+                Case TrialOptions.enumTrialDays
                     If mglngRemainingDays >= 0 Then
 
                         Me.Tag = "OK"

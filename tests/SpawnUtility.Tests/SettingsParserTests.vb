@@ -2,16 +2,20 @@ Imports System.IO
 Imports SpawnUtility
 Imports Xunit
 
-' The settings file is C:\Temp\YBSettings.xml, which Mono reads as a file of that name in the
-' working folder, so each test works in a folder of its own.
+' The settings file is C:\Temp\YBSettings.xml. Under Mono a relative "C:\..." path is checked
+' under its literal name but opened through C:/Temp when MONO_IOMAP is set, so each test works in a
+' folder of its own where the literal name is a link to C:/Temp/YBSettings.xml, as the install lays it.
 Public Class SettingsParserTests
-    Private Const SettingsFile As String = "C:\Temp\YBSettings.xml"
+    Private Const SettingsFile As String = "C:/Temp/YBSettings.xml"
 
     Private Shared Sub UseFolderWith(ByVal settingsXml As String)
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-        Directory.CreateDirectory(folder)
+        Directory.CreateDirectory(folder & "/C:/Temp")
         Environment.CurrentDirectory = folder
-        If settingsXml IsNot Nothing Then File.WriteAllText(SettingsFile, settingsXml)
+        If settingsXml IsNot Nothing Then
+            File.WriteAllText(SettingsFile, settingsXml)
+            Process.Start("ln", "-s " & SettingsFile & " 'C:\Temp\YBSettings.xml'").WaitForExit()
+        End If
     End Sub
 
     <Fact>

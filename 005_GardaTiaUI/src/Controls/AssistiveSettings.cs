@@ -41,16 +41,16 @@ namespace GardaTia.UI.Controls
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showHint"].Value.ToLower().Equals("true"))
 					{
-						x.ShowFeedback = true;
-						x.FeedbackText = _xmlData.ChildNodes[4].Value;
+						x.ShowHint = true;
+						x.HintText = _xmlData.ChildNodes[4].Value;
 					}
 					
 			if(_xmlData.ChildNodes.Count>5)
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showLookup"].Value.ToLower().Equals("true"))
 					{
-						x.ShowFeedback = true;
-						x.FeedbackText = _xmlData.ChildNodes[5].Value;
+						x.ShowLookup = true;
+						x.LookupText = _xmlData.ChildNodes[5].Value;
 					}
 					
 			if (x.ShowDialog() == DialogResult.OK)

@@ -5,7 +5,7 @@ using System.ComponentModel;
 using System.Xml;
 using GardaTia.Resources;
 using System.Drawing;
-using Logger;
+using GardaTia.Logging;
 
 namespace GardaTia.UI.Controls
 {

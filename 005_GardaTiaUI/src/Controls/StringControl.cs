@@ -3,7 +3,7 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
-using Logger;
+using GardaTia.Logging;
 using System.Xml;
 
 using GardaTia.Resources;

@@ -176,8 +176,8 @@ namespace SFOPublisher.SFOUtility
 			SFO SWFFileObject = sfoReader.ReadSFO();
 			BSRead.Close();
 
-			// ImagesCollection is not created here. The caller must set it before Publish, or this
-			// loop has nothing to iterate.
+			// The caller sets ImagesCollection before Publish; with none there is nothing to import.
+			if (ObjCollIDXImages == null) ObjCollIDXImages = new ArrayList();
 			this.ImportImages();
 
 			// File.OpenWrite does not truncate, so without this delete a shorter movie would keep
