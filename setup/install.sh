@@ -7,10 +7,16 @@ repo=$(cd "$(dirname "$0")/.." && pwd)
 dir=$(mkdir -p "$1" && cd "$1" && pwd)
 cp -r "$repo/010_PackRegistryManager/src/bin/Debug/." "$repo/001_AddinSetupCustomAction/src/bin/Debug/." "$dir"
 cd "$repo/setup"
-cp -r temp PackInstaller.config test.swf prm 'c:\IPAddress.txt' "$dir"
+cp -r temp PackInstaller.config test.swf prm c: 'c:\IPAddress.txt' "$dir"
 cp "$repo/stubs/di_Blowfish/bin/libdi_Blowfish.so" "$dir/temp/di_Blowfish.dll"
 cp "$repo/stubs/RegSvr32/RegSvr32.exe" "$repo/stubs/CACLS/CACLS" "$dir"
 mkdir -p "$dir/YawnBuster/Activities"
 cp -r "YawnBuster Essentials" "$dir/YawnBuster/Activities"
 cd "$dir"
+# prm's Windows folders, which are relative to the working folder here: Mono (MONO_IOMAP=all)
+# opens "C:\Temp\x" as C:/Temp/x but tests whether it exists under the literal name "C:\Temp\x",
+# so a file that is tested that way gets a link of that name to its path (as c:\IPAddress.txt).
+mkdir -p C:/Temp c:/ybtemp Macromed/Flash/FlashPlayerTrust
 PATH="$dir:$PATH" MONO_IOMAP=all mono "$repo/stubs/InstallUtil/bin/Debug/InstallUtil.exe" "/target=$dir/" AddinSetupCustomAction.dll
+# The launcher's settings file, which prm installed.
+[ ! -f C:/Temp/YBSettings.xml ] || ln -sf C:/Temp/YBSettings.xml 'C:\Temp\YBSettings.xml'

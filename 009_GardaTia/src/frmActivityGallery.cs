@@ -330,7 +330,7 @@ namespace GardaTia
             try
             {               
                 // Checks whether any packs have been installed
-                if (System.IO.Directory.Exists(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData) + "//Yawnbuster//Packs"))
+                if (System.IO.Directory.Exists(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData) + "//" + ResourceHandler.ApplicationName + "//Packs"))
                 {
                     // FillPackDetails selects the first listed pack. FillActivityDetails must come
                     // after it because it loads the selected pack's Activities file.
@@ -377,7 +377,7 @@ namespace GardaTia
                 // XMlDocument to read the packs file
                 XmlDocument doc = new XmlDocument();
                
-                doc.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) +"\\Yawnbuster\\Packs\\" + ResourceHandler.GetString("PackFileName"));
+                doc.Load(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) +"\\" + ResourceHandler.ApplicationName + "\\Packs\\" + ResourceHandler.GetString("PackFileName"));
 
                 XmlNode PackNode = doc.SelectSingleNode("Packs");
                 lblPackDescription.Text = PackNode.Attributes["Description"].Value;
@@ -552,7 +552,7 @@ namespace GardaTia
                     // label's trimmed text. Two packs with the same name cannot be told apart.
                     GalleryTitles[i].Click += new EventHandler(PackLabel_Click);
                     left = left + GalleryTitles[i].Width - 35;
-                    GalleryTitles[i].Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
+                    GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
                     GalleryTitles[i].BackColor = System.Drawing.Color.Transparent;
                     
                 }
@@ -568,13 +568,13 @@ namespace GardaTia
                 PackLabel.Location = new Point(3, 0);
                 PackLabel.Paint += new PaintEventHandler(frmActivityGallery_Paint_For_First_Tab);
                 PackLabel.Width = 200;
-                PackLabel.Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
+                PackLabel.Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
                 PackLabel.Height = 32;
                 pnlNavigationLinks.Controls.Add(PackLabel);
                 PackLabel.Click += new EventHandler(PackLabel_Click);
                 // Highlights the first tab to match SelectedPackName, which is set to the first
                 // pack just below.
-                GalleryTitles[0].Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
+                GalleryTitles[0].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
                 GalleryTitles[0].ForeColor = Color.White;
                 lblActivityName.Text = TotalPacks[0].PackName;
                 lblActivityDescription.Text = TotalPacks[0].Description;
@@ -623,7 +623,7 @@ namespace GardaTia
                     CategoryControl cat = new CategoryControl();
                     // Assumes the first child of a CategoryControl is its PictureBox.
                     PictureBox imgBox = cat.Controls[0] as PictureBox;
-                    imgBox.Image = Image.FromFile(PacksRecord.GetPackPath(SelectedPackName) + "\\Assets\\" + CategoryList[i].Image);                              
+                    imgBox.Image = LoadImage(PacksRecord.GetPackPath(SelectedPackName) + "\\Assets\\" + CategoryList[i].Image);                              
                     tooltip.SetToolTip(cat.Controls[0], CategoryList[i].CategoryName);
                     // Both the control and its picture carry the Category. catcntrl_Clicked reads
                     // the control's Tag, and the picture handlers read the PictureBox's Tag.
@@ -695,7 +695,7 @@ namespace GardaTia
                 {                    
                     ActivityControl activity = new ActivityControl();
                     PictureBox imgBox = activity.Controls[0] as PictureBox;       
-                    imgBox.Image = Image.FromFile(PacksRecord.GetPackPath(SelectedPackName) + "\\Assets\\" + TotalActivities[i].Image);
+                    imgBox.Image = LoadImage(PacksRecord.GetPackPath(SelectedPackName) + "\\Assets\\" + TotalActivities[i].Image);
                     tooltip.SetToolTip(activity.Controls[0], TotalActivities[i].ActivityName);                    
                     activity.Tag = TotalActivities[i];                    
                     imgBox.Tag = TotalActivities[i];
@@ -835,7 +835,7 @@ namespace GardaTia
                 ActivityControl ctrlSender = sender as ActivityControl;                
                 Activities Ins = ctrlSender.Tag as Activities;
                
-                flshObj_ActivityPreview.Movie = PacksRecord.GetPackPath(SelectedPackName) + "\\Activities\\Samples\\" + Ins.SwfName;
+                flshObj_ActivityPreview.Movie = PacksRecord.GetPackPath(SelectedPackName) + "\\Samples\\" + Ins.SwfName;
                 flshObj_ActivityPreview.Play();                
 
                 lblActivityName.Text = Ins.ActivityName;
@@ -908,7 +908,7 @@ namespace GardaTia
                     PictureBox img = new PictureBox();
                     //value will be the main location of the packs
                     img.SizeMode = PictureBoxSizeMode.StretchImage;
-                    img.Image = Image.FromFile(PacksRecord.GetPackPath(SelectedPackName) + "\\Activities\\Assets\\" + TotalPackActivities[i].Image);
+                    img.Image = LoadImage(PacksRecord.GetPackPath(SelectedPackName) + "\\Activities\\Assets\\" + TotalPackActivities[i].Image);
                     tooltip.SetToolTip(img, TotalPackActivities[i].ActivityName);
                     img.Size = new Size(120, 90);
                     img.Tag = TotalPackActivities[i];
@@ -1123,7 +1123,7 @@ namespace GardaTia
                             ActivityInstance.Keywords = Activity.Attributes["Keywords"].Value;
                             TotalActivities.Add(ActivityInstance);
                         }   
-                        GalleryTitles[i].Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
+                        GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
                         GalleryTitles[i].ForeColor = Color.White;                        
                         lblActivityName.Text = CategoryList[i].CategoryName;
                         lblActivityDescription.Text = CategoryList[i].Description; 
@@ -1134,7 +1134,7 @@ namespace GardaTia
                     }
                     else
                     {
-                        GalleryTitles[i].Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
+                        GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
                         GalleryTitles[i].ForeColor = Color.Black;                 
                     }
                 }
@@ -1188,7 +1188,7 @@ namespace GardaTia
                 tooltip.SetToolTip(PackLabel, lblActivityName.Text);
                 PackLabel.Location = new Point(3, 0);               
                 PackLabel.Width = 195;
-                PackLabel.Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
+                PackLabel.Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
                 PackLabel.Height = 32;
                 pnlNavigationLinks.Controls.Add(PackLabel);
                 PackLabel.Paint += new PaintEventHandler(frmActivityGallery_Paint_For_First_Tab);
@@ -1200,12 +1200,12 @@ namespace GardaTia
                     if(lblActivityName.Text.Equals(TotalPacks[i].PackName))
                     {
                         lblActivityDescription.Text = TotalPacks[i].Description;
-                        GalleryTitles[i].Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
+                        GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
                         GalleryTitles[i].ForeColor = Color.White;
                     }
                     else
                     {
-                        GalleryTitles[i].Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
+                        GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
                         GalleryTitles[i].ForeColor = Color.Black;
                     }
 
@@ -1321,7 +1321,7 @@ namespace GardaTia
                         {
                             if (TotalActivitiesForSearch[itemcount].ActivityName.Equals(searcharry[ary]))
                             {
-                                img.Image = Image.FromFile(ResourceHandler.CommonPath + "\\Activities\\Assets\\" + TotalActivitiesForSearch[itemcount].Image);
+                                img.Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\Assets\\" + TotalActivitiesForSearch[itemcount].Image);
                                 tooltip.SetToolTip(img, TotalActivitiesForSearch[itemcount].ActivityName);
                                 img.Tag = TotalActivitiesForSearch[itemcount];
                                 if (ary == 0)
@@ -1639,6 +1639,15 @@ namespace GardaTia
 
         #endregion
         #endregion
+
+        /// <summary>
+        /// Reads the picture through the framework's file IO, which maps the backslash paths on
+        /// Mono (GDI+ would open the name as given).
+        /// </summary>
+        private static Image LoadImage(string path)
+        {
+            return Image.FromStream(new MemoryStream(File.ReadAllBytes(path)));
+        }
 
         /// <summary>
         /// Double-buffered so panels holding many icons repaint without flicker. The designer

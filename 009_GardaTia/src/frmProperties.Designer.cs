@@ -1,4 +1,5 @@
 using System.Drawing.Drawing2D;
+using SuiteActivation;
 namespace GardaTia
 {
     partial class frmProperties

@@ -186,10 +186,10 @@ Public Class RPathManager
             AssignPermission(lsBelrivoPath + "\Activities")
             AssignPermission(lsBelrivoAppPath + "\Help")
 
-            If Directory.Exists("c:\temp") = False Then
-                Directory.CreateDirectory("c:\temp")
+            If Directory.Exists("C:\Temp") = False Then
+                Directory.CreateDirectory("C:\Temp")
             End If
-            AssignPermission("c:\temp")
+            AssignPermission("C:\Temp")
             Dim lsModifyingFiles As String
             Try
                 For Each lsModifyingFiles In gAryLstModifiableFiles
@@ -637,7 +637,7 @@ Public Class RPathManager
     ''' <returns>bool</returns>
     ''' <remarks></remarks>
     Public Function CopyAlluserFiles() As Boolean
-        Dim lsC_Drive_Temp_Folder As String = "C:\temp"
+        Dim lsC_Drive_Temp_Folder As String = "C:\Temp"
         Try
 
             If Not CreateBelrivoFolder() Then Return False
@@ -656,7 +656,7 @@ Public Class RPathManager
                     File.Copy(gsApplicationStartupPath & "\YBSettings.xml", lsC_Drive_Temp_Folder & "\YBSettings.xml")
                 End If
             Else
-                Directory.CreateDirectory("c:\temp")
+                Directory.CreateDirectory("C:\Temp")
                 File.Copy(gsApplicationStartupPath & "\YBSettings.xml", lsC_Drive_Temp_Folder & "\YBSettings.xml")
             End If
 
@@ -738,7 +738,7 @@ Public Class RPathManager
                     Do
                         lsReadInfo = lsReader.ReadLine()
                         If StrComp(lsReadInfo, "", CompareMethod.Binary) <> 0 Then
-                            lnewsSRegistry = Enc.decryptRegistryCode(lsReadInfo)
+                            lnewsSRegistry = Enc.decryptRegistryCode(lsReadInfo).TrimEnd(ChrW(0))
                             lsEnctyptedInfo = lnewsSRegistry.Split(New Char() {CChar("=")})
 
                             If (StrComp(lsEnctyptedInfo(0), "FileName", CompareMethod.Binary) = 0) Then

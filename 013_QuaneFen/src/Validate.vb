@@ -528,7 +528,7 @@ Public NotInheritable Class Validate
 
             'To write the firstline separately only one time.
             objReader = New StreamWriter(strLicenseFilePath, True)
-            objReader.WriteLine("/*********Do not delete this file********/")
+            objReader.Write("/*********Do not delete this file********/" & vbCrLf)
 
             'To write rest of the data to the license file.
             For i = 1 To UBound(prmsAry) - 1

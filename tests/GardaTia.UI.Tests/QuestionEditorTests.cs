@@ -60,6 +60,7 @@ namespace GardaTia.UI.Tests
                 Form top = null;
                 foreach (Form f in Application.OpenForms)
                     if (f.Visible) top = f;
+                System.IO.File.AppendAllText("/tmp/dbg.txt", "tick " + next + " " + (top == null ? "null" : top.GetType().Name) + " " + Application.OpenForms.Count + "\n");
                 if (next >= steps.Length || top == last || !(top is frmQuestionEditor || top.GetType().Name == "MessageBoxForm"))
                     return;
                 last = top;

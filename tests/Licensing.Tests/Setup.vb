@@ -84,3 +84,23 @@ Friend Class Driver
         _timer.Dispose()
     End Sub
 End Class
+
+' Runs stubs/LicenceServer on the port that Sink's Online_Activate_String names.
+Friend Class LicenceServer
+    Implements IDisposable
+    Private ReadOnly _process As Process
+
+    Public Sub New()
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(dir, "stubs", "LicenceServer"))
+            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+        End While
+        _process = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(dir, "stubs", "LicenceServer", "licence_server.py") & """ " & New Uri(ResourceHandler.GetString("Online_Activate_String")).Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        _process.StandardOutput.ReadLine()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _process.Kill()
+        _process.WaitForExit()
+    End Sub
+End Class

@@ -46,9 +46,14 @@ Public Class SettingsParserTests
     <Fact>
     Public Sub PowerPointPathIsReadFromTheInstallRootOfTheOfficeVersion()
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\office\12.0\Powerpoint\InstallRoot")
+        Dim installed As Object = key.GetValue("Path")
         key.SetValue("Path", "/opt/powerpnt")
-        key.Close()
-        Assert.Equal("/opt/powerpnt", utils.GetPowerPointInstallPathFromRegistry("12.0"))
-        Assert.Equal("", utils.GetPowerPointInstallPathFromRegistry("9.0"))
+        Try
+            Assert.Equal("/opt/powerpnt", utils.GetPowerPointInstallPathFromRegistry("12.0"))
+            Assert.Equal("", utils.GetPowerPointInstallPathFromRegistry("9.0"))
+        Finally
+            If installed Is Nothing Then key.DeleteValue("Path") Else key.SetValue("Path", installed)
+            key.Close()
+        End Try
     End Sub
 End Class

@@ -29,7 +29,9 @@ namespace GardaTia.Resources
         {
             Regular,
             Trial,
-            NFR
+            NFR,
+            Full,
+            FullTrial
         }
 
         public enum BrilanixCursors
@@ -37,7 +39,7 @@ namespace GardaTia.Resources
             /// <summary>
             /// Values match the Win32 IDC_WAIT and IDC_ARROW cursor IDs.
             /// </summary>
-            WaitCursor = 32514,
+            Wait = 32514,
             Normal = 32512
         }
 

@@ -1,0 +1,165 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Runtime.InteropServices;
+using System.Windows.Forms;
+using Extensibility;
+using GardaTia.Licensing;
+using GardaTia.Logging;
+using GardaTia.Resources;
+using Microsoft.Office.Core;
+using Microsoft.Office.Interop.PowerPoint;
+using ShockwaveFlashObjects;
+using PowerPoint = Microsoft.Office.Interop.PowerPoint;
+
+namespace GardaTia
+{
+    /// <summary>
+    /// The add-in's start: PowerPoint calls it, it adds the suite's command bar, and its buttons
+    /// open the gallery, the settings and the activation wizard.
+    /// </summary>
+    [ComVisible(true), ProgId("GardaTia.Connect")]
+    public class Connect : IDTExtensibility2
+    {
+        private PowerPoint.Application _application;
+        private CommandBar _commandBar;
+        private LicenseManager _licenseManager;
+
+        public void OnConnection(object Application, ext_ConnectMode ConnectMode, object AddInInst, ref Array custom)
+        {
+            _application = (PowerPoint.Application)Application;
+            ResourceHandler.PowerpointVersion = Convert.ToInt32(_application.Version.Split('.')[0]);
+            _commandBar = _application.CommandBars.Add(ResourceHandler.ApplicationName, MsoBarPosition.msoBarTop, false, true);
+            AddButton("Insert Activity", "icon_insert", Insert_Click);
+            // Filled by the edit issue.
+            AddButton("Edit Activity", "icon_edit", delegate(CommandBarButton Ctrl, ref bool CancelDefault) { });
+            AddButton("Settings", null, Settings_Click);
+            // Filled by the extraction and packaging issues.
+            AddButton("Extract Data", null, delegate(CommandBarButton Ctrl, ref bool CancelDefault) { });
+            AddButton("Package Presentation", null, delegate(CommandBarButton Ctrl, ref bool CancelDefault) { });
+            AddButton("Activate", null, Activate_Click);
+            AddButton("Help", "icon_help", Help_Click);
+            _commandBar.Visible = true;
+        }
+
+        public void OnDisconnection(ext_DisconnectMode RemoveMode, ref Array custom)
+        {
+            if (_commandBar != null)
+                _commandBar.Delete();
+        }
+
+        public void OnAddInsUpdate(ref Array custom)
+        {
+        }
+
+        public void OnStartupComplete(ref Array custom)
+        {
+        }
+
+        public void OnBeginShutdown(ref Array custom)
+        {
+        }
+
+        private void AddButton(string caption, string icon, _CommandBarButtonEvents_ClickEventHandler click)
+        {
+            CommandBarButton button = (CommandBarButton)_commandBar.Controls.Add(MsoControlType.msoControlButton, Type.Missing, Type.Missing, Type.Missing, true);
+            button.Caption = caption;
+            button.TooltipText = caption;
+            button.Style = icon == null ? MsoButtonStyle.msoButtonCaption : MsoButtonStyle.msoButtonIconAndCaption;
+            if (icon != null)
+                button.Picture = ((Icon)ResourceHandler.GetResourceHandler.GetObject(icon)).ToBitmap();
+            button.Click += click;
+        }
+
+        private LicenseManager License
+        {
+            get { return _licenseManager ?? (_licenseManager = new LicenseManager()); }
+        }
+
+        private void Insert_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            InsertActivity();
+        }
+
+        /// <summary>
+        /// Runs the trial check, the gallery for the current slide and its customisation form,
+        /// and puts the built movie on the slide. Returns the new shape, or null when it stopped.
+        /// </summary>
+        public PowerPoint.Shape InsertActivity()
+        {
+            try
+            {
+                if (_application.Presentations.Count == 0)
+                {
+                    MessageBox.Show(ResourceHandler.NoPresentationPresent, ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return null;
+                }
+                bool isTrial = License.checkTrialLicense();
+                if (License.isEvaluationExpired || !License.isValidInstallation)
+                    return null;
+
+                Slide slide = (Slide)_application.ActiveWindow.View.Slide;
+                frmActivityGallery gallery = new frmActivityGallery();
+                gallery.SlideNumber = slide.SlideNumber;
+                if (gallery.ShowDialog(ResourceHandler.GetPowerPointIWin32Window()) != DialogResult.OK || string.IsNullOrEmpty(gallery.FlashOutPutFile))
+                    return null;
+
+                PowerPoint.Shape shape = InsertMovie(slide, gallery.OutPutFile, gallery.FlashOutPutFile);
+                frmAppSettings settings = new frmAppSettings();
+                if (settings.ShowCompleteMsg)
+                {
+                    string suffix = ResourceHandler.PowerpointVersion >= (int)SupportedOfficeVersions.Office2007 ? "_2007" : string.Empty;
+                    MessageBox.Show(ResourceHandler.GetString("ActivityCompleteMessage1" + suffix) + Environment.NewLine
+                        + ResourceHandler.GetString("ActivityCompleteMessage2" + suffix) + Environment.NewLine
+                        + ResourceHandler.GetString("ActivityCompleteMessage3" + suffix),
+                        ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                }
+                settings.Dispose();
+                License.decrementActivityCount(ref isTrial);
+                return shape;
+            }
+            catch (Exception ex)
+            {
+                LogManager.Log(ex);
+                return null;
+            }
+        }
+
+        /// <summary>
+        /// Adds the movie to the slide as an embedded Flash control, centred, sized to the
+        /// settings' ActivitySize percent of the 720 x 540 point slide.
+        /// </summary>
+        public static PowerPoint.Shape InsertMovie(Slide slide, string activityName, string movie)
+        {
+            frmAppSettings settings = new frmAppSettings();
+            float percent = Convert.ToSingle(settings.ActivitySize) / 100;
+            float width = 720 * percent, height = 540 * percent;
+            PowerPoint.Shape shape = slide.Shapes.AddOLEObject((720 - width) / 2, (540 - height) / 2, width, height, "ShockwaveFlash.ShockwaveFlash.1");
+            shape.LockAspectRatio = settings.LockAspectRatio ? MsoTriState.msoTrue : MsoTriState.msoFalse;
+            settings.Dispose();
+            ShockwaveFlash flash = (ShockwaveFlash)shape.OLEFormat.Object;
+            flash.Base = "brilanix";
+            flash.SWRemote = activityName + "$" + Path.GetFileNameWithoutExtension(movie);
+            flash.EmbedMovie = true;
+            flash.Movie = movie;
+            flash.Playing = true;
+            return shape;
+        }
+
+        private void Settings_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            using (frmAppSettings settings = new frmAppSettings())
+                settings.ShowDialog(ResourceHandler.GetPowerPointIWin32Window());
+        }
+
+        private void Activate_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            License.showActivationForm();
+        }
+
+        private void Help_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            Help.ShowHelp(null, ResourceHandler.CommonPath + "\\Help\\" + ResourceHandler.GetString("Help_File"));
+        }
+    }
+}

@@ -1,0 +1,125 @@
+Imports GardaTia.Licensing
+Imports SuiteActivation
+Imports Xunit
+
+' The activation and deactivation wizards as LicenseManager opens them, driven through their buttons.
+Public Class WizardTests
+    Private Const Serial As String = "ABCD-EFGH-IJKL-MNOP"
+
+    Private Shared Sub ToRequest(ByVal w As ActivationWizard, ByVal online As Boolean)
+        w.btnNext2.PerformClick()
+        w.txtSerialkey.Text = Serial
+        If online Then w.rbOnline.Checked = True Else w.rbOffline.Checked = True
+        w.btnNext2.PerformClick()
+    End Sub
+
+    Private Shared Sub ToRequest(ByVal w As DeactivationWizard, ByVal online As Boolean)
+        w.btnNext2.PerformClick()
+        w.txtSerialkey.Text = Serial
+        If online Then w.rbOnline.Checked = True Else w.rbOffline.Checked = True
+        w.btnNext2.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub OfflineActivationRefusesAnInvalidResponseAndOffersTheRequestAgain()
+        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Using driver As New Driver()
+            Dim w As New ActivationWizard()
+            w.Show()
+            Assert.Equal({Core}, w.clbPackList.Items.Cast(Of String)())
+            ToRequest(w, False)
+            Dim request As String = w.tbRequest.Text
+            Assert.Matches("^[0-9A-F]{96}$", request)
+            Assert.Equal(request, Entry("ActivationRequest"))
+            ' Request layout: packs (decimal of the pack bits), version and random key, serial key.
+            Dim v As New Validate()
+            Assert.True(v.CheckValidRequestCodeFormat(request))
+            Assert.Equal("0000001", v.reqPacksKey)
+            Assert.Equal(Serial, v.reqSerialKey)
+            w.tbResponse.Text = New String("7"c, 96)
+            w.btnNext2.PerformClick()
+            ' A response must echo the request's serial key.
+            w.tbResponse.Text = New Encrypt().EncryptResponseCode("030" & Mid(v.reqRandomKey, 4, 5) & "WXYZ-WXYZ-WXYZ-WXYZ" & "0000001" & "0010000" & "0000000")
+            w.btnNext2.PerformClick()
+            Assert.True(w.grpReqResHandler.Visible)
+            w.Close()
+            Dim again As New ActivationWizard()
+            again.Show()
+            Assert.Equal(request, again.tbRequest.Text)
+            again.Close()
+            Assert.Equal({Utils.GetString("warningRes"), Utils.GetString("warningRes"), Utils.GetString("NO_PACK_ACTIVATED"), Utils.GetString("WARNING_ACT"),
+                          Utils.GetString("NO_PACK_ACTIVATED")}, driver.Messages)
+        End Using
+        Assert.Equal("False", New FileManager().ReadFileEntry(Core).Split("$"c)(0))
+    End Sub
+
+    <Fact>
+    Public Sub OnlineActivationShowsWhyTheLicenceServerRefused()
+        Install(5, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Using server As New LicenceServer(), driver As New Driver()
+            Dim w As New ActivationWizard()
+            w.Show()
+            ToRequest(w, True)
+            Assert.Equal(Utils.GetString("1004"), driver.Messages.Single())
+            Assert.True(w.grpSerialKey.Visible)
+            Assert.Equal("NA", Entry("ActivationRequest"))
+            w.Dispose()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeactivationWithNoActivatedPackSaysSoAndCloses()
+        Install(5, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Using driver As New Driver()
+            Dim w As New DeactivationWizard()
+            w.Show()
+            Assert.Equal({Utils.GetString("ALL_PACKS_DEACTIVATED")}, driver.Messages)
+            Assert.False(w.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeactivationListsTheActivatedPackAndRefusesAnInvalidResponse()
+        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Using driver As New Driver()
+            Dim w As New DeactivationWizard()
+            w.Show()
+            Assert.Equal({Pack}, w.clbPackList.Items.Cast(Of String)())
+            ToRequest(w, False)
+            Assert.Matches("^[0-9A-F]{96}$", w.tbRequest.Text)
+            Assert.Equal(w.tbRequest.Text, Entry("DeactivationRequest"))
+            w.tbResponse.Text = New String("7"c, 96)
+            w.btnNext2.PerformClick()
+            Assert.Equal({Utils.GetString("warningRes")}, driver.Messages)
+            w.Dispose()
+        End Using
+    End Sub
+
+    ' Unreachable server: the request stays for a later offline answer. A refusal: the server's
+    ' message is shown and the refused request is dropped.
+    <Fact>
+    Public Sub FailedOnlineDeactivation()
+        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Using driver As New Driver()
+            Dim w As New DeactivationWizard()
+            w.Show()
+            ToRequest(w, True)
+            Assert.Empty(driver.Messages)
+            Assert.Matches("^[0-9A-F]{96}$", Entry("DeactivationRequest"))
+            w.Dispose()
+            w = New DeactivationWizard()
+            w.Show()
+            Assert.Equal(Entry("DeactivationRequest"), w.tbRequest.Text)
+            w.Dispose()
+            Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+            Using server As New LicenceServer()
+                w = New DeactivationWizard()
+                w.Show()
+                ToRequest(w, True)
+                Assert.Equal(Utils.GetString("1004"), driver.Messages.Single())
+                Assert.Equal("NA", Entry("DeactivationRequest"))
+                w.Dispose()
+            End Using
+        End Using
+    End Sub
+End Class
