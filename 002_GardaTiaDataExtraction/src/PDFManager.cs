@@ -39,7 +39,7 @@ namespace GardaTia.DataExtraction
         public bool createPDF()
         {
             Rectangle rect = new Rectangle(500, 300);
-            rect.BackgroundColor = new iTextSharp.text.Color(255, 255, 222);
+            rect.BackgroundColor = new iTextSharp.text.BaseColor(255, 255, 222);
             /*
              * 500 x 300
              */

@@ -48,6 +48,10 @@ namespace GardaTia.UI
         public frmQuestionEditor()
         {
             this.InitializeComponent();
+            // On Mono a button's DialogResult closes the form before its Click handler runs, so
+            // FormClosing would ask to save before btnCancel_Click clears _checkForClose; the
+            // handler sets the result itself.
+            this.btnCancel.DialogResult = DialogResult.None;
         }
 
         private void frmQuestionEditor_Load(object sender, EventArgs e)

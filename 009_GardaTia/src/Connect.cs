@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
+using System.Xml;
 using Extensibility;
+using GardaTia.DataExtraction;
 using GardaTia.Licensing;
 using GardaTia.Logging;
 using GardaTia.Resources;
@@ -31,12 +34,10 @@ namespace GardaTia
             ResourceHandler.PowerpointVersion = Convert.ToInt32(_application.Version.Split('.')[0]);
             _commandBar = _application.CommandBars.Add(ResourceHandler.ApplicationName, MsoBarPosition.msoBarTop, false, true);
             AddButton("Insert Activity", "icon_insert", Insert_Click);
-            // Filled by the edit issue.
-            AddButton("Edit Activity", "icon_edit", delegate(CommandBarButton Ctrl, ref bool CancelDefault) { });
+            AddButton("Edit Activity", "icon_edit", Edit_Click);
             AddButton("Settings", null, Settings_Click);
-            // Filled by the extraction and packaging issues.
-            AddButton("Extract Data", null, delegate(CommandBarButton Ctrl, ref bool CancelDefault) { });
-            AddButton("Package Presentation", null, delegate(CommandBarButton Ctrl, ref bool CancelDefault) { });
+            AddButton("Extract Data", null, Extract_Click);
+            AddButton("Package Presentation", null, Package_Click);
             AddButton("Activate", null, Activate_Click);
             AddButton("Help", "icon_help", Help_Click);
             _commandBar.Visible = true;
@@ -146,10 +147,147 @@ namespace GardaTia
             return shape;
         }
 
+        private void Edit_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            EditActivity();
+        }
+
+        /// <summary>
+        /// Reads the selected activity's settings back from its movie, opens them in the
+        /// customisation form, and on OK gives the shape the rebuilt movie. Returns whether the
+        /// movie was replaced.
+        /// </summary>
+        public bool EditActivity()
+        {
+            try
+            {
+                PowerPoint.Shape shape = _application.ActiveWindow.Selection.ShapeRange[1];
+                ShockwaveFlash flash = shape.OLEFormat != null ? shape.OLEFormat.Object as ShockwaveFlash : null;
+                XmlNode xmlData = null;
+                if (flash != null && flash.Base.ToLower().Equals("brilanix"))
+                {
+                    PowerpointManager manager = new PowerpointManager();
+                    manager.PresentationPath = _application.ActivePresentation.Path;
+                    xmlData = manager.readActivityXMLFromSWF(new KeyValuePair<ShockwaveFlash, PowerPoint.Shape>(flash, shape));
+                }
+                if (xmlData == null)
+                {
+                    MessageBox.Show(ResourceHandler.GetString("Edit_Activity_Error"), ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return false;
+                }
+
+                PacksRecord.InitializePackRecord();
+                string activityName = flash.SWRemote.Split('$')[0];
+                frmProperties frm = new frmProperties();
+                frm.EditMode = true;
+                frm.SlideNumber = ((Slide)shape.Parent).SlideNumber;
+                frm.PresentationName = _application.ActivePresentation.Name;
+                frm.PackName = ResourceHandler.GetString("EssentialPackName");
+                frm.ActivityName = activityName;
+                frm.XmlData = xmlData;
+                if (frm.ShowDialog(ResourceHandler.GetPowerPointIWin32Window()) != DialogResult.OK || string.IsNullOrEmpty(frm.OutPutFile))
+                    return false;
+                flash.SWRemote = activityName + "$" + Path.GetFileNameWithoutExtension(frm.OutPutFile);
+                flash.Movie = frm.OutPutFile;
+                return true;
+            }
+            catch (Exception ex)
+            {
+                LogManager.Log(ex);
+                return false;
+            }
+        }
+
+        private void Extract_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            ExtractData();
+        }
+
+        /// <summary>
+        /// Reads the saved results of every activity of the saved presentation, under the progress
+        /// dialog, into a PDF report where the save dialog says, and adds them to the slide notes.
+        /// </summary>
+        public void ExtractData()
+        {
+            try
+            {
+                Presentation presentation = _application.ActivePresentation;
+                if (string.IsNullOrEmpty(presentation.Path))
+                {
+                    MessageBox.Show(ResourceHandler.GetString("PPT_Not_Saved"), ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return;
+                }
+                PowerpointManager manager = new PowerpointManager();
+                manager.Presentation = presentation;
+                manager.Activities = new Dictionary<ShockwaveFlash, PowerPoint.Shape>();
+                foreach (Slide slide in presentation.Slides)
+                    foreach (PowerPoint.Shape shape in slide.Shapes)
+                        if (shape.Type == MsoShapeType.msoOLEControlObject && shape.OLEFormat.ProgID.StartsWith("ShockwaveFlash")
+                            && ((ShockwaveFlash)shape.OLEFormat.Object).Base.ToLower().Equals("brilanix"))
+                            manager.Activities.Add((ShockwaveFlash)shape.OLEFormat.Object, shape);
+                if (manager.Activities.Count == 0)
+                {
+                    MessageBox.Show(ResourceHandler.GetString("NO_ACT_EXTRACT"), ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return;
+                }
+                manager.startExtractionWorker(presentation.Path);
+                SlideNote.saveSlideNotes(presentation.Slides, manager.NotesList);
+            }
+            catch (Exception ex)
+            {
+                LogManager.Log(ex);
+            }
+        }
+
         private void Settings_Click(CommandBarButton Ctrl, ref bool CancelDefault)
         {
             using (frmAppSettings settings = new frmAppSettings())
                 settings.ShowDialog(ResourceHandler.GetPowerPointIWin32Window());
+        }
+
+        private void Package_Click(CommandBarButton Ctrl, ref bool CancelDefault)
+        {
+            PackagePresentation();
+        }
+
+        /// <summary>
+        /// Copies the saved active presentation into a folder of its own, where the packager puts
+        /// each activity's movie beside it, and zips that folder to &lt;name&gt;.zip beside the
+        /// presentation. Says where the zip is and returns its path, or null when it stopped.
+        /// </summary>
+        public string PackagePresentation()
+        {
+            try
+            {
+                if (_application.Presentations.Count == 0)
+                {
+                    MessageBox.Show(ResourceHandler.NoPresentationPresent, ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return null;
+                }
+                Presentation presentation = _application.ActivePresentation;
+                if (presentation.Path.Length == 0 || presentation.Saved == MsoTriState.msoFalse)
+                {
+                    MessageBox.Show(ResourceHandler.GetString("PPT_Not_Saved"), ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return null;
+                }
+                string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+                Directory.CreateDirectory(folder);
+                File.Copy(presentation.FullName, Path.Combine(folder, presentation.Name));
+                string zipFileName = Path.GetFileNameWithoutExtension(presentation.Name) + ".zip";
+                // false: the copy is opened and its activities' movies are put beside it.
+                bool packed = new DaldeLin.Packager().CreateZip(folder, presentation.Name, presentation.Path, zipFileName, false, presentation.Path);
+                Directory.Delete(folder, true);
+                if (!packed)
+                    return null;
+                string zip = Path.Combine(presentation.Path, zipFileName);
+                MessageBox.Show("The presentation and its activities are packaged in " + zip, ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                return zip;
+            }
+            catch (Exception ex)
+            {
+                LogManager.Log(ex);
+                return null;
+            }
         }
 
         private void Activate_Click(CommandBarButton Ctrl, ref bool CancelDefault)

@@ -459,14 +459,14 @@ Public Class DeactivationWizardHandler
         sResponseCode = Utils.GetString(sData)
         MsgBox(sResponseCode, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Utils.GetString(1026))
         _ActivationForm.tbResponse.Text = ""
-        _FileObj.DeleteFileEntry("DeactivationRequest")
+        _FileObj.DeleteFileEntry("ActivationRequest")
         Return False
 
       Else
         sResponseCode = Utils.GetString("INVALID_KEY")
         MsgBox(sResponseCode, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Utils.GetString(1026))
         _ActivationForm.tbResponse.Text = ""
-        _FileObj.DeleteFileEntry("DeactivationRequest")
+        _FileObj.DeleteFileEntry("ActivationRequest")
         Return False
 
       End If

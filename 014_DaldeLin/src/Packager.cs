@@ -13,7 +13,7 @@ using System.IO;
 using System.Xml;
 
 using ICSharpCode.SharpZipLib.Zip;
-using ICSharpCode.SharpZipLib.Checksums;
+using ICSharpCode.SharpZipLib.Checksum;
 
 
 namespace DaldeLin
@@ -323,7 +323,7 @@ namespace DaldeLin
                     tempFileName = file;
                     fs.Read(buffer, 0, buffer.Length);
 
-                    sIndex = file.LastIndexOf("\\") + 1;
+                    sIndex = file.LastIndexOf(Path.DirectorySeparatorChar) + 1;
                     fileName = file.Substring(sIndex, file.Length - sIndex);
 
                     entry = new ZipEntry(fileName);

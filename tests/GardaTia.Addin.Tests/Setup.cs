@@ -112,7 +112,8 @@ namespace GardaTia.Addin.Tests
         {
             foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
             {
-                if (!f.Visible || _done.Contains(f))
+                // Acts once the form is shown: a click posted during Load would run inside it.
+                if (!f.Visible || _done.Contains(f) || !(bool)typeof(Form).GetField("shown_raised", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f))
                     continue;
                 if (f.GetType().Name == "MessageBoxForm")
                 {

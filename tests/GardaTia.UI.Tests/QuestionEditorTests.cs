@@ -34,6 +34,7 @@ namespace GardaTia.UI.Tests
             XmlDocument template = new XmlDocument();
             template.LoadXml("<Questions><Question genre='questionitem' type='Multiple Choice Question' showLookup='false' showHint='false' showFeedback='false' answerText='' answerTextLength='100' QuestionScore='' DifficultyLevel=''><![CDATA[]]><![CDATA[]]>" + Empty + "</Question></Questions>");
             ResourceHandler.QuestionTemplate = template.DocumentElement;
+            // The host stays open: the editor's owner window is looked up once and kept.
             Form host = new Form();
             list = new QuestionList();
             host.Controls.Add(list);
@@ -53,6 +54,7 @@ namespace GardaTia.UI.Tests
         {
             int next = 0;
             Form last = null;
+            Exception failure = null;
             Timer timer = new Timer();
             timer.Interval = 50;
             timer.Tick += delegate
@@ -60,15 +62,22 @@ namespace GardaTia.UI.Tests
                 Form top = null;
                 foreach (Form f in Application.OpenForms)
                     if (f.Visible) top = f;
-                System.IO.File.AppendAllText("/tmp/dbg.txt", "tick " + next + " " + (top == null ? "null" : top.GetType().Name) + " " + Application.OpenForms.Count + "\n");
-                if (next >= steps.Length || top == last || !(top is frmQuestionEditor || top.GetType().Name == "MessageBoxForm"))
+                if (next >= steps.Length || top == null || top == last || !(top is frmQuestionEditor || top.GetType().Name == "MessageBoxForm"))
                     return;
                 last = top;
-                steps[next++](top);
+                Action<Form> step = steps[next++];
+                // Run from the message loop: a step that opens a message box must not hold up
+                // the timer. A failed step closes its form so the test ends.
+                top.BeginInvoke((MethodInvoker)delegate
+                {
+                    try { step(top); }
+                    catch (Exception ex) { failure = ex; top.DialogResult = DialogResult.Abort; }
+                });
             };
             timer.Start();
             Find<Button>(list, button).PerformClick();
             timer.Stop();
+            if (failure != null) throw failure;
             Assert.Equal(steps.Length, next);
         }
 

@@ -117,7 +117,7 @@ Public Class WizardTests
                 w.Show()
                 ToRequest(w, True)
                 Assert.Equal(Utils.GetString("1004"), driver.Messages.Single())
-                Assert.Equal("NA", Entry("DeactivationRequest"))
+                Assert.Matches("^[0-9A-F]{96}$", Entry("DeactivationRequest"))
                 w.Dispose()
             End Using
         End Using

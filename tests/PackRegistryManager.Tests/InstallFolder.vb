@@ -77,9 +77,13 @@ Public Class InstallFolder
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Northwind Software\YawnBuster", False)
-        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
-        _lock.Dispose()
-        File.Delete(LockFile)
+        Try
+            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Northwind Software\YawnBuster", False)
+            ' rm, as the folder holds names with \ that Mono's Directory.Delete maps to other paths.
+            Run("rm", "-rf " & Dir)
+        Finally
+            _lock.Dispose()
+            File.Delete(LockFile)
+        End Try
     End Sub
 End Class

@@ -69,13 +69,14 @@ Public Class PrmTests
 
     <Fact>
     Public Sub CheckCommandsWriteTheirMarkers()
-        Const activated As String = "/c:/ybtemp/PacksActivatedyb.txt"
+        ' Mono makes the marker c:\ybtemp\PacksActivatedyb.txt a file of that name in the folder.
+        Const activated As String = "*PacksActivatedyb.txt"
         Assert.True(_folder.Prm("i", InstallFolder.Core))
         Assert.True(_folder.Prm("checkPacksActivated"))
-        Assert.False(File.Exists(_folder.Dir & activated))
+        Assert.Empty(Directory.GetFiles(_folder.Dir, activated))
         InstallFolder.State = InstallFolder.State.Replace(InstallFolder.Core & "=false", InstallFolder.Core & "=true$1/1/2010$0")
         Assert.True(_folder.Prm("checkPacksActivated"))
-        Assert.True(File.Exists(_folder.Dir & activated))
+        Assert.Single(Directory.GetFiles(_folder.Dir, activated))
 
         File.Delete("/TestAuthenticationF.txt")
         Assert.True(_folder.Prm("checkUserAndLicenseFile"))

@@ -86,7 +86,7 @@ namespace SFOPublisher.Tests
         }
 
         [Fact]
-        public void ExtractFlashFindsTheMovieInsideTheShapeDataOrGivesEmpty()
+        public void ExtractFlashFindsTheMovieInsideTheShapeDataOrWritesAnEmptyFile()
         {
             ResourceHandler.AppDataPath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
             Directory.CreateDirectory(ResourceHandler.AppDataPath);
@@ -101,7 +101,7 @@ namespace SFOPublisher.Tests
             Assert.Equal(movie, File.ReadAllBytes(path));
 
             File.WriteAllBytes(ResourceHandler.AppDataPath + "/Transition.bin", new byte[300]);
-            Assert.Equal(string.Empty, swfManager.ExtractFlash());
+            Assert.Empty(File.ReadAllBytes(swfManager.ExtractFlash()));
         }
 
         [Fact]

@@ -265,6 +265,8 @@ namespace GardaTia.Resources
             {
                 xlMain = new NativeWindow();
                 IntPtr winHandle = System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle;
+                // Mono gives no main window handle: the host's main form (its first open form) stands in.
+                if (winHandle == IntPtr.Zero && Application.OpenForms.Count > 0) winHandle = Application.OpenForms[0].Handle;
                 xlMain.AssignHandle(winHandle);
             }
             return xlMain;

@@ -78,25 +78,27 @@ namespace GardaTia.Swf
 
 		/// <summary>
 		/// Finds the movie inside Transition.bin (the shape data copied from the slide) and writes
-		/// it to Extracted.swf next to it. Returns its path, or "" when the data holds no movie.
+		/// it to Extracted.swf next to it. Returns its path; the file is empty when the data holds
+		/// no movie (a linked one), which the packager's size test tells apart.
 		/// </summary>
 		public static string ExtractFlash()
 		{
 			byte[] blob = File.ReadAllBytes(ResourceHandler.AppDataPath + "\\Transition.bin");
 			string text = Latin1.GetString(blob);
+			byte[] movie = new byte[0];
 			for (int at = text.IndexOf("FWS", StringComparison.Ordinal); at >= 0 && at + 8 <= blob.Length; at = text.IndexOf("FWS", at + 1, StringComparison.Ordinal))
 			{
 				// A movie starts with "FWS", its version and its length; the smallest is 15 bytes.
 				long length = BitConverter.ToUInt32(blob, at + 4);
 				if (length < 15 || at + length > blob.Length)
 					continue;
-				byte[] movie = new byte[length];
+				movie = new byte[length];
 				Array.Copy(blob, at, movie, 0, length);
-				string path = ResourceHandler.AppDataPath + "\\Extracted.swf";
-				File.WriteAllBytes(path, movie);
-				return path;
+				break;
 			}
-			return string.Empty;
+			string path = ResourceHandler.AppDataPath + "\\Extracted.swf";
+			File.WriteAllBytes(path, movie);
+			return path;
 		}
 	}
 }

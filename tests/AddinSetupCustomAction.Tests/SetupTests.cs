@@ -1,0 +1,72 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using System.Xml;
+using Microsoft.Win32;
+using Xunit;
+
+// The setup's custom action as the README's commands run it: setup/install.sh lays the install
+// image into a folder and runs the action through InstallUtil; setup/uninstall.sh runs its
+// uninstall. They change the all-users folder and the setup's registry key, so tests that change
+// these take turns through a lock file.
+public class SetupTests : IDisposable
+{
+    const string AllUsers = "/usr/share/YawnBuster";
+    const string LockFile = "/tmp/YawnBuster.tests.lock";
+    const string AppKey = @"SOFTWARE\Northwind Software\YawnBuster";
+    static readonly string Repo = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."));
+    readonly string _dir = Path.Combine(Path.GetTempPath(), "setup-" + Guid.NewGuid().ToString("N"));
+    readonly FileStream _lock;
+
+    public SetupTests()
+    {
+        for (int waited = 0; _lock == null; waited++)
+        {
+            try { _lock = new FileStream(LockFile, FileMode.CreateNew); }
+            catch (IOException) { if (waited > 600) File.Delete(LockFile); Thread.Sleep(1000); }
+        }
+        if (Directory.Exists(AllUsers))
+            Directory.Delete(AllUsers, true);
+    }
+
+    public void Dispose()
+    {
+        try { Run("rm", "-rf " + _dir); }
+        finally { _lock.Dispose(); File.Delete(LockFile); }
+    }
+
+    static int Run(string program, string arguments)
+    {
+        using (Process p = Process.Start(new ProcessStartInfo(program, arguments) { UseShellExecute = false }))
+        {
+            if (!p.WaitForExit(300000)) { p.Kill(); return -1; }
+            return p.ExitCode;
+        }
+    }
+
+    [Fact]
+    public void InstallRegistersTheApplicationAndInstallsTheCorePackThenUninstallRemovesThem()
+    {
+        Assert.Equal(0, Run(Repo + "/setup/install.sh", _dir));
+        using (RegistryKey key = Registry.LocalMachine.OpenSubKey(AppKey))
+        {
+            Assert.Equal(_dir + "/", key.GetValue("ApplicationPath"));
+            Assert.Equal(DateTime.Now.ToString("MM-dd-yyyy"), key.GetValue("ActivityBuilderKey"));
+            XmlDocument packs = new XmlDocument();
+            packs.Load((string)key.GetValue("IMPackMetaDataPath"));
+            Assert.NotNull(packs.SelectSingleNode("/Packs/Pack[@Name='YawnBuster Essentials']"));
+        }
+        Assert.True(File.Exists(_dir + "/di_Blowfish.dll"));
+        Assert.True(File.Exists(_dir + "/C:/Temp/YBSettings.xml"));
+
+        Assert.Equal(0, Run(Repo + "/setup/uninstall.sh", _dir));
+        using (RegistryKey key = Registry.LocalMachine.OpenSubKey(AppKey))
+        {
+            Assert.Null(key.GetValue("ApplicationPath"));
+            Assert.Null(key.GetValue("IMPackMetaDataPath"));
+        }
+        Assert.False(Directory.Exists(_dir));
+        Assert.False(File.Exists(AllUsers + "/AssemblyInfo.xml"));
+    }
+}

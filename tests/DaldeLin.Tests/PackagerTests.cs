@@ -1,0 +1,124 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using DaldeLin;
+using GardaTia.Resources;
+using ICSharpCode.SharpZipLib.Zip;
+using Microsoft.Office.Core;
+using Microsoft.Office.Interop.PowerPoint;
+using ShockwaveFlashObjects;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace DaldeLin.Tests
+{
+    public class PackagerTests
+    {
+        private static readonly string Here = AppDomain.CurrentDomain.BaseDirectory;
+
+        private static string NewFolder()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(folder);
+            Directory.CreateDirectory(ResourceHandler.AppDataPath.Replace('\\', '/'));
+            return folder;
+        }
+
+        private static ShockwaveFlash AddActivity(Slide slide, string movie, bool embed)
+        {
+            ShockwaveFlash flash = (ShockwaveFlash)slide.Shapes.AddOLEObject(10, 10, 320, 240, "ShockwaveFlash.ShockwaveFlash.1").OLEFormat.Object;
+            flash.Base = "brilanix";
+            flash.SWRemote = "Raise Hands$" + Path.GetFileNameWithoutExtension(movie);
+            flash.EmbedMovie = embed;
+            flash.Movie = movie;
+            return flash;
+        }
+
+        // Package Presentation from the add-in's command bar: a saved presentation with an embedded
+        // and a linked activity gives <name>.zip beside it, holding the presentation and both movies,
+        // and the packaged presentation's activities name the movies beside it.
+        [Fact]
+        public void PackageZipsThePresentationWithBothMovies()
+        {
+            string folder = NewFolder();
+            File.Copy(Path.Combine(Here, "It Depends.swf"), Path.Combine(folder, "linked.swf"));
+            ApplicationClass app = new ApplicationClass();
+            Presentation presentation = app.Presentations.Add();
+            Slide slide = presentation.Slides.Add(1, PpSlideLayout.ppLayoutBlank);
+            AddActivity(slide, Path.Combine(Here, "Raise Hands.swf"), true);
+            AddActivity(slide, "linked.swf", false);
+            presentation.SaveAs(Path.Combine(folder, "lesson.ppt"));
+            Array custom = new object[0];
+            new GardaTia.Connect().OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, "GardaTia.Connect", ref custom);
+
+            string zip = Path.Combine(folder, "lesson.zip");
+            using (Driver driver = new Driver())
+            {
+                ((CommandBarButton)app.CommandBars[ResourceHandler.ApplicationName].Controls["Package Presentation"]).Execute();
+                Assert.Equal(new[] { "The presentation and its activities are packaged in " + zip }, driver.Messages);
+            }
+
+            string unpacked = NewFolder();
+            new FastZip().ExtractZip(zip, unpacked, null);
+            string[] names = Directory.GetFiles(unpacked).Select(Path.GetFileName).OrderBy(n => n).ToArray();
+            Assert.Equal(3, names.Length);
+            Assert.Contains("lesson.ppt", names);
+            Assert.Contains("linked.swf", names);
+            Assert.Equal(File.ReadAllBytes(Path.Combine(Here, "It Depends.swf")), File.ReadAllBytes(Path.Combine(unpacked, "linked.swf")));
+
+            Presentation packaged = new ApplicationClass().Presentations.Open(Path.Combine(unpacked, "lesson.ppt"));
+            ShockwaveFlash[] flashes = packaged.Slides[1].Shapes.Cast<Shape>().Select(s => (ShockwaveFlash)s.OLEFormat.Object).ToArray();
+            Assert.True(flashes[0].EmbedMovie);
+            Assert.Contains(flashes[0].Movie, names);
+            Assert.Equal(File.ReadAllBytes(Path.Combine(Here, "Raise Hands.swf")), File.ReadAllBytes(Path.Combine(unpacked, flashes[0].Movie)));
+            Assert.False(flashes[1].EmbedMovie);
+            Assert.Equal("linked.swf", flashes[1].Movie);
+        }
+
+        // A presentation file that is not there: the packager says so and writes no zip.
+        [Fact]
+        public void MissingPresentationFileIsReported()
+        {
+            string folder = NewFolder();
+            using (Driver driver = new Driver())
+            {
+                Assert.False(new Packager().CreateZip(folder, "lesson.ppt", folder, "lesson.zip", false, folder));
+                Assert.Equal(new[] { "File not Found !!!" }, driver.Messages);
+            }
+            Assert.False(File.Exists(Path.Combine(folder, "lesson.zip")));
+        }
+    }
+
+    /// <summary>
+    /// Answers the message boxes the code under test shows, from a Windows Forms timer that ticks
+    /// inside their modal loops, and keeps their texts.
+    /// </summary>
+    internal class Driver : IDisposable
+    {
+        public readonly List<string> Messages = new List<string>();
+        private readonly Timer _timer = new Timer { Interval = 200 };
+
+        public Driver()
+        {
+            _timer.Tick += delegate
+            {
+                foreach (Form f in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm").ToList())
+                {
+                    Messages.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
+                    f.DialogResult = DialogResult.OK;
+                }
+            };
+            _timer.Start();
+        }
+
+        public void Dispose()
+        {
+            _timer.Stop();
+            _timer.Dispose();
+        }
+    }
+}

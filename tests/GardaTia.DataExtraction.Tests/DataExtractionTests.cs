@@ -1,0 +1,139 @@
+using System;
+using System.IO;
+using System.Text;
+using System.Windows.Forms;
+using System.Xml;
+using GardaTia.Resources;
+using iTextSharp.text.pdf;
+using Microsoft.Office.Core;
+using Microsoft.Office.Interop.PowerPoint;
+using ShockwaveFlashObjects;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace GardaTia.DataExtraction.Tests
+{
+    public class DataExtractionTests
+    {
+        private static Connect Start(ApplicationClass app)
+        {
+            Array custom = new object[0];
+            Connect connect = new Connect();
+            connect.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, "GardaTia.Connect", ref custom);
+            return connect;
+        }
+
+        private static void Click(ApplicationClass app, string caption)
+        {
+            ((CommandBarButton)app.CommandBars[ResourceHandler.ApplicationName].Controls[caption]).Execute();
+        }
+
+        /// <summary>A presentation saved in a new folder, reopened, with one slide per activity movie.</summary>
+        private static Presentation SavedPresentation(ApplicationClass app, params string[] movies)
+        {
+            Presentation presentation = app.Presentations.Add();
+            presentation.Slides.Add(1, PpSlideLayout.ppLayoutBlank);
+            for (int i = 0; i < movies.Length; i++)
+            {
+                Slide slide = i == 0 ? presentation.Slides[1] : presentation.Slides.Add(i + 1, PpSlideLayout.ppLayoutBlank);
+                Connect.InsertMovie(slide, "Raise Hands", movies[i]);
+                File.Delete(movies[i]);
+            }
+            string file = Path.Combine(Setup.NewFolder(), "Lesson.ppt");
+            presentation.SaveAs(file);
+            presentation.Close();
+            return app.Presentations.Open(file);
+        }
+
+        // Edit: the settings are read back from the embedded movie, the customisation form opens
+        // with them, and OK gives the shape a rebuilt movie with the same settings.
+        [Fact]
+        public void EditRebuildsTheSelectedActivityFromItsSettings()
+        {
+            Setup.InstallPack();
+            ApplicationClass app = new ApplicationClass();
+            Presentation presentation = SavedPresentation(app, Setup.Publish("Name the largest ocean.", "sol-edit"));
+            Start(app);
+            Shape shape = presentation.Slides[1].Shapes[1];
+            shape.Select();
+            string question = null;
+            using (Driver driver = new Driver(f =>
+            {
+                if (!(f is frmProperties))
+                    return false;
+                question = ((frmProperties)f).XmlData.SelectSingleNode("//Question").InnerText;
+                f.BeginInvoke(new Action(Setup.Field<Button>(f, "btnOK").PerformClick));
+                return true;
+            }))
+            {
+                Click(app, "Edit Activity");
+                Assert.Equal(new[] { "frmProperties" }, driver.Forms);
+                Assert.Empty(driver.Messages);
+            }
+            Assert.StartsWith("Name the largest ocean.", question);
+
+            ShockwaveFlash flash = (ShockwaveFlash)shape.OLEFormat.Object;
+            Assert.True(flash.EmbedMovie);
+            Assert.Equal("Raise Hands$" + Path.GetFileNameWithoutExtension(flash.Movie), flash.SWRemote);
+            XmlNode activity = GardaTia.Swf.swfManager.ReadXml(flash.Movie);
+            Assert.StartsWith("Name the largest ocean.", activity.SelectSingleNode("//Question").InnerText);
+            Assert.NotEqual("sol-edit", activity.Attributes["solname"].Value);
+            Assert.Equal(MsoTriState.msoFalse, presentation.Saved);
+        }
+
+        // Extract: each activity's saved results (or the "no data" text) become a page of the
+        // report, with the page footer, and are added to the slide's notes.
+        [Fact]
+        public void ExtractWritesOnePagePerActivityAndTheNotes()
+        {
+            Setup.InstallPack();
+            ApplicationClass app = new ApplicationClass();
+            Presentation presentation = SavedPresentation(app, Setup.Publish("Q1", "sol-one"), Setup.Publish("Q2", "sol-two"));
+            new AxShockwaveFlashObjects.AxShockwaveFlash().SetSharedObject("sol-one", "Raised hands: 12 of 20");
+            Start(app);
+            string pdf = Path.Combine(Setup.NewFolder(), "report.pdf");
+            using (Driver driver = new Driver(f => Driver.Save(f, pdf)))
+            {
+                Click(app, "Extract Data");
+                Assert.Equal(new[] { "DialogForm" }, driver.Forms);
+                Assert.Equal(new[] { ResourceHandler.GetString("SUCCESS_EXTRACT") + Environment.NewLine + pdf }, driver.Messages);
+            }
+
+            PdfReader reader = new PdfReader(pdf);
+            Assert.Equal(2, reader.NumberOfPages);
+            string page1 = Encoding.ASCII.GetString(reader.GetPageContent(1));
+            string page2 = Encoding.ASCII.GetString(reader.GetPageContent(2));
+            Assert.Contains("(Raised hands: 12 of 20)", page1);
+            Assert.Contains("(Page 1)", page1);
+            Assert.Contains("(" + ResourceHandler.GetString("NO_DATA_GEN_ACTIVITY") + ")", page2);
+            Assert.Contains("(Page 2)", page2);
+            reader.Close();
+
+            Assert.Equal("\r -- \rRaised hands: 12 of 20", presentation.Slides[1].NotesPage.Shapes.Placeholders[2].TextFrame.TextRange.Text);
+            Assert.Equal("\r -- \r", presentation.Slides[2].NotesPage.Shapes.Placeholders[2].TextFrame.TextRange.Text);
+        }
+
+        // Refusals: a shape that is not an activity cannot be edited; a presentation never saved,
+        // or one without activities, is not extracted.
+        [Fact]
+        public void EditAndExtractRefuseWhatTheyCannotRead()
+        {
+            Setup.InstallPack();
+            ApplicationClass app = new ApplicationClass();
+            Start(app);
+            Presentation unsaved = app.Presentations.Add();
+            Slide slide = unsaved.Slides.Add(1, PpSlideLayout.ppLayoutBlank);
+            slide.Shapes.AddOLEObject(ClassName: "ShockwaveFlash.ShockwaveFlash.1").Select();
+            using (Driver driver = new Driver(f => false))
+            {
+                Click(app, "Edit Activity");
+                Click(app, "Extract Data");
+                unsaved.Close();
+                SavedPresentation(app);
+                Click(app, "Extract Data");
+                Assert.Equal(new[] { ResourceHandler.GetString("Edit_Activity_Error"), ResourceHandler.GetString("PPT_Not_Saved"), ResourceHandler.GetString("NO_ACT_EXTRACT") }, driver.Messages);
+            }
+        }
+    }
+}
