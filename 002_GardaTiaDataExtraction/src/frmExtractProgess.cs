@@ -17,6 +17,7 @@ namespace GardaTia.DataExtraction
         public BackgroundWorker swfWorker = new BackgroundWorker();
         private ProgressBar pbExtract = new ProgressBar();
         private string _presentationPath;
+        private bool _inDialog, _disposeAfterDialog;
 
         public frmExtractProgess(string presentationPath)
         {
@@ -35,6 +36,30 @@ namespace GardaTia.DataExtraction
             this.ClientSize = new Size(324, 72);
             this.swfWorker.DoWork += new DoWorkEventHandler(swfWorker_DoWork);
             this.Shown += new EventHandler(frmExtractProgess_Shown);
+        }
+
+        public new DialogResult ShowDialog()
+        {
+            _inDialog = true;
+            DialogResult result = base.ShowDialog();
+            _inDialog = false;
+            if (_disposeAfterDialog)
+                Dispose();
+            return result;
+        }
+
+        /// <summary>
+        /// The manager disposes the dialog from inside its loop and then opens the save dialog.
+        /// Mono ends a loop whose form is disposed with a quit message, which that save dialog
+        /// would take (closing at once and leaving this loop waiting), so the dialog is disposed
+        /// once its loop has ended.
+        /// </summary>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && _inDialog)
+                _disposeAfterDialog = true;
+            else
+                base.Dispose(disposing);
         }
 
         private void frmExtractProgess_Shown(object sender, EventArgs e)

@@ -105,9 +105,9 @@ namespace GardaTia.DataExtraction.Tests
             string page1 = Encoding.ASCII.GetString(reader.GetPageContent(1));
             string page2 = Encoding.ASCII.GetString(reader.GetPageContent(2));
             Assert.Contains("(Raised hands: 12 of 20)", page1);
-            Assert.Contains("(Page 1)", page1);
+            Assert.Contains("(Page )Tj\n(1)Tj", page1);
             Assert.Contains("(" + ResourceHandler.GetString("NO_DATA_GEN_ACTIVITY") + ")", page2);
-            Assert.Contains("(Page 2)", page2);
+            Assert.Contains("(Page )Tj\n(2)Tj", page2);
             reader.Close();
 
             Assert.Equal("\r -- \rRaised hands: 12 of 20", presentation.Slides[1].NotesPage.Shapes.Placeholders[2].TextFrame.TextRange.Text);

@@ -109,6 +109,10 @@ namespace GardaTia.DataExtraction.Tests
 
         private void Tick(object sender, EventArgs e)
         {
+            // Not while the code under test pumps messages itself (Application.DoEvents, as a form
+            // does while it loads): a dialog closed then is gone before its own loop starts.
+            if (new System.Diagnostics.StackTrace().ToString().Contains("Application.DoEvents"))
+                return;
             foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
             {
                 if (!f.Visible || _done.Contains(f))

@@ -78,6 +78,7 @@ Public Class InstallFolder
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
+            Prm("u", Core)
             Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Northwind Software\YawnBuster", False)
             ' rm, as the folder holds names with \ that Mono's Directory.Delete maps to other paths.
             Run("rm", "-rf " & Dir)

@@ -257,16 +257,17 @@ namespace GardaTia.Resources
 
         /// <summary>
         /// The handle is taken from the process main window on the first call only and cached; if
-        /// it was zero then, later calls still return that wrapper.
+        /// it was zero then, later calls still return that wrapper. Under Mono, which has no main
+        /// window handle, the host's main form (its first open form, when shown) is returned instead.
         /// </summary>
-        public static NativeWindow GetPowerPointIWin32Window()
+        public static IWin32Window GetPowerPointIWin32Window()
         {
+            if (System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle == IntPtr.Zero && Application.OpenForms.Count > 0 && !Application.OpenForms[0].IsDisposed && Application.OpenForms[0].Visible)
+                return Application.OpenForms[0];
             if (xlMain == null)
             {
                 xlMain = new NativeWindow();
                 IntPtr winHandle = System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle;
-                // Mono gives no main window handle: the host's main form (its first open form) stands in.
-                if (winHandle == IntPtr.Zero && Application.OpenForms.Count > 0) winHandle = Application.OpenForms[0].Handle;
                 xlMain.AssignHandle(winHandle);
             }
             return xlMain;
