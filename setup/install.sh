@@ -12,6 +12,13 @@ cp "$repo/stubs/di_Blowfish/bin/libdi_Blowfish.so" "$dir/temp/di_Blowfish.dll"
 cp "$repo/stubs/RegSvr32/RegSvr32.exe" "$repo/stubs/CACLS/CACLS" "$dir"
 mkdir -p "$dir/YawnBuster/Activities"
 cp -r "YawnBuster Essentials" "$dir/YawnBuster/Activities"
+# What the installer package lays and registers beside the custom action: the add-in, the
+# launcher, the gallery's tabs and the movies folder, the add-in's key under PowerPoint, and the
+# install root of the PowerPoint stand-in, which the launcher starts.
+cp -r "$repo/009_GardaTia/src/bin/Debug/." "$repo/003_SpawnUtility/src/bin/Debug/." "$dir"
+mkdir -p "$dir/YawnBuster/Activities/Assets" /usr/share/YawnBuster/swf
+cp Assets/*.png "$dir/YawnBuster/Activities/Assets"
+csharp -e 'var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"Software\Microsoft\Office\PowerPoint\Addins\GardaTia.Connect"); k.SetValue("LoadBehavior", 3); k.SetValue("Assembly", "'"$dir"'/GardaTia.Addin.dll"); k.SetValue("Class", "GardaTia.Connect"); Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\office\12.0\Powerpoint\InstallRoot").SetValue("Path", "'"$repo"'/stubs/powerpnt/bin/Debug/");'
 cd "$dir"
 # prm's Windows folders, which are relative to the working folder here: Mono (MONO_IOMAP=all)
 # opens "C:\Temp\x" as C:/Temp/x but tests whether it exists under the literal name "C:\Temp\x",

@@ -6,5 +6,6 @@ repo=$(cd "$(dirname "$0")/.." && pwd)
 dir=$(cd "$1" && pwd)
 cd "$dir"
 PATH="$dir:$PATH" MONO_IOMAP=all mono "$repo/stubs/InstallUtil/bin/Debug/InstallUtil.exe" /u AddinSetupCustomAction.dll
+csharp -e 'Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(@"Software\Microsoft\Office\PowerPoint\Addins\GardaTia.Connect", false);'
 cd /
 rm -rf "$dir"
