@@ -183,6 +183,13 @@ namespace GardaTia
                 frm.SlideNumber = ((Slide)shape.Parent).SlideNumber;
                 frm.PresentationName = _application.ActivePresentation.Name;
                 frm.PackName = ResourceHandler.GetString("EssentialPackName");
+                // The question template that the gallery loads, for questions added while editing.
+                string questionTemplate = PacksRecord.GetPackPath(frm.PackName) + "\\Info\\Question Template.xml";
+                XmlDocument templates = new XmlDocument();
+                GardaTia.XmlManager.Utils.DecryptXML(questionTemplate);
+                templates.Load(questionTemplate);
+                ResourceHandler.QuestionTemplate = templates.DocumentElement;
+                GardaTia.XmlManager.Utils.EncryptXML(questionTemplate);
                 frm.ActivityName = activityName;
                 frm.XmlData = xmlData;
                 if (frm.ShowDialog(ResourceHandler.GetPowerPointIWin32Window()) != DialogResult.OK || string.IsNullOrEmpty(frm.OutPutFile))
