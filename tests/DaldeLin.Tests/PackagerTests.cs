@@ -6,6 +6,7 @@ using System.Reflection;
 using System.Windows.Forms;
 using DaldeLin;
 using GardaTia.Resources;
+using GardaTia.Tests;
 using ICSharpCode.SharpZipLib.Zip;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
@@ -90,35 +91,6 @@ namespace DaldeLin.Tests
                 Assert.Equal(new[] { "File not Found !!!" }, driver.Messages);
             }
             Assert.False(File.Exists(Path.Combine(folder, "lesson.zip")));
-        }
-    }
-
-    /// <summary>
-    /// Answers the message boxes the code under test shows, from a Windows Forms timer that ticks
-    /// inside their modal loops, and keeps their texts.
-    /// </summary>
-    internal class Driver : IDisposable
-    {
-        public readonly List<string> Messages = new List<string>();
-        private readonly Timer _timer = new Timer { Interval = 200 };
-
-        public Driver()
-        {
-            _timer.Tick += delegate
-            {
-                foreach (Form f in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm").ToList())
-                {
-                    Messages.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
-                    f.DialogResult = DialogResult.OK;
-                }
-            };
-            _timer.Start();
-        }
-
-        public void Dispose()
-        {
-            _timer.Stop();
-            _timer.Dispose();
         }
     }
 }

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Xml;
 using GardaTia.Resources;
+using GardaTia.Tests;
 using GardaTia.UI.Controls;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;

@@ -4,6 +4,7 @@ using System.Text;
 using System.Windows.Forms;
 using System.Xml;
 using GardaTia.Resources;
+using GardaTia.Tests;
 using iTextSharp.text.pdf;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;

@@ -1,18 +1,19 @@
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Windows.Forms;
+using System.Text;
 using GardaTia.Resources;
 using Microsoft.Win32;
 
-namespace GardaTia.Addin.Tests
+namespace GardaTia.Tests
 {
     /// <summary>
     /// What the install lays for the add-in: the core pack (a copy of setup/YawnBuster Essentials,
     /// since the gallery re-encrypts its templates in place), the pack list, the settings file,
-    /// the shared gallery tabs, and a trial licence as the licensing tests write it.
+    /// the shared gallery tabs, smartFlash.swf in the all-users folder as prm copies it there, and
+    /// a trial licence as the licensing tests write it. The Flash player's shared objects go to a
+    /// fresh folder. Linked into the test projects that run the add-in.
     /// </summary>
     internal static class Setup
     {
@@ -30,9 +31,16 @@ namespace GardaTia.Addin.Tests
             }
         }
 
+        internal static string NewFolder()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(dir);
+            return dir;
+        }
+
         internal static void InstallPack()
         {
-            string root = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), ResourceHandler.ApplicationName);
+            string root = Path.Combine(NewFolder(), ResourceHandler.ApplicationName);
             string pack = Path.Combine(root, "Activities", Core);
             Copy(Path.Combine(Repo, "setup", Core), pack);
             Directory.CreateDirectory(Path.Combine(root, "Activities", "Assets"));
@@ -46,6 +54,8 @@ namespace GardaTia.Addin.Tests
             using (RegistryKey key = Registry.LocalMachine.CreateSubKey(ResourceHandler.GetString("Registry_Key_Path") + "\\" + ResourceHandler.ApplicationName))
                 key.SetValue("IMPackMetaDataPath", list);
             File.Copy(Path.Combine(Repo, "setup", "temp", "AssemblyInfo.xml"), Path.Combine(AppData, "AssemblyInfo.xml"), true);
+            File.Copy(Path.Combine(Repo, "setup", "temp", "smartFlash.swf"), Path.Combine(AppData, "smartFlash.swf"), true);
+            AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder = NewFolder();
         }
 
         /// <summary>A trial installed daysAgo days ago (30 days allowed), the core pack not activated.</summary>
@@ -73,6 +83,23 @@ namespace GardaTia.Addin.Tests
             GardaTia.Licensing.LicenseManager.init_LicenseVars();
         }
 
+        /// <summary>
+        /// An activity movie as the customisation form publishes it: the pack's Raise Hands movie
+        /// holding the template's settings with the given question and solname.
+        /// </summary>
+        internal static string Publish(string question, string solname)
+        {
+            string info = Path.Combine(ResourceHandler.CommonPath, "Activities", Core, "Info", "Raise Hands.xml");
+            string xml = File.ReadAllText(info).Replace("Which planet is known as the red planet?", question)
+                .Replace("mode=\"Edit\"", "mode=\"Publish\" solname=\"" + solname + "\"");
+            xml = xml.Substring(xml.IndexOf("<Activity", StringComparison.Ordinal));
+            string data = Path.Combine(NewFolder(), "data");
+            File.WriteAllText(data, "$$YB" + Convert.ToBase64String(Encoding.ASCII.GetBytes(xml)) + "YB$$");
+            GardaTia.Swf.swfManager.OutPutFile = Path.Combine(Path.GetDirectoryName(data), Guid.NewGuid() + ".swf");
+            GardaTia.Swf.swfManager.WriteXml(Path.Combine(ResourceHandler.CommonPath, "Activities", Core, "Binaries", "Raise Hands.swf"), data);
+            return GardaTia.Swf.swfManager.OutPutFile;
+        }
+
         internal static T Field<T>(object o, string name)
         {
             return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
@@ -85,54 +112,6 @@ namespace GardaTia.Addin.Tests
                 File.Copy(file, Path.Combine(to, Path.GetFileName(file)));
             foreach (string dir in Directory.GetDirectories(from))
                 Copy(dir, Path.Combine(to, Path.GetFileName(dir)));
-        }
-    }
-
-    /// <summary>
-    /// Answers the message boxes and drives the dialogs the code under test opens, from a Windows
-    /// Forms timer that ticks inside their modal loops. onForm gets each other visible form and
-    /// returns true once it has acted on it.
-    /// </summary>
-    internal class Driver : IDisposable
-    {
-        public readonly List<string> Messages = new List<string>();
-        public readonly List<string> Forms = new List<string>();
-        private readonly Timer _timer = new Timer { Interval = 200 };
-        private readonly HashSet<Form> _done = new HashSet<Form>();
-        private readonly Func<Form, bool> _onForm;
-
-        public Driver(Func<Form, bool> onForm)
-        {
-            _onForm = onForm;
-            _timer.Tick += Tick;
-            _timer.Start();
-        }
-
-        private void Tick(object sender, EventArgs e)
-        {
-            foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-            {
-                // Acts once the form is shown: a click posted during Load would run inside it.
-                if (!f.Visible || _done.Contains(f) || !(bool)typeof(Form).GetField("shown_raised", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f))
-                    continue;
-                if (f.GetType().Name == "MessageBoxForm")
-                {
-                    Messages.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
-                    _done.Add(f);
-                    f.DialogResult = DialogResult.OK;
-                }
-                else if (_onForm(f))
-                {
-                    Forms.Add(f.GetType().Name);
-                    _done.Add(f);
-                }
-            }
-        }
-
-        public void Dispose()
-        {
-            _timer.Stop();
-            _timer.Dispose();
         }
     }
 }
