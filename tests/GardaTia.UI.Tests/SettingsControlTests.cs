@@ -8,6 +8,9 @@ using System.Xml;
 using GardaTia.UI.Controls;
 using Xunit;
 
+// libgdiplus measures text through Pango, which does not take two threads at once.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace GardaTia.UI.Tests
 {
     public class SettingsControlTests
