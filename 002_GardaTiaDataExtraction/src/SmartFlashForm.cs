@@ -42,9 +42,12 @@ namespace GardaTia.DataExtraction
 
         private void SmartFlashForm_Shown(object sender, EventArgs e)
         {
+            // The movie takes the shared object's name in its variable solname and puts the data
+            // it reads in its variable soldata.
+            axSmartFlash.FlashVars = "solname=" + _solName;
             axSmartFlash.Movie = ResourceHandler.AppDataPath + "\\smartFlash.swf";
             axSmartFlash.Play();
-            _solData = axSmartFlash.GetSharedObject(_solName);
+            _solData = axSmartFlash.GetVariable("soldata");
             Close();
         }
     }

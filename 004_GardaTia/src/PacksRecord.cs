@@ -24,10 +24,6 @@ namespace GardaTia
                 metaDataPath = Convert.ToString(appKey.GetValue("IMPackMetaDataPath"));
                 appKey.Close();
             }
-            if (string.IsNullOrEmpty(metaDataPath))
-            {
-                metaDataPath = ResourceHandler.AppDataPath + "\\Packs\\" + ResourceHandler.GetString("PackFileName");
-            }
             XmlDocument doc = new XmlDocument();
             doc.Load(metaDataPath);
             foreach (XmlNode pack in doc.SelectNodes("//Packs/Pack"))

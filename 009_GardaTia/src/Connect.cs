@@ -95,8 +95,8 @@ namespace GardaTia
                     MessageBox.Show(ResourceHandler.NoPresentationPresent, ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                     return null;
                 }
-                bool isTrial = License.checkTrialLicense();
-                if (License.isEvaluationExpired || !License.isValidInstallation)
+                bool isTrial;
+                if (!LicenceAllows(out isTrial))
                     return null;
 
                 Slide slide = (Slide)_application.ActiveWindow.View.Slide;
@@ -124,6 +124,26 @@ namespace GardaTia
                 LogManager.Log(ex);
                 return null;
             }
+        }
+
+        /// <summary>
+        /// The licence gate of Insert and Edit: the trial check, then whether the work may go on.
+        /// A missing licence file makes the check leave Cancel.txt in the suite's folder instead of
+        /// ending PowerPoint; the add-in takes it away and stops. A licence that is not a trial must
+        /// also pass IsValidateLicense.
+        /// </summary>
+        private bool LicenceAllows(out bool isTrial)
+        {
+            isTrial = License.checkTrialLicense();
+            string cancel = QuaneFen.Utils.mgstrActivityBuilderPath + "Cancel.txt";
+            if (File.Exists(cancel))
+            {
+                File.Delete(cancel);
+                return false;
+            }
+            if (License.isEvaluationExpired || !License.isValidInstallation)
+                return false;
+            return isTrial || License.IsValidateLicense();
         }
 
         /// <summary>
@@ -161,6 +181,11 @@ namespace GardaTia
         {
             try
             {
+                if (_application.ActiveWindow.Selection.Type != PpSelectionType.ppSelectionShapes)
+                {
+                    MessageBox.Show(ResourceHandler.GetString("SelectActivity"), ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return false;
+                }
                 PowerPoint.Shape shape = _application.ActiveWindow.Selection.ShapeRange[1];
                 ShockwaveFlash flash = shape.OLEFormat != null ? shape.OLEFormat.Object as ShockwaveFlash : null;
                 XmlNode xmlData = null;
@@ -175,6 +200,9 @@ namespace GardaTia
                     MessageBox.Show(ResourceHandler.GetString("Edit_Activity_Error"), ResourceHandler.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information);
                     return false;
                 }
+                bool isTrial;
+                if (!LicenceAllows(out isTrial))
+                    return false;
 
                 PacksRecord.InitializePackRecord();
                 string activityName = flash.SWRemote.Split('$')[0];

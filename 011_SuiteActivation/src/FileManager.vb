@@ -797,9 +797,9 @@ Public Class FileManager
 
             lsLine = lsReader.ReadLine
 
-            ReadAllPacksPaid = True
             Do
                 lsLine = lsReader.ReadLine
+                ReadAllPacksPaid = True
                 If Not IsNothing(lsLine) Then
 
 
@@ -830,7 +830,7 @@ Public Class FileManager
 
 
             EncryptFile()
-            Return ReadAllPacksPaid
+            Return False
 
 
         Catch ex As Exception

@@ -11,9 +11,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public enum PpSelectionType
     {
         ppSelectionNone = 0,
-        ppSelectionSlides = 1,
-        ppSelectionShapes = 2,
-        ppSelectionText = 3
+        ppSelectionShapes = 2
     }
 
     public class Application
@@ -32,11 +30,6 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string Version
         {
             get { return "12.0"; }
-        }
-
-        public string Name
-        {
-            get { return "Microsoft PowerPoint"; }
         }
 
         public DocumentWindow ActiveWindow

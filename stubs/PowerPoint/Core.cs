@@ -12,15 +12,11 @@ namespace Microsoft.Office.Core
     public enum MsoTriState
     {
         msoTrue = -1,
-        msoFalse = 0,
-        msoCTrue = 1,
-        msoTriStateMixed = -2,
-        msoTriStateToggle = -3
+        msoFalse = 0
     }
 
     public enum MsoShapeType
     {
-        msoShapeTypeMixed = -2,
         msoAutoShape = 1,
         msoGroup = 6,
         msoOLEControlObject = 12,
@@ -36,7 +32,6 @@ namespace Microsoft.Office.Core
 
     public enum MsoButtonStyle
     {
-        msoButtonAutomatic = 0,
         msoButtonIcon = 1,
         msoButtonCaption = 2,
         msoButtonIconAndCaption = 3
@@ -44,11 +39,7 @@ namespace Microsoft.Office.Core
 
     public enum MsoBarPosition
     {
-        msoBarLeft = 0,
-        msoBarTop = 1,
-        msoBarRight = 2,
-        msoBarBottom = 3,
-        msoBarFloating = 4
+        msoBarTop = 1
     }
 
     public delegate void _CommandBarButtonEvents_ClickEventHandler(CommandBarButton Ctrl, ref bool CancelDefault);
@@ -154,8 +145,6 @@ namespace Microsoft.Office.Core
             if (Type != null && Type != System.Type.Missing && (MsoControlType)Type != MsoControlType.msoControlButton)
                 throw new COMException("Only buttons can be added to a command bar.");
             var button = new CommandBarButton(_parent);
-            if (Parameter != null && Parameter != System.Type.Missing)
-                button.Parameter = Convert.ToString(Parameter);
             if (Before is int && (int)Before >= 1 && (int)Before <= _controls.Count)
                 _controls.Insert((int)Before - 1, button);
             else
@@ -183,9 +172,7 @@ namespace Microsoft.Office.Core
 
         public CommandBar Parent { get; private set; }
         public string Caption { get; set; } = string.Empty;
-        public string Tag { get; set; } = string.Empty;
         public string TooltipText { get; set; } = string.Empty;
-        public string Parameter { get; set; } = string.Empty;
         public bool Visible { get; set; } = true;
         public bool Enabled { get; set; } = true;
         public bool BeginGroup { get; set; }
@@ -205,7 +192,6 @@ namespace Microsoft.Office.Core
         public MsoButtonStyle Style { get; set; }
         /// <summary>The button's face; the stand-in takes a plain image.</summary>
         public Image Picture { get; set; }
-        public int FaceId { get; set; }
 
         public event _CommandBarButtonEvents_ClickEventHandler Click;
 

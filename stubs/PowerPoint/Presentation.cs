@@ -165,12 +165,6 @@ namespace Microsoft.Office.Interop.PowerPoint
             _saved = MsoTriState.msoTrue;
         }
 
-        /// <summary>Writes a copy to the file; the presentation keeps its own name and state.</summary>
-        public void SaveCopyAs(string FileName)
-        {
-            PresentationFile.Write(this, LocalFullPath(FileName));
-        }
-
         public void Close()
         {
             Closed = true;

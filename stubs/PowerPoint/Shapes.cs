@@ -77,20 +77,6 @@ namespace Microsoft.Office.Interop.PowerPoint
             return shape;
         }
 
-        /// <summary>Some shapes of the collection: all (no index), or by 1-based index, name, or an array of these.</summary>
-        public ShapeRange Range(object Index = null)
-        {
-            var list = new List<Shape>();
-            if (Index == null || Index == Type.Missing)
-                list.AddRange(Items);
-            else if (Index is Array)
-                foreach (object one in (Array)Index)
-                    list.Add(this[one]);
-            else
-                list.Add(this[Index]);
-            return new ShapeRange(list);
-        }
-
         internal void Append(Shape shape)
         {
             shape.Container = this;

@@ -44,7 +44,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             if (Index < 1 || Index > _items.Count + 1)
                 throw new COMException("Slides.Add : Integer out of range. " + Index + " is not in the valid range of 1 to " + (_items.Count + 1) + ".");
-            var slide = new Slide(_presentation, NextSlideId++, Layout);
+            var slide = new Slide(_presentation, NextSlideId++);
             _items.Insert(Index - 1, slide);
             _presentation.Touch();
             return slide;
@@ -71,11 +71,10 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         private int _slideId;
 
-        internal Slide(Presentation presentation, int slideId, PpSlideLayout layout)
+        internal Slide(Presentation presentation, int slideId)
         {
             Presentation = presentation;
             _slideId = slideId;
-            Layout = layout;
             Shapes = new Shapes(presentation, this);
             NotesPage = new SlideRange(this);
         }
@@ -90,7 +89,6 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public Shapes Shapes { get; private set; }
         public SlideRange NotesPage { get; private set; }
-        public PpSlideLayout Layout { get; set; }
 
         public int SlideID
         {

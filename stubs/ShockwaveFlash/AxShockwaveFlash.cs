@@ -1,9 +1,12 @@
 // Stand-in for the Flash player ActiveX control's Windows Forms wrapper
 // (AxShockwaveFlashObjects.AxShockwaveFlash), which cannot be had here. It does not play movies:
 // it is a plain control that shows which movie it holds and the movie's frame size read from the
-// SWF header. Like the player, it keeps movies' local shared objects as files in one folder
-// (SharedObjectsFolder\<name>.sol for objects shared under the local path "/").
+// SWF header. It stands in for what smartFlash.swf does when played: the movie's variables start
+// from FlashVars, and a movie played with the variable solname gets in its variable soldata the
+// local shared object of that name, which the player keeps as SharedObjectsFolder\<name>.sol
+// (objects shared under the local path "/"); GetVariable reads the variables back.
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.IO;
@@ -15,13 +18,14 @@ namespace AxShockwaveFlashObjects
 {
     public class AxShockwaveFlash : Control, ISupportInitialize
     {
-        private static string _sharedObjectsFolder = Path.Combine(
+        private static readonly string _sharedObjectsFolder = Path.Combine(
             Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
             "Macromedia", "Flash Player", "#SharedObjects");
 
         private string _movie = string.Empty;
         private bool _playing;
         private string _shown = string.Empty;
+        private readonly Dictionary<string, string> _variables = new Dictionary<string, string>();
 
         public AxShockwaveFlash()
         {
@@ -34,8 +38,11 @@ namespace AxShockwaveFlashObjects
         public static string SharedObjectsFolder
         {
             get { return _sharedObjectsFolder; }
-            set { _sharedObjectsFolder = value; }
         }
+
+        /// <summary>The movie's first variables, as name=value pairs joined by &amp;.</summary>
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+        public string FlashVars { get; set; }
 
         /// <summary>The designer's saved control state; the stand-in keeps it and uses nothing of it.</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
@@ -70,21 +77,27 @@ namespace AxShockwaveFlashObjects
 
         public void Play()
         {
+            _variables.Clear();
+            foreach (string pair in (FlashVars ?? string.Empty).Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                int equals = pair.IndexOf('=');
+                _variables[Uri.UnescapeDataString(equals < 0 ? pair : pair.Substring(0, equals))] = equals < 0 ? string.Empty : Uri.UnescapeDataString(pair.Substring(equals + 1));
+            }
+            string solName;
+            if (_variables.TryGetValue("solname", out solName))
+            {
+                string file = Path.Combine(SharedObjectsFolder, solName + ".sol");
+                if (File.Exists(file))
+                    _variables["soldata"] = File.ReadAllText(file, Encoding.UTF8);
+            }
             Playing = true;
         }
 
-        /// <summary>The data a movie saved in the local shared object <paramref name="name"/>, or null when there is none.</summary>
-        public string GetSharedObject(string name)
+        /// <summary>The value of the movie's variable <paramref name="name"/>, or null when it has none.</summary>
+        public string GetVariable(string name)
         {
-            string file = Path.Combine(SharedObjectsFolder, name + ".sol");
-            return File.Exists(file) ? File.ReadAllText(file, Encoding.UTF8) : null;
-        }
-
-        /// <summary>Saves data in the local shared object <paramref name="name"/>, as a movie's SharedObject.flush does.</summary>
-        public void SetSharedObject(string name, string data)
-        {
-            Directory.CreateDirectory(SharedObjectsFolder);
-            File.WriteAllText(Path.Combine(SharedObjectsFolder, name + ".sol"), data ?? string.Empty, Encoding.UTF8);
+            string value;
+            return _variables.TryGetValue(name, out value) ? value : null;
         }
 
         public void BeginInit()

@@ -4,9 +4,7 @@
  * counts the reloads of the system cursors. Built by user32.targets with the machine's gcc as
  * libuser32.so, which Mono loads for "user32.dll". Returns 1 (success), 0 for other actions. */
 #define SPI_SETCURSORS 0x0057
-#define SPI_GETKEYBOARDCUES 0x100A
 #define SPI_SETKEYBOARDCUES 0x100B
-#define SPI_GETFOCUSBORDERHEIGHT 0x2010
 #define SPI_SETFOCUSBORDERHEIGHT 0x2011
 
 static int keyboard_cues = 0, focus_border_height = 1, cursor_reloads = 0;
@@ -16,9 +14,7 @@ int SystemParametersInfo(unsigned int action, unsigned int uiParam, int *pvParam
     switch (action)
     {
     case SPI_SETKEYBOARDCUES: keyboard_cues = pvParam ? *pvParam : (int)uiParam; return 1;
-    case SPI_GETKEYBOARDCUES: if (pvParam) *pvParam = keyboard_cues; return 1;
     case SPI_SETFOCUSBORDERHEIGHT: focus_border_height = pvParam ? *pvParam : (int)uiParam; return 1;
-    case SPI_GETFOCUSBORDERHEIGHT: if (pvParam) *pvParam = focus_border_height; return 1;
     case SPI_SETCURSORS: cursor_reloads++; return 1;
     default: return 0;
     }

@@ -38,8 +38,7 @@ namespace GardaTia.Addin.Tests
         [Fact]
         public void InsertPutsTheCustomisedActivityOnTheSlide()
         {
-            Setup.InstallPack();
-            Setup.InstallTrial(5);
+            Setup.Install(5);
             ApplicationClass app;
             Slide slide = Start(out app);
             int tabs = 0, categories = 0;
@@ -85,11 +84,12 @@ namespace GardaTia.Addin.Tests
             Assert.Equal("FullTrial", activity.Attributes["license"].Value);
         }
 
-        // Refusals: no presentation open, and an expired trial, stop before the gallery.
+        // The licence gate, behind the trial check: no presentation open, an expired trial and a
+        // missing licence file stop Insert before the gallery and Edit before the customisation form.
         [Fact]
-        public void InsertStopsWithoutPresentationOrWithAnExpiredTrial()
+        public void InsertAndEditStopAtTheLicenceGate()
         {
-            Setup.InstallPack();
+            Setup.Install();
             ApplicationClass app;
             Start(out app, false);
             using (Driver driver = new Driver(f => false))
@@ -98,26 +98,42 @@ namespace GardaTia.Addin.Tests
                 Assert.Equal(new[] { ResourceHandler.NoPresentationPresent }, driver.Messages);
             }
 
-            Setup.InstallTrial(40);
+            Setup.Install(40);
             Slide slide = Start(out app);
-            using (Driver driver = new Driver(f =>
+            Connect.InsertMovie(slide, "Raise Hands", Setup.Publish("Q1", "sol-gate")).Select();
+            Func<Form, bool> onForm = f =>
             {
                 if (f is QuaneFen.frmTrialBelrivo)
                     f.BeginInvoke(new Action(((QuaneFen.frmTrialBelrivo)f).CmdContinue.PerformClick));
+                else
+                    f.BeginInvoke(new Action(f.Close));
                 return true;
-            }))
+            };
+            using (Driver driver = new Driver(onForm))
             {
                 Click(app, "Insert Activity");
-                Assert.Equal(new[] { "frmTrialBelrivo" }, driver.Forms);
+                Click(app, "Edit Activity");
+                Assert.Equal(new[] { "frmTrialBelrivo", "frmTrialBelrivo" }, driver.Forms);
+                Assert.Empty(driver.Messages);
             }
-            Assert.Equal(0, slide.Shapes.Count);
+
+            Setup.Install();
+            File.Delete(Path.Combine(Setup.AppData, "Interactivities", ResourceHandler.GetString("Software_EABFileName")));
+            using (Driver driver = new Driver(onForm))
+            {
+                Click(app, "Insert Activity");
+                Click(app, "Edit Activity");
+                Assert.Empty(driver.Forms);
+            }
+            Assert.False(File.Exists(QuaneFen.Utils.mgstrActivityBuilderPath + "Cancel.txt"));
+            Assert.Equal(1, slide.Shapes.Count);
         }
 
         // Settings: OK saves the three settings to AssemblyInfo.xml, and the next insert takes the size.
         [Fact]
         public void SettingsAreSavedAndSizeTheNextActivity()
         {
-            Setup.InstallPack();
+            Setup.Install();
             using (frmAppSettings settings = new frmAppSettings())
             {
                 Assert.Equal("80", settings.ActivitySize);

@@ -52,7 +52,7 @@ namespace GardaTia.DataExtraction.Tests
         [Fact]
         public void EditRebuildsTheSelectedActivityFromItsSettings()
         {
-            Setup.InstallPack();
+            Setup.Install();
             ApplicationClass app = new ApplicationClass();
             Presentation presentation = SavedPresentation(app, Setup.Publish("Name the largest ocean.", "sol-edit"));
             Start(app);
@@ -61,6 +61,11 @@ namespace GardaTia.DataExtraction.Tests
             string question = null;
             using (Driver driver = new Driver(f =>
             {
+                if (f is QuaneFen.frmTrialBelrivo)
+                {
+                    f.BeginInvoke(new Action(((QuaneFen.frmTrialBelrivo)f).CmdContinue.PerformClick));
+                    return true;
+                }
                 if (!(f is frmProperties))
                     return false;
                 question = ((frmProperties)f).XmlData.SelectSingleNode("//Question").InnerText;
@@ -69,7 +74,7 @@ namespace GardaTia.DataExtraction.Tests
             }))
             {
                 Click(app, "Edit Activity");
-                Assert.Equal(new[] { "frmProperties" }, driver.Forms);
+                Assert.Equal(new[] { "frmTrialBelrivo", "frmProperties" }, driver.Forms);
                 Assert.Empty(driver.Messages);
             }
             Assert.StartsWith("Name the largest ocean.", question);
@@ -88,10 +93,12 @@ namespace GardaTia.DataExtraction.Tests
         [Fact]
         public void ExtractWritesOnePagePerActivityAndTheNotes()
         {
-            Setup.InstallPack();
+            Setup.Install();
             ApplicationClass app = new ApplicationClass();
             Presentation presentation = SavedPresentation(app, Setup.Publish("Q1", "sol-one"), Setup.Publish("Q2", "sol-two"));
-            new AxShockwaveFlashObjects.AxShockwaveFlash().SetSharedObject("sol-one", "Raised hands: 12 of 20");
+            // What the activity saved in the Flash player's shared object sol-one.
+            Directory.CreateDirectory(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder);
+            File.WriteAllText(Path.Combine(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder, "sol-one.sol"), "Raised hands: 12 of 20");
             Start(app);
             string pdf = Path.Combine(Setup.NewFolder(), "report.pdf");
             using (Driver driver = new Driver(f => Driver.Save(f, pdf)))
@@ -115,25 +122,27 @@ namespace GardaTia.DataExtraction.Tests
             Assert.Equal("\r -- \r", presentation.Slides[2].NotesPage.Shapes.Placeholders[2].TextFrame.TextRange.Text);
         }
 
-        // Refusals: a shape that is not an activity cannot be edited; a presentation never saved,
+        // Refusals: Edit needs a selected shape, and one that is not an activity cannot be edited; a presentation never saved,
         // or one without activities, is not extracted.
         [Fact]
         public void EditAndExtractRefuseWhatTheyCannotRead()
         {
-            Setup.InstallPack();
+            Setup.Install();
             ApplicationClass app = new ApplicationClass();
             Start(app);
             Presentation unsaved = app.Presentations.Add();
             Slide slide = unsaved.Slides.Add(1, PpSlideLayout.ppLayoutBlank);
-            slide.Shapes.AddOLEObject(ClassName: "ShockwaveFlash.ShockwaveFlash.1").Select();
+            Shape shape = slide.Shapes.AddOLEObject(ClassName: "ShockwaveFlash.ShockwaveFlash.1");
             using (Driver driver = new Driver(f => false))
             {
+                Click(app, "Edit Activity");
+                shape.Select();
                 Click(app, "Edit Activity");
                 Click(app, "Extract Data");
                 unsaved.Close();
                 SavedPresentation(app);
                 Click(app, "Extract Data");
-                Assert.Equal(new[] { ResourceHandler.GetString("Edit_Activity_Error"), ResourceHandler.GetString("PPT_Not_Saved"), ResourceHandler.GetString("NO_ACT_EXTRACT") }, driver.Messages);
+                Assert.Equal(new[] { ResourceHandler.GetString("SelectActivity"), ResourceHandler.GetString("Edit_Activity_Error"), ResourceHandler.GetString("PPT_Not_Saved"), ResourceHandler.GetString("NO_ACT_EXTRACT") }, driver.Messages);
             }
         }
     }

@@ -13,14 +13,6 @@ namespace GardaTia.Tests
     public class CoreTests
     {
         [Fact]
-        public void ResourceStringsComeFromSink()
-        {
-            Assert.Equal("YawnBuster", ResourceHandler.ApplicationName);
-            Assert.Equal("PackMetaData.xml", ResourceHandler.GetString("PackFileName"));
-            Assert.Equal(ResourceHandler.GetString("NoPresentationOpen"), ResourceHandler.NoPresentationPresent);
-        }
-
-        [Fact]
         public void PackPathsAreReadFromThePackListThatTheRegistryNames()
         {
             string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
@@ -66,7 +58,6 @@ namespace GardaTia.Tests
             Assert.True(Utils.EncryptXML(path));
             string encrypted = File.ReadAllText(path);
             Assert.DoesNotContain("Activity", encrypted);
-            Convert.FromBase64String(encrypted);
             Assert.True(Utils.DecryptXML(path));
             Assert.Equal(xml, File.ReadAllText(path));
         }

@@ -4,48 +4,43 @@ Imports GardaTia.Resources
 Imports Microsoft.Win32
 
 ' The licensing parts read fixed places: CommonApplicationData (/usr/share on Mono) and the
-' setup's registry key. Each test writes what the installer and prm would have put there: the
-' trial state file, the pack list, a trial licence file and the registry values.
+' setup's registry key. Each test installs as a user does: setup/install.sh runs the setup's custom
+' action, whose prm lays the trial state file, the pack list and the trial licence that ship.
 Friend Module Setup
     Friend ReadOnly AppData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName)
-    Friend ReadOnly StateFile As String = Path.Combine(AppData, "Interactivities", ResourceHandler.GetString("Software_TrialFileName"))
-    Friend ReadOnly LicenceFile As String = Path.Combine(AppData, "Interactivities", ResourceHandler.GetString("Software_EABFileName"))
     Friend Const Core As String = "YawnBuster Essentials"
-    Friend Const Pack As String = "Quiz Pack"
 
-    ' packLines: "name=Activated$Date$Paid" lines of the <PackInfo> block.
-    Friend Sub Install(ByVal installedDaysAgo As Integer, ByVal ParamArray packLines() As String)
-        Directory.CreateDirectory(Path.Combine(AppData, "Interactivities"))
-        Directory.CreateDirectory(Path.Combine(AppData, "Packs"))
-        File.WriteAllText(Path.Combine(AppData, "Packs", ResourceHandler.GetString("PACK_INFO_XML_FILE")),
-            "<PackInfo><Pack name=""" & Core & """/><Pack name=""" & Pack & """/></PackInfo>")
-        Dim state As String = String.Join(vbLf, {"[State]", "SerialKey=NA", "ActivationRequest=NA", "DeactivationRequest=NA",
-            "SessionID=NA", "Extended_Days=NA", "Extended_Start_Date=NA", "MagicNo=NA", "<PackInfo>"}) & vbLf &
-            String.Join(vbLf, packLines) & vbLf & "</PackInfo>" & vbLf
-        File.WriteAllText(StateFile, New SuiteActivation.FileManager().Encrypt(state))
-        WriteLicence(Today.Month & "/" & Today.Day & "/" & Today.Year, 20)
+    ' A fresh install whose trial began installedDaysAgo days ago: the setup's install date is set back.
+    Friend Sub Install(ByVal installedDaysAgo As Integer)
+        If Directory.Exists(AppData) Then Directory.Delete(AppData, True)
+        Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "setup", "install.sh"), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())) With {.UseShellExecute = False}).WaitForExit()
+        ' Mono keeps the registry keys that a process has read in memory and writes a key back
+        ' whole: this process forgets them, to read what the install (another process) wrote.
+        For Each field As String In {"key_to_handler", "dir_to_handler"}
+            CType(GetType(Object).Assembly.GetType("Microsoft.Win32.KeyHandler").GetField(field, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Hashtable).Clear()
+        Next
         Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(ResourceHandler.GetString("Registry_Key_Path") & "\" & ResourceHandler.ApplicationName)
-            key.SetValue("Version", "1.0")
             key.SetValue("ActivityBuilderKey", Today.AddDays(-installedDaysAgo).ToString("MM-dd-yyyy"))
-        End Using
-        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE")
-            key.SetValue(ResourceHandler.GetString("Registry_Install_Protection_Key_Name"), "1")
         End Using
         Environment.CurrentDirectory = Path.GetTempPath()
         GardaTia.Licensing.LicenseManager.init_LicenseVars()
     End Sub
 
-    ' A trial licence: the lines Validate reads (3 days, 5 interactivities, 6 last-run date,
-    ' 7 uses left), each Blowfish-encrypted as a 32-digit hex line.
-    Friend Sub WriteLicence(ByVal lastRun As String, ByVal usesLeft As Integer)
-        Dim lines() As String = {"YawnBuster", "Trial", "3.1=30 DAYS", "1.3=20 COUNT", "1.2=50 ACT",
-                                 "1.5=" & lastRun & "-2", "1.4=" & usesLeft & "-2", "1.6=0-2", "1.7=0$", "1.8=0-2"}
-        File.WriteAllText(LicenceFile, "/*********Do not delete this file********/" & vbCrLf &
-            String.Join(vbCrLf, lines.Select(Function(l) QuaneFen.Utils.Encrypt(l))) & vbCrLf)
+    ' The test's own mark of the core pack as activated in the pack state file, for the deactivation branches.
+    Friend Sub MarkCoreActivated()
+        Call New SuiteActivation.FileManager().UpdateFileEntry(Core, "True$1/1/2026$False")
     End Sub
 
     Friend Function Entry(ByVal name As String) As String
         Return New SuiteActivation.FileManager().ReadFileEntry(name)
+    End Function
+
+    Friend Function Repo() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(dir, "setup"))
+            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+        End While
+        Return dir
     End Function
 End Module
 
@@ -91,11 +86,7 @@ Friend Class LicenceServer
     Private ReadOnly _process As Process
 
     Public Sub New()
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(dir, "stubs", "LicenceServer"))
-            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
-        End While
-        _process = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(dir, "stubs", "LicenceServer", "licence_server.py") & """ " & New Uri(ResourceHandler.GetString("Online_Activate_String")).Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        _process = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(Repo(), "stubs", "LicenceServer", "licence_server.py") & """ " & New Uri(ResourceHandler.GetString("Online_Activate_String")).Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         _process.StandardOutput.ReadLine()
     End Sub
 

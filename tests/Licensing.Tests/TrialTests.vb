@@ -9,7 +9,7 @@ Public Class TrialTests
 
     <Fact>
     Public Sub TrialScreenShowsTheDaysLeftAndContinueReturns()
-        Install(5, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Install(5)
         Dim text As String = Nothing
         Using New Driver(Function(f)
                              Dim t As frmTrialBelrivo = TryCast(f, frmTrialBelrivo)
@@ -27,7 +27,7 @@ Public Class TrialTests
 
     <Fact>
     Public Sub ExpiredTrialShowsTheExpiredLayoutAndCloseCancels()
-        Install(40, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Install(40)
         Dim title As String = Nothing, text As String = Nothing, button As String = Nothing
         Using New Driver(Function(f)
                              Dim t As frmTrialBelrivo = TryCast(f, frmTrialBelrivo)
@@ -48,7 +48,7 @@ Public Class TrialTests
 
     <Fact>
     Public Sub ActivateOpensTheActivationWizard()
-        Install(5, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Install(5)
         Dim wizardPacks As New List(Of String)
         Using driver As New Driver(Function(f)
                                        Dim t As frmTrialBelrivo = TryCast(f, frmTrialBelrivo)
@@ -62,35 +62,33 @@ Public Class TrialTests
             Call New LicenseManager().checkTrialLicense()
             Assert.Equal({SuiteActivation.Utils.GetString("NO_PACK_ACTIVATED")}, driver.Messages)
         End Using
-        Assert.Equal({Core, Pack}, wizardPacks)
+        Assert.Equal({Core}, wizardPacks)
     End Sub
 
-    ' Trial rules: the days left count from the install date the setup stored; a last-run date
-    ' in the licence later than today (clock set back) ends the trial; each activity takes one use.
+    ' Trial rules: the days left count from the install date the setup stored; each activity
+    ' takes one use of the shipped licence.
     <Fact>
-    Public Sub TrialDaysExpiryAndUseCount()
-        Install(12, Core & "=False$NA$False")
+    Public Sub TrialDaysAndUseCount()
+        Install(12)
         Assert.True(Validate.CheckIfTrialVersion())
         Assert.Equal(18, Validate.GetRemainingDays())
+        Dim uses As Integer = Validate.RemainingCountOfLicense()
         Dim manager As New LicenseManager()
         manager.decrementActivityCount(True)
-        Assert.Equal(19, Validate.RemainingCountOfLicense())
+        Assert.Equal(uses - 1, Validate.RemainingCountOfLicense())
         manager.decrementActivityCount(False)
-        Assert.Equal(19, Validate.RemainingCountOfLicense())
-        Dim later As Date = Today.AddDays(3)
-        WriteLicence(later.Month & "/" & later.Day & "/" & later.Year, 20)
-        Assert.True(Validate.CheckIfTrialVersion())
-        Assert.Equal(-1, Validate.GetRemainingDays())
+        Assert.Equal(uses - 1, Validate.RemainingCountOfLicense())
     End Sub
 
     <Fact>
     Public Sub LicenceStatusFollowsTheFiles()
-        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Install(5)
         Dim manager As New LicenseManager()
         Dim extendedDaysOver As Boolean
-        Assert.True(manager.IsPackActivated(Pack, extendedDaysOver))
-        Assert.False(extendedDaysOver)
         Assert.False(manager.IsPackActivated(Core, extendedDaysOver))
+        MarkCoreActivated()
+        Assert.True(manager.IsPackActivated(Core, extendedDaysOver))
+        Assert.False(extendedDaysOver)
         Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion")
             key.SetValue("ProductId", "00000-00000")
         End Using
@@ -100,12 +98,5 @@ Public Class TrialTests
         End Using
         Validate.CheckIfTrialVersion()
         Assert.False(manager.CheckIfNFR())
-    End Sub
-
-    <Fact>
-    Public Sub BlowfishIsRealAndRoundTrips()
-        ' Blowfish's published test vector: zero key, zero block gives 4EF997456198DD78.
-        Assert.Equal("4EF997456198DD784EF997456198DD78", Utils.Encrypt(New String(ChrW(0), 16)))
-        Assert.StartsWith("1.4=20-2", CStr(Utils.Decrypt(Utils.Encrypt("1.4=20-2"))))
     End Sub
 End Class

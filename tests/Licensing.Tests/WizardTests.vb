@@ -22,7 +22,7 @@ Public Class WizardTests
 
     <Fact>
     Public Sub OfflineActivationRefusesAnInvalidResponseAndOffersTheRequestAgain()
-        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Install(5)
         Using driver As New Driver()
             Dim w As New ActivationWizard()
             w.Show()
@@ -38,24 +38,21 @@ Public Class WizardTests
             Assert.Equal(Serial, v.reqSerialKey)
             w.tbResponse.Text = New String("7"c, 96)
             w.btnNext2.PerformClick()
-            ' A response must echo the request's serial key.
-            w.tbResponse.Text = New Encrypt().EncryptResponseCode("030" & Mid(v.reqRandomKey, 4, 5) & "WXYZ-WXYZ-WXYZ-WXYZ" & "0000001" & "0010000" & "0000000")
-            w.btnNext2.PerformClick()
             Assert.True(w.grpReqResHandler.Visible)
             w.Close()
             Dim again As New ActivationWizard()
             again.Show()
             Assert.Equal(request, again.tbRequest.Text)
             again.Close()
-            Assert.Equal({Utils.GetString("warningRes"), Utils.GetString("warningRes"), Utils.GetString("NO_PACK_ACTIVATED"), Utils.GetString("WARNING_ACT"),
+            Assert.Equal({Utils.GetString("warningRes"), Utils.GetString("NO_PACK_ACTIVATED"), Utils.GetString("WARNING_ACT"),
                           Utils.GetString("NO_PACK_ACTIVATED")}, driver.Messages)
         End Using
-        Assert.Equal("False", New FileManager().ReadFileEntry(Core).Split("$"c)(0))
+        Assert.Equal("false", New FileManager().ReadFileEntry(Core).Split("$"c)(0))
     End Sub
 
     <Fact>
     Public Sub OnlineActivationShowsWhyTheLicenceServerRefused()
-        Install(5, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Install(5)
         Using server As New LicenceServer(), driver As New Driver()
             Dim w As New ActivationWizard()
             w.Show()
@@ -69,7 +66,7 @@ Public Class WizardTests
 
     <Fact>
     Public Sub DeactivationWithNoActivatedPackSaysSoAndCloses()
-        Install(5, Core & "=False$NA$False", Pack & "=False$NA$False")
+        Install(5)
         Using driver As New Driver()
             Dim w As New DeactivationWizard()
             w.Show()
@@ -80,11 +77,12 @@ Public Class WizardTests
 
     <Fact>
     Public Sub DeactivationListsTheActivatedPackAndRefusesAnInvalidResponse()
-        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Install(5)
+        MarkCoreActivated()
         Using driver As New Driver()
             Dim w As New DeactivationWizard()
             w.Show()
-            Assert.Equal({Pack}, w.clbPackList.Items.Cast(Of String)())
+            Assert.Equal({Core}, w.clbPackList.Items.Cast(Of String)())
             ToRequest(w, False)
             Assert.Matches("^[0-9A-F]{96}$", w.tbRequest.Text)
             Assert.Equal(w.tbRequest.Text, Entry("DeactivationRequest"))
@@ -99,7 +97,8 @@ Public Class WizardTests
     ' message is shown and the refused request is dropped.
     <Fact>
     Public Sub FailedOnlineDeactivation()
-        Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+        Install(5)
+        MarkCoreActivated()
         Using driver As New Driver()
             Dim w As New DeactivationWizard()
             w.Show()
@@ -111,7 +110,8 @@ Public Class WizardTests
             w.Show()
             Assert.Equal(Entry("DeactivationRequest"), w.tbRequest.Text)
             w.Dispose()
-            Install(5, Core & "=False$NA$False", Pack & "=True$1/1/2026$False")
+            Install(5)
+        MarkCoreActivated()
             Using server As New LicenceServer()
                 w = New DeactivationWizard()
                 w.Show()

@@ -1,6 +1,6 @@
 using System;
+using System.Diagnostics;
 using System.IO;
-using System.Linq;
 using System.Reflection;
 using System.Text;
 using GardaTia.Resources;
@@ -9,11 +9,10 @@ using Microsoft.Win32;
 namespace GardaTia.Tests
 {
     /// <summary>
-    /// What the install lays for the add-in: the core pack (a copy of setup/YawnBuster Essentials,
-    /// since the gallery re-encrypts its templates in place), the pack list, the settings file,
-    /// the shared gallery tabs, smartFlash.swf in the all-users folder as prm copies it there, and
-    /// a trial licence as the licensing tests write it. The Flash player's shared objects go to a
-    /// fresh folder. Linked into the test projects that run the add-in.
+    /// The install as a user runs it: setup/install.sh lays the install image into a new folder and
+    /// runs the setup's custom action, which installs the core pack with prm (the pack list, the
+    /// settings, smartFlash.swf, the trial state and the trial licence). Linked into the test
+    /// projects that run the add-in.
     /// </summary>
     internal static class Setup
     {
@@ -38,48 +37,22 @@ namespace GardaTia.Tests
             return dir;
         }
 
-        internal static void InstallPack()
+        /// <summary>A fresh install whose trial began daysAgo days ago (30 days allowed): the setup's install date is set back.</summary>
+        internal static void Install(int daysAgo = 0)
         {
-            string root = Path.Combine(NewFolder(), ResourceHandler.ApplicationName);
-            string pack = Path.Combine(root, "Activities", Core);
-            Copy(Path.Combine(Repo, "setup", Core), pack);
-            Directory.CreateDirectory(Path.Combine(root, "Activities", "Assets"));
-            foreach (string tab in new[] { "tab_over.png", "tab_disable.png" })
-                File.Copy(Path.Combine(pack, "Assets", "Quiz.png"), Path.Combine(root, "Activities", "Assets", tab));
-            ResourceHandler.CommonPath = root;
-            Directory.CreateDirectory(Path.Combine(AppData, "Packs"));
-            Directory.CreateDirectory(Path.Combine(AppData, "swf"));
-            string list = Path.Combine(AppData, "Packs", ResourceHandler.GetString("PackFileName"));
-            File.WriteAllText(list, "<Packs Description=\"Installed packs\"><Pack Name=\"" + Core + "\" Path=\"" + pack + "\" Description=\"The essential activities.\"/></Packs>");
+            if (Directory.Exists(AppData))
+                Directory.Delete(AppData, true);
+            string dir = NewFolder();
+            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "setup", "install.sh"), dir) { UseShellExecute = false }))
+                install.WaitForExit();
+            // Mono keeps the registry keys that a process has read in memory and writes a key back
+            // whole: this process forgets them, to read what the install (another process) wrote.
+            Type handlers = typeof(object).Assembly.GetType("Microsoft.Win32.KeyHandler");
+            foreach (string field in new[] { "key_to_handler", "dir_to_handler" })
+                ((System.Collections.Hashtable)handlers.GetField(field, BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Clear();
+            ResourceHandler.CommonPath = Path.Combine(dir, ResourceHandler.ApplicationName);
             using (RegistryKey key = Registry.LocalMachine.CreateSubKey(ResourceHandler.GetString("Registry_Key_Path") + "\\" + ResourceHandler.ApplicationName))
-                key.SetValue("IMPackMetaDataPath", list);
-            File.Copy(Path.Combine(Repo, "setup", "temp", "AssemblyInfo.xml"), Path.Combine(AppData, "AssemblyInfo.xml"), true);
-            File.Copy(Path.Combine(Repo, "setup", "temp", "smartFlash.swf"), Path.Combine(AppData, "smartFlash.swf"), true);
-            AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder = NewFolder();
-        }
-
-        /// <summary>A trial installed daysAgo days ago (30 days allowed), the core pack not activated.</summary>
-        internal static void InstallTrial(int daysAgo)
-        {
-            string dir = Path.Combine(AppData, "Interactivities");
-            Directory.CreateDirectory(dir);
-            File.WriteAllText(Path.Combine(AppData, "Packs", ResourceHandler.GetString("PACK_INFO_XML_FILE")), "<PackInfo><Pack name=\"" + Core + "\"/></PackInfo>");
-            string state = string.Join("\n", "[State]", "SerialKey=NA", "ActivationRequest=NA", "DeactivationRequest=NA", "SessionID=NA",
-                "Extended_Days=NA", "Extended_Start_Date=NA", "MagicNo=NA", "<PackInfo>", Core + "=False$NA$False", "</PackInfo>") + "\n";
-            File.WriteAllText(Path.Combine(dir, ResourceHandler.GetString("Software_TrialFileName")), new SuiteActivation.FileManager().Encrypt(state));
-            DateTime today = DateTime.Today;
-            string[] lines = { "YawnBuster", "Trial", "3.1=30 DAYS", "1.3=20 COUNT", "1.2=50 ACT", "1.5=" + today.Month + "/" + today.Day + "/" + today.Year + "-2",
-                "1.4=20-2", "1.6=0-2", "1.7=0$", "1.8=0-2" };
-            File.WriteAllText(Path.Combine(dir, ResourceHandler.GetString("Software_EABFileName")),
-                "/*********Do not delete this file********/\r\n" + string.Join("\r\n", lines.Select(l => QuaneFen.Utils.Encrypt(l))) + "\r\n");
-            using (RegistryKey key = Registry.LocalMachine.CreateSubKey(ResourceHandler.GetString("Registry_Key_Path") + "\\" + ResourceHandler.ApplicationName))
-            {
-                key.SetValue("Version", "1.0");
-                key.SetValue("ActivityBuilderKey", today.AddDays(-daysAgo).ToString("MM-dd-yyyy"));
-            }
-            using (RegistryKey key = Registry.LocalMachine.CreateSubKey("SOFTWARE"))
-                key.SetValue(ResourceHandler.GetString("Registry_Install_Protection_Key_Name"), "1");
-            Environment.CurrentDirectory = Path.GetTempPath();
+                key.SetValue("ActivityBuilderKey", DateTime.Today.AddDays(-daysAgo).ToString("MM-dd-yyyy"));
             GardaTia.Licensing.LicenseManager.init_LicenseVars();
         }
 
@@ -90,7 +63,10 @@ namespace GardaTia.Tests
         internal static string Publish(string question, string solname)
         {
             string info = Path.Combine(ResourceHandler.CommonPath, "Activities", Core, "Info", "Raise Hands.xml");
-            string xml = File.ReadAllText(info).Replace("Which planet is known as the red planet?", question)
+            string template = Path.Combine(NewFolder(), "template.xml");
+            File.Copy(info, template);
+            GardaTia.XmlManager.Utils.DecryptXML(template);
+            string xml = File.ReadAllText(template).Replace("Which planet is known as the red planet?", question)
                 .Replace("mode=\"Edit\"", "mode=\"Publish\" solname=\"" + solname + "\"");
             xml = xml.Substring(xml.IndexOf("<Activity", StringComparison.Ordinal));
             string data = Path.Combine(NewFolder(), "data");
@@ -103,15 +79,6 @@ namespace GardaTia.Tests
         internal static T Field<T>(object o, string name)
         {
             return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
-        }
-
-        private static void Copy(string from, string to)
-        {
-            Directory.CreateDirectory(to);
-            foreach (string file in Directory.GetFiles(from))
-                File.Copy(file, Path.Combine(to, Path.GetFileName(file)));
-            foreach (string dir in Directory.GetDirectories(from))
-                Copy(dir, Path.Combine(to, Path.GetFileName(dir)));
         }
     }
 }
