@@ -11,17 +11,18 @@ Friend Module Setup
     Friend Const Core As String = "YawnBuster Essentials"
 
     ' A fresh install whose trial began installedDaysAgo days ago: the setup's install date is set back.
+    ' The setup's custom action, which makes forms, gets a display of its own.
     Friend Sub Install(ByVal installedDaysAgo As Integer)
         If Directory.Exists(AppData) Then Directory.Delete(AppData, True)
-        Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "setup", "install.sh"), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())) With {.UseShellExecute = False}).WaitForExit()
-        ' Mono keeps the registry keys that a process has read in memory and writes a key back
-        ' whole: this process forgets them, to read what the install (another process) wrote.
+        Process.Start(New ProcessStartInfo("xvfb-run", "-a " & Path.Combine(Repo(), "setup", "install.sh") & " " & Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())) With {.UseShellExecute = False}).WaitForExit()
+        ' Set by another process: Mono would write a key that this process changes back whole, later.
+        Process.Start(New ProcessStartInfo("csharp", "-e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@""" & ResourceHandler.GetString("Registry_Key_Path") & "\" & ResourceHandler.ApplicationName &
+            """).SetValue(""ActivityBuilderKey"", """ & Today.AddDays(-installedDaysAgo).ToString("MM-dd-yyyy") & """);'") With {.UseShellExecute = False}).WaitForExit()
+        ' Mono keeps the registry keys that a process has read in memory: this process forgets them,
+        ' to read what the install (another process) wrote.
         For Each field As String In {"key_to_handler", "dir_to_handler"}
             CType(GetType(Object).Assembly.GetType("Microsoft.Win32.KeyHandler").GetField(field, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Hashtable).Clear()
         Next
-        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(ResourceHandler.GetString("Registry_Key_Path") & "\" & ResourceHandler.ApplicationName)
-            key.SetValue("ActivityBuilderKey", Today.AddDays(-installedDaysAgo).ToString("MM-dd-yyyy"))
-        End Using
         Environment.CurrentDirectory = Path.GetTempPath()
         GardaTia.Licensing.LicenseManager.init_LicenseVars()
     End Sub

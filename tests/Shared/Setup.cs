@@ -43,16 +43,19 @@ namespace GardaTia.Tests
             if (Directory.Exists(AppData))
                 Directory.Delete(AppData, true);
             string dir = NewFolder();
-            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "setup", "install.sh"), dir) { UseShellExecute = false }))
+            // The setup's custom action, which makes forms, gets a display of its own.
+            using (Process install = Process.Start(new ProcessStartInfo("xvfb-run", "-a \"" + Path.Combine(Repo, "setup", "install.sh") + "\" " + dir) { UseShellExecute = false }))
                 install.WaitForExit();
-            // Mono keeps the registry keys that a process has read in memory and writes a key back
-            // whole: this process forgets them, to read what the install (another process) wrote.
+            // Set by another process: Mono would write a key that this process changes back whole, later.
+            string date = DateTime.Today.AddDays(-daysAgo).ToString("MM-dd-yyyy");
+            using (Process older = Process.Start(new ProcessStartInfo("csharp", "-e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@\"" + ResourceHandler.GetString("Registry_Key_Path") + "\\" + ResourceHandler.ApplicationName + "\").SetValue(\"ActivityBuilderKey\", \"" + date + "\");'") { UseShellExecute = false }))
+                older.WaitForExit();
+            // Mono keeps the registry keys that a process has read in memory: this process forgets them,
+            // to read what the install (another process) wrote.
             Type handlers = typeof(object).Assembly.GetType("Microsoft.Win32.KeyHandler");
             foreach (string field in new[] { "key_to_handler", "dir_to_handler" })
                 ((System.Collections.Hashtable)handlers.GetField(field, BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Clear();
             ResourceHandler.CommonPath = Path.Combine(dir, ResourceHandler.ApplicationName);
-            using (RegistryKey key = Registry.LocalMachine.CreateSubKey(ResourceHandler.GetString("Registry_Key_Path") + "\\" + ResourceHandler.ApplicationName))
-                key.SetValue("ActivityBuilderKey", DateTime.Today.AddDays(-daysAgo).ToString("MM-dd-yyyy"));
             GardaTia.Licensing.LicenseManager.init_LicenseVars();
         }
 
