@@ -78,10 +78,11 @@ namespace AxShockwaveFlashObjects
         public void Play()
         {
             _variables.Clear();
-            foreach (string pair in (FlashVars ?? string.Empty).Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries))
+            foreach (string pair in (FlashVars ?? string.Empty).Split('&'))
             {
-                int equals = pair.IndexOf('=');
-                _variables[Uri.UnescapeDataString(equals < 0 ? pair : pair.Substring(0, equals))] = equals < 0 ? string.Empty : Uri.UnescapeDataString(pair.Substring(equals + 1));
+                string[] nameValue = pair.Split(new[] { '=' }, 2);
+                if (nameValue.Length == 2)
+                    _variables[nameValue[0]] = Uri.UnescapeDataString(nameValue[1]);
             }
             string solName;
             if (_variables.TryGetValue("solname", out solName))

@@ -1,23 +1,16 @@
 Imports System.IO
 Imports System.Reflection
 Imports GardaTia.Resources
-Imports Microsoft.Win32
 
 ' The licensing parts read fixed places: CommonApplicationData (/usr/share on Mono) and the
 ' setup's registry key. Each test installs as a user does: setup/install.sh runs the setup's custom
 ' action, whose prm lays the trial state file, the pack list and the trial licence that ship.
 Friend Module Setup
-    Friend ReadOnly AppData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName)
     Friend Const Core As String = "YawnBuster Essentials"
 
     ' A fresh install whose trial began installedDaysAgo days ago: the setup's install date is set back.
-    ' The setup's custom action, which makes forms, gets a display of its own.
     Friend Sub Install(ByVal installedDaysAgo As Integer)
-        If Directory.Exists(AppData) Then Directory.Delete(AppData, True)
-        Process.Start(New ProcessStartInfo("xvfb-run", "-a " & Path.Combine(Repo(), "setup", "install.sh") & " " & Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())) With {.UseShellExecute = False}).WaitForExit()
-        ' Set by another process: Mono would write a key that this process changes back whole, later.
-        Process.Start(New ProcessStartInfo("csharp", "-e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@""" & ResourceHandler.GetString("Registry_Key_Path") & "\" & ResourceHandler.ApplicationName &
-            """).SetValue(""ActivityBuilderKey"", """ & Today.AddDays(-installedDaysAgo).ToString("MM-dd-yyyy") & """);'") With {.UseShellExecute = False}).WaitForExit()
+        Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh"), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & " " & installedDaysAgo) With {.UseShellExecute = False}).WaitForExit()
         ' Mono keeps the registry keys that a process has read in memory: this process forgets them,
         ' to read what the install (another process) wrote.
         For Each field As String In {"key_to_handler", "dir_to_handler"}

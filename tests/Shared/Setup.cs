@@ -4,7 +4,6 @@ using System.IO;
 using System.Reflection;
 using System.Text;
 using GardaTia.Resources;
-using Microsoft.Win32;
 
 namespace GardaTia.Tests
 {
@@ -40,16 +39,9 @@ namespace GardaTia.Tests
         /// <summary>A fresh install whose trial began daysAgo days ago (30 days allowed): the setup's install date is set back.</summary>
         internal static void Install(int daysAgo = 0)
         {
-            if (Directory.Exists(AppData))
-                Directory.Delete(AppData, true);
             string dir = NewFolder();
-            // The setup's custom action, which makes forms, gets a display of its own.
-            using (Process install = Process.Start(new ProcessStartInfo("xvfb-run", "-a \"" + Path.Combine(Repo, "setup", "install.sh") + "\" " + dir) { UseShellExecute = false }))
+            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh"), dir + " " + daysAgo) { UseShellExecute = false }))
                 install.WaitForExit();
-            // Set by another process: Mono would write a key that this process changes back whole, later.
-            string date = DateTime.Today.AddDays(-daysAgo).ToString("MM-dd-yyyy");
-            using (Process older = Process.Start(new ProcessStartInfo("csharp", "-e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@\"" + ResourceHandler.GetString("Registry_Key_Path") + "\\" + ResourceHandler.ApplicationName + "\").SetValue(\"ActivityBuilderKey\", \"" + date + "\");'") { UseShellExecute = false }))
-                older.WaitForExit();
             // Mono keeps the registry keys that a process has read in memory: this process forgets them,
             // to read what the install (another process) wrote.
             Type handlers = typeof(object).Assembly.GetType("Microsoft.Win32.KeyHandler");
