@@ -8,7 +8,6 @@ using DaldeLin;
 using GardaTia.Resources;
 using GardaTia.Tests;
 using ICSharpCode.SharpZipLib.Zip;
-using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
 using ShockwaveFlashObjects;
 using Xunit;
@@ -53,13 +52,12 @@ namespace DaldeLin.Tests
             AddActivity(slide, Path.Combine(Here, "Raise Hands.swf"), true);
             AddActivity(slide, "linked.swf", false);
             presentation.SaveAs(Path.Combine(folder, "lesson.ppt"));
-            Array custom = new object[0];
-            new GardaTia.Connect().OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, "GardaTia.Connect", ref custom);
+            Driver.StartAddin(app);
 
             string zip = Path.Combine(folder, "lesson.zip");
             using (Driver driver = new Driver())
             {
-                ((CommandBarButton)app.CommandBars[ResourceHandler.ApplicationName].Controls["Package Presentation"]).Execute();
+                Driver.Click(app, "Package Presentation");
                 Assert.Equal(new[] { "The presentation and its activities are packaged in " + zip }, driver.Messages);
             }
 

@@ -23,14 +23,8 @@ namespace GardaTia.Addin.Tests
             Slide slide = null;
             if (withPresentation)
                 slide = app.Presentations.Add().Slides.Add(1, PpSlideLayout.ppLayoutBlank);
-            Array custom = new object[0];
-            new Connect().OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, "GardaTia.Connect", ref custom);
+            Driver.StartAddin(app);
             return slide;
-        }
-
-        private static void Click(ApplicationClass app, string caption)
-        {
-            ((CommandBarButton)app.CommandBars[ResourceHandler.ApplicationName].Controls[caption]).Execute();
         }
 
         // Insert: trial screen, gallery (the shipped pack list and catalogue), customisation,
@@ -62,7 +56,7 @@ namespace GardaTia.Addin.Tests
                 return true;
             }))
             {
-                Click(app, "Insert Activity");
+                Driver.Click(app, "Insert Activity");
                 Assert.Equal(new[] { "frmTrialBelrivo", "frmActivityGallery", "frmProperties" }, driver.Forms);
                 Assert.Contains(ResourceHandler.GetString("ActivityCompleteMessage1_2007"), string.Join("|", driver.Messages));
             }
@@ -94,7 +88,7 @@ namespace GardaTia.Addin.Tests
             Start(out app, false);
             using (Driver driver = new Driver(f => false))
             {
-                Click(app, "Insert Activity");
+                Driver.Click(app, "Insert Activity");
                 Assert.Equal(new[] { ResourceHandler.NoPresentationPresent }, driver.Messages);
             }
 
@@ -111,8 +105,8 @@ namespace GardaTia.Addin.Tests
             };
             using (Driver driver = new Driver(onForm))
             {
-                Click(app, "Insert Activity");
-                Click(app, "Edit Activity");
+                Driver.Click(app, "Insert Activity");
+                Driver.Click(app, "Edit Activity");
                 Assert.Equal(new[] { "frmTrialBelrivo", "frmTrialBelrivo" }, driver.Forms);
                 Assert.Empty(driver.Messages);
             }
@@ -121,8 +115,8 @@ namespace GardaTia.Addin.Tests
             File.Delete(Path.Combine(Setup.AppData, "Interactivities", ResourceHandler.GetString("Software_EABFileName")));
             using (Driver driver = new Driver(onForm))
             {
-                Click(app, "Insert Activity");
-                Click(app, "Edit Activity");
+                Driver.Click(app, "Insert Activity");
+                Driver.Click(app, "Edit Activity");
                 Assert.Empty(driver.Forms);
             }
             Assert.False(File.Exists(QuaneFen.Utils.mgstrActivityBuilderPath + "Cancel.txt"));

@@ -17,19 +17,6 @@ namespace GardaTia.DataExtraction.Tests
 {
     public class DataExtractionTests
     {
-        private static Connect Start(ApplicationClass app)
-        {
-            Array custom = new object[0];
-            Connect connect = new Connect();
-            connect.OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, "GardaTia.Connect", ref custom);
-            return connect;
-        }
-
-        private static void Click(ApplicationClass app, string caption)
-        {
-            ((CommandBarButton)app.CommandBars[ResourceHandler.ApplicationName].Controls[caption]).Execute();
-        }
-
         /// <summary>A presentation saved in a new folder, reopened, with one slide per activity movie.</summary>
         private static Presentation SavedPresentation(ApplicationClass app, params string[] movies)
         {
@@ -55,7 +42,7 @@ namespace GardaTia.DataExtraction.Tests
             Setup.Install();
             ApplicationClass app = new ApplicationClass();
             Presentation presentation = SavedPresentation(app, Setup.Publish("Name the largest ocean.", "sol-edit"));
-            Start(app);
+            Driver.StartAddin(app);
             Shape shape = presentation.Slides[1].Shapes[1];
             shape.Select();
             string question = null;
@@ -73,7 +60,7 @@ namespace GardaTia.DataExtraction.Tests
                 return true;
             }))
             {
-                Click(app, "Edit Activity");
+                Driver.Click(app, "Edit Activity");
                 Assert.Equal(new[] { "frmTrialBelrivo", "frmProperties" }, driver.Forms);
                 Assert.Empty(driver.Messages);
             }
@@ -99,11 +86,11 @@ namespace GardaTia.DataExtraction.Tests
             // What the activity saved in the Flash player's shared object sol-one.
             Directory.CreateDirectory(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder);
             File.WriteAllText(Path.Combine(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder, "sol-one.sol"), "Raised hands: 12 of 20");
-            Start(app);
+            Driver.StartAddin(app);
             string pdf = Path.Combine(Setup.NewFolder(), "report.pdf");
             using (Driver driver = new Driver(f => Driver.Save(f, pdf)))
             {
-                Click(app, "Extract Data");
+                Driver.Click(app, "Extract Data");
                 Assert.Equal(new[] { "DialogForm" }, driver.Forms);
                 Assert.Equal(new[] { ResourceHandler.GetString("SUCCESS_EXTRACT") + Environment.NewLine + pdf }, driver.Messages);
             }
@@ -129,19 +116,19 @@ namespace GardaTia.DataExtraction.Tests
         {
             Setup.Install();
             ApplicationClass app = new ApplicationClass();
-            Start(app);
+            Driver.StartAddin(app);
             Presentation unsaved = app.Presentations.Add();
             Slide slide = unsaved.Slides.Add(1, PpSlideLayout.ppLayoutBlank);
             Shape shape = slide.Shapes.AddOLEObject(ClassName: "ShockwaveFlash.ShockwaveFlash.1");
             using (Driver driver = new Driver(f => false))
             {
-                Click(app, "Edit Activity");
+                Driver.Click(app, "Edit Activity");
                 shape.Select();
-                Click(app, "Edit Activity");
-                Click(app, "Extract Data");
+                Driver.Click(app, "Edit Activity");
+                Driver.Click(app, "Extract Data");
                 unsaved.Close();
                 SavedPresentation(app);
-                Click(app, "Extract Data");
+                Driver.Click(app, "Extract Data");
                 Assert.Equal(new[] { ResourceHandler.GetString("SelectActivity"), ResourceHandler.GetString("Edit_Activity_Error"), ResourceHandler.GetString("PPT_Not_Saved"), ResourceHandler.GetString("NO_ACT_EXTRACT") }, driver.Messages);
             }
         }

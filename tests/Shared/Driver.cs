@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using GardaTia.Resources;
+using Microsoft.Office.Core;
 
 namespace GardaTia.Tests
 {
@@ -61,6 +63,19 @@ namespace GardaTia.Tests
             Field<ComboBox>(dialog, "fileNameComboBox").Text = fileName;
             f.BeginInvoke(new Action(Field<Button>(dialog, "openSaveButton").PerformClick));
             return true;
+        }
+
+        /// <summary>Connects the add-in to the PowerPoint stand-in as PowerPoint does at its start.</summary>
+        public static void StartAddin(Microsoft.Office.Interop.PowerPoint.ApplicationClass app)
+        {
+            Array custom = new object[0];
+            new Connect().OnConnection(app, Extensibility.ext_ConnectMode.ext_cm_Startup, "GardaTia.Connect", ref custom);
+        }
+
+        /// <summary>Presses a button of the add-in's toolbar.</summary>
+        public static void Click(Microsoft.Office.Interop.PowerPoint.ApplicationClass app, string caption)
+        {
+            ((CommandBarButton)app.CommandBars[ResourceHandler.ApplicationName].Controls[caption]).Execute();
         }
 
         private static T Field<T>(object o, string name)
