@@ -6,5 +6,9 @@
 set -e
 repo=$(cd "$(dirname "$0")/../.." && pwd)
 rm -rf /usr/share/YawnBuster
+# One test install stands at a time, as they share the all-users folder: the one before goes.
+last=/tmp/YawnBuster.tests.install
+[ ! -f $last ] || rm -rf "$(cat $last)"
+echo "$1" > $last
 xvfb-run -a "$repo/setup/install.sh" "$1"
 csharp -e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Northwind Software\YawnBuster").SetValue("ActivityBuilderKey", System.DateTime.Today.AddDays(-'"$2"').ToString("MM-dd-yyyy"));'
