@@ -15,7 +15,9 @@ Public Class Starter
                 Me.Hide()
             Else
                 SpawnUtility.utils.StartPowerPointApplication()
-                Application.Exit()
+                ' Exit once the form has loaded: exiting inside Load disposes the form that is about
+                ' to be shown.
+                Me.BeginInvoke(New MethodInvoker(AddressOf Application.Exit))
             End If
         Catch ex As Exception
             Application.Exit()

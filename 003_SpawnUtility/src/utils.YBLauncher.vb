@@ -15,8 +15,8 @@ Public Class YBLauncher
 
     Private Sub YBLauncher_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' The hidden Starter form is the main form, so closing only this form would leave the
-        ' process running.
-        Application.Exit()
+        ' process running. Application.Exit closes this form again, which needs no second exit.
+        If e.CloseReason <> CloseReason.ApplicationExitCall Then Application.Exit()
     End Sub
 
     Private Sub YBLauncher_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

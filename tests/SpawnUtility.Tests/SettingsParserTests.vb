@@ -43,17 +43,44 @@ Public Class SettingsParserTests
         Assert.False(New SettingsParser().UpdateSettingsXml("spawnPowerPntMsg", "false"))
     End Sub
 
-    <Fact>
-    Public Sub PowerPointPathIsReadFromTheInstallRootOfTheOfficeVersion()
+    ' Sets the Office 12.0 InstallRoot path for a check, then restores what was installed.
+    Private Shared Sub WithInstallRoot(ByVal folder As String, ByVal check As Action)
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\office\12.0\Powerpoint\InstallRoot")
         Dim installed As Object = key.GetValue("Path")
-        key.SetValue("Path", "/opt/powerpnt")
+        key.SetValue("Path", folder)
+        key.Flush()
         Try
-            Assert.Equal("/opt/powerpnt", utils.GetPowerPointInstallPathFromRegistry("12.0"))
-            Assert.Equal("", utils.GetPowerPointInstallPathFromRegistry("9.0"))
+            check()
         Finally
             If installed Is Nothing Then key.DeleteValue("Path") Else key.SetValue("Path", installed)
             key.Close()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub PowerPointPathIsReadFromTheInstallRootOfTheOfficeVersion()
+        WithInstallRoot("/opt/powerpnt", Sub()
+                                             Assert.Equal("/opt/powerpnt", utils.GetPowerPointInstallPathFromRegistry("12.0"))
+                                             Assert.Equal("", utils.GetPowerPointInstallPathFromRegistry("9.0"))
+                                         End Sub)
+    End Sub
+
+    ' The launcher as the README starts it, with the notice off: it starts the powerpnt.exe of the
+    ' InstallRoot, which leaves a marker, and ends by itself.
+    <Fact>
+    Public Sub LauncherStartsPowerPointAndEnds()
+        UseFolderWith("<settings><setting type=""spawnPowerPntMsg"" value=""false""/></settings>")
+        Dim folder As String = Environment.CurrentDirectory
+        File.WriteAllText("powerpnt.exe", "#!/bin/sh" & vbLf & "touch ""$(dirname ""$0"")/started""" & vbLf)
+        Process.Start("chmod", "+x powerpnt.exe").WaitForExit()
+        WithInstallRoot(folder, Sub()
+                                    Dim info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SpawnUtility.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = folder}
+                                    info.EnvironmentVariables("MONO_IOMAP") = "all"
+                                    Using launcher As Process = Process.Start(info)
+                                        Assert.True(launcher.WaitForExit(60000))
+                                        Assert.Equal(0, launcher.ExitCode)
+                                    End Using
+                                    Assert.True(Threading.SpinWait.SpinUntil(Function() File.Exists(folder & "/started"), 10000))
+                                End Sub)
     End Sub
 End Class
