@@ -32,7 +32,7 @@ public class SetupTests : IDisposable
 
     public void Dispose()
     {
-        try { Run("rm", "-rf " + _dir); }
+        try { Run("rm", "-rf " + _dir); Run(Repo + "/tests/Shared/install.sh", ""); }
         finally { _lock.Dispose(); File.Delete(LockFile); }
     }
 

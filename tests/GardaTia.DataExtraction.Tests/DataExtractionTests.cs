@@ -85,7 +85,8 @@ namespace GardaTia.DataExtraction.Tests
             Presentation presentation = SavedPresentation(app, Setup.Publish("Q1", "sol-one"), Setup.Publish("Q2", "sol-two"));
             // What the activity saved in the Flash player's shared object sol-one.
             Directory.CreateDirectory(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder);
-            File.WriteAllText(Path.Combine(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder, "sol-one.sol"), "Raised hands: 12 of 20");
+            string sol = Path.Combine(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder, "sol-one.sol");
+            File.WriteAllText(sol, "Raised hands: 12 of 20");
             Driver.StartAddin(app);
             string pdf = Path.Combine(Setup.NewFolder(), "report.pdf");
             using (Driver driver = new Driver(f => Driver.Save(f, pdf)))
@@ -94,6 +95,7 @@ namespace GardaTia.DataExtraction.Tests
                 Assert.Equal(new[] { "DialogForm" }, driver.Forms);
                 Assert.Equal(new[] { ResourceHandler.GetString("SUCCESS_EXTRACT") + Environment.NewLine + pdf }, driver.Messages);
             }
+            File.Delete(sol);
 
             PdfReader reader = new PdfReader(pdf);
             Assert.Equal(2, reader.NumberOfPages);

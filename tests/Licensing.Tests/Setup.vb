@@ -8,6 +8,12 @@ Imports GardaTia.Resources
 Friend Module Setup
     Friend Const Core As String = "YawnBuster Essentials"
 
+    ' When the tests end (xunit unloads their domain), the last install goes with all that it laid
+    ' outside its folder.
+    Sub New()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh")) With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
     ' A fresh install whose trial began installedDaysAgo days ago: the setup's install date is set back.
     Friend Sub Install(ByVal installedDaysAgo As Integer)
         Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh"), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & " " & installedDaysAgo) With {.UseShellExecute = False}).WaitForExit()

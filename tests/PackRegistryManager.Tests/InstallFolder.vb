@@ -79,9 +79,10 @@ Public Class InstallFolder
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Prm("u", Core)
-            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Northwind Software\YawnBuster", False)
+            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Northwind Software", False)
+            Registry.LocalMachine.OpenSubKey("SOFTWARE", True).DeleteValue("InstallKey", False)
             ' rm, as the folder holds names with \ that Mono's Directory.Delete maps to other paths.
-            Run("rm", "-rf " & Dir)
+            Run("rm", "-rf " & Dir & " " & AllUsers & " /TestAuthenticationF.txt")
         Finally
             _lock.Dispose()
             File.Delete(LockFile)

@@ -39,7 +39,8 @@ Public Class PrmTests
     Public Sub AddOnPackMovesIntoActivitiesUnderItsNameAndUninstallRemovesIt()
         Const source As String = "/Contoso Interactive/QuizPack"
         Assert.True(_folder.Prm("i", InstallFolder.Core))
-        File.WriteAllText(InstallFolder.AllUsers & "/Packs/PackMetaData.xml", "<Packs />")
+        ' The list as it ships, without packs.
+        File.Copy(InstallFolder.Repo & "/setup/temp/PackMetaData.xml", InstallFolder.AllUsers & "/Packs/PackMetaData.xml", True)
         Directory.CreateDirectory(source & "/Quiz_Pack/Info")
         File.WriteAllText(source & "/Quiz_Pack/Info/Quiz.xml", "<Quiz />")
         File.WriteAllText(source & "/PackInstaller.config", "<PackInstaller Name=""Quiz Pack"" Description=""Quiz activities."" />")

@@ -18,6 +18,13 @@ namespace GardaTia.Tests
         internal static readonly string AppData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName);
         internal const string Core = "YawnBuster Essentials";
 
+        // When the tests end (xunit unloads their domain), the last install goes with all that it
+        // laid outside its folder.
+        static Setup()
+        {
+            AppDomain.CurrentDomain.DomainUnload += (sender, e) => Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh")) { UseShellExecute = false }).WaitForExit();
+        }
+
         internal static string Repo
         {
             get
