@@ -11,12 +11,16 @@ Friend Module Setup
     ' When the tests end (xunit unloads their domain), the last install goes with all that it laid
     ' outside its folder.
     Sub New()
-        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh")) With {.UseShellExecute = False}).WaitForExit()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() RunInstallScript("")
+    End Sub
+
+    Private Sub RunInstallScript(ByVal arguments As String)
+        Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh"), arguments) With {.UseShellExecute = False}).WaitForExit()
     End Sub
 
     ' A fresh install whose trial began installedDaysAgo days ago: the setup's install date is set back.
     Friend Sub Install(ByVal installedDaysAgo As Integer)
-        Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh"), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & " " & installedDaysAgo) With {.UseShellExecute = False}).WaitForExit()
+        RunInstallScript(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & " " & installedDaysAgo)
         ' Mono keeps the registry keys that a process has read in memory: this process forgets them,
         ' to read what the install (another process) wrote.
         For Each field As String In {"key_to_handler", "dir_to_handler"}

@@ -22,7 +22,13 @@ namespace GardaTia.Tests
         // laid outside its folder.
         static Setup()
         {
-            AppDomain.CurrentDomain.DomainUnload += (sender, e) => Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh")) { UseShellExecute = false }).WaitForExit();
+            AppDomain.CurrentDomain.DomainUnload += (sender, e) => RunInstallScript("");
+        }
+
+        static void RunInstallScript(string arguments)
+        {
+            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh"), arguments) { UseShellExecute = false }))
+                install.WaitForExit();
         }
 
         internal static string Repo
@@ -47,8 +53,7 @@ namespace GardaTia.Tests
         internal static void Install(int daysAgo = 0)
         {
             string dir = NewFolder();
-            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh"), dir + " " + daysAgo) { UseShellExecute = false }))
-                install.WaitForExit();
+            RunInstallScript(dir + " " + daysAgo);
             // Mono keeps the registry keys that a process has read in memory: this process forgets them,
             // to read what the install (another process) wrote.
             Type handlers = typeof(object).Assembly.GetType("Microsoft.Win32.KeyHandler");
