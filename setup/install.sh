@@ -29,7 +29,10 @@ printf '#!/bin/sh\nexec "$(dirname "$0")/POWERPNT" "%s/stubs/powerpnt/bin/Debug/
 chmod +x "$dir/PowerPoint/powerpnt.exe"
 mkdir -p "$dir/YawnBuster/Activities/Assets" /usr/share/YawnBuster/swf
 cp Assets/*.png "$dir/YawnBuster/Activities/Assets"
-csharp -e 'var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"Software\Microsoft\Office\PowerPoint\Addins\GardaTia.Connect"); k.SetValue("LoadBehavior", 3); k.SetValue("Assembly", "'"$dir"'/GardaTia.Addin.dll"); k.SetValue("Class", "GardaTia.Connect"); Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\office\12.0\Powerpoint\InstallRoot").SetValue("Path", "'"$dir"'/PowerPoint/");'
+# One key a process: Mono saves each changed key from a timer of its own, and a process that ends
+# while its timer thread sorts two of them dies of it now and then ("Failed to compare two elements").
+csharp -e 'var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"Software\Microsoft\Office\PowerPoint\Addins\GardaTia.Connect"); k.SetValue("LoadBehavior", 3); k.SetValue("Assembly", "'"$dir"'/GardaTia.Addin.dll"); k.SetValue("Class", "GardaTia.Connect");'
+csharp -e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\office\12.0\Powerpoint\InstallRoot").SetValue("Path", "'"$dir"'/PowerPoint/");'
 cd "$dir"
 # prm's Windows folders, which are relative to the working folder here: Mono (MONO_IOMAP=all)
 # opens "C:\Temp\x" as C:/Temp/x but tests whether it exists under the literal name "C:\Temp\x",

@@ -16,7 +16,9 @@ fi
 rm -rf /usr/share/YawnBuster
 if [ $# -eq 0 ]; then
   # The registry keys and values that the installs and the tests wrote.
-  csharp -e 'var m = Microsoft.Win32.Registry.LocalMachine; foreach (string k in new[] { @"SOFTWARE\Northwind Software", @"Software\Microsoft\Office\PowerPoint\Addins\GardaTia.Connect", @"SOFTWARE\Microsoft\office\12.0" }) m.DeleteSubKeyTree(k, false); m.OpenSubKey("SOFTWARE", true).DeleteValue("InstallKey", false); m.OpenSubKey(@"SOFTWARE\Microsoft\Windows NT\CurrentVersion", true)?.DeleteValue("ProductId", false);'
+  csharp -e 'var m = Microsoft.Win32.Registry.LocalMachine; foreach (string k in new[] { @"SOFTWARE\Northwind Software", @"Software\Microsoft\Office\PowerPoint\Addins\GardaTia.Connect", @"SOFTWARE\Microsoft\office\12.0" }) m.DeleteSubKeyTree(k, false); m.OpenSubKey("SOFTWARE", true).DeleteValue("InstallKey", false);'
+  # A key a process, as in setup/install.sh.
+  csharp -e 'Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Microsoft\Windows NT\CurrentVersion", true)?.DeleteValue("ProductId", false);'
   exit 0
 fi
 echo "$1" > $last
