@@ -38,12 +38,9 @@ cd "$dir"
 # opens "C:\Temp\x" as C:/Temp/x but tests whether it exists under the literal name "C:\Temp\x",
 # so a file that is tested that way gets a link of that name to its path (as c:\IPAddress.txt).
 mkdir -p C:/Temp c:/ybtemp Macromed/Flash/FlashPlayerTrust
-# The custom action looks for PowerPoint among the running processes. Mono reads a listed process's
-# name only when asked, and fails for one that has ended since the list was taken; the custom action
-# then rolls back, and no pack is installed. The setup runs it again then.
-for try in 1 2 3; do
-  PATH="$dir:$PATH" MONO_IOMAP=all mono "$repo/stubs/InstallUtil/bin/Debug/InstallUtil.exe" "/target=$dir/" AddinSetupCustomAction.dll
-  [ ! -f /usr/share/YawnBuster/Interactivities/YBEAB.lic ] || break
-done
+PATH="$dir:$PATH" MONO_IOMAP=all mono "$repo/stubs/InstallUtil/bin/Debug/InstallUtil.exe" "/target=$dir/" AddinSetupCustomAction.dll
+# The custom action rolls back what failed and ends well all the same: without the core pack's
+# trial licence the install has failed.
+[ -f /usr/share/YawnBuster/Interactivities/YBEAB.lic ] || { echo "install.sh: the setup's custom action installed no core pack" >&2; exit 1; }
 # The launcher's settings file, which prm installed.
 [ ! -f C:/Temp/YBSettings.xml ] || ln -sf C:/Temp/YBSettings.xml 'C:\Temp\YBSettings.xml'

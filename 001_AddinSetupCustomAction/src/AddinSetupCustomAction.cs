@@ -568,7 +568,12 @@ namespace AddinSetupCustomAction
             Process[] processes = Process.GetProcesses();
             foreach (Process p in processes)
             {
-                if (p.ProcessName.ToLower().Contains(progname.ToLower()))
+                // Mono reads a listed process's name only when asked, and throws for a process
+                // that has ended since the list was taken: that one is no longer open.
+                string name;
+                try { name = p.ProcessName; }
+                catch (InvalidOperationException) { continue; }
+                if (name.ToLower().Contains(progname.ToLower()))
                 {
                     // A window title is shown when there is one; processes without a main window
                     // fall back to the process name.

@@ -445,7 +445,12 @@ namespace GardaTia.DataExtraction
             Process[] processes = Process.GetProcesses();
             foreach (Process p in processes)
             {
-                if (p.ProcessName.Equals("POWERPNT"))
+                // Mono reads a listed process's name only when asked, and throws for a process
+                // that has ended since the list was taken: that one is not PowerPoint.
+                string name;
+                try { name = p.ProcessName; }
+                catch (InvalidOperationException) { continue; }
+                if (name.Equals("POWERPNT"))
                 {
                     IntPtr hwnd = p.MainWindowHandle;
                     BringWindowToTop(hwnd);

@@ -14,8 +14,13 @@ Friend Module Setup
         AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() RunInstallScript("")
     End Sub
 
+    ' An install that fails stops the test with its exit status and what it printed.
     Private Sub RunInstallScript(ByVal arguments As String)
-        Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh"), arguments) With {.UseShellExecute = False}).WaitForExit()
+        Using install As Process = Process.Start(New ProcessStartInfo(Path.Combine(Repo(), "tests", "Shared", "install.sh"), arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim printed As String = install.StandardOutput.ReadToEnd()
+            install.WaitForExit()
+            If install.ExitCode <> 0 Then Throw New InvalidOperationException("tests/Shared/install.sh " & arguments & " exited with " & install.ExitCode & ":" & Environment.NewLine & printed)
+        End Using
     End Sub
 
     ' A fresh install whose trial began installedDaysAgo days ago: the setup's install date is set back.

@@ -25,10 +25,16 @@ namespace GardaTia.Tests
             AppDomain.CurrentDomain.DomainUnload += (sender, e) => RunInstallScript("");
         }
 
+        // An install that fails stops the test with its exit status and what it printed.
         static void RunInstallScript(string arguments)
         {
-            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh"), arguments) { UseShellExecute = false }))
+            using (Process install = Process.Start(new ProcessStartInfo(Path.Combine(Repo, "tests", "Shared", "install.sh"), arguments) { UseShellExecute = false, RedirectStandardOutput = true }))
+            {
+                string printed = install.StandardOutput.ReadToEnd();
                 install.WaitForExit();
+                if (install.ExitCode != 0)
+                    throw new InvalidOperationException("tests/Shared/install.sh " + arguments + " exited with " + install.ExitCode + ":" + Environment.NewLine + printed);
+            }
         }
 
         internal static string Repo

@@ -1,10 +1,12 @@
 #!/bin/sh
-# The install as a user runs it, for the tests: setup/install.sh into the folder $1, the setup's
-# custom action (which makes forms) on a display of its own, then the setup's install date set
-# back $2 days. The date is set here, not by the test: Mono writes a registry key that a process
-# changed back whole, later, over what the install wrote meanwhile.
+# The install as a user runs it, for the tests: setup/install.sh into the folder $1, on the tests'
+# display, then the setup's install date set back $2 days. The date is set here, not by the test:
+# Mono writes a registry key that a process changed back whole, later, over what the install wrote
+# meanwhile.
 # With no folder it installs nothing: the test projects end so, leaving no install behind.
 set -e
+# What it prints goes to one stream, which the test shows when the install fails.
+exec 2>&1
 repo=$(cd "$(dirname "$0")/../.." && pwd)
 # One test install stands at a time, as they share the all-users folder: the one before is
 # uninstalled by prm, which takes away what it laid outside the folder, and removed.
@@ -22,5 +24,5 @@ if [ $# -eq 0 ]; then
   exit 0
 fi
 echo "$1" > $last
-xvfb-run -a "$repo/setup/install.sh" "$1"
+"$repo/setup/install.sh" "$1"
 csharp -e 'Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Northwind Software\YawnBuster").SetValue("ActivityBuilderKey", System.DateTime.Today.AddDays(-'"$2"').ToString("MM-dd-yyyy"));'
