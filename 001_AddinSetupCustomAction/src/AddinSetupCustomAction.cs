@@ -571,8 +571,14 @@ namespace AddinSetupCustomAction
                 // Mono reads a listed process's name only when asked, and throws for a process
                 // that has ended since the list was taken: that one is no longer open.
                 string name;
-                try { name = p.ProcessName; }
-                catch (InvalidOperationException) { continue; }
+                try
+                {
+                    name = p.ProcessName;
+                }
+                catch (InvalidOperationException)
+                {
+                    continue;
+                }
                 if (name.ToLower().Contains(progname.ToLower()))
                 {
                     // A window title is shown when there is one; processes without a main window

@@ -448,8 +448,14 @@ namespace GardaTia.DataExtraction
                 // Mono reads a listed process's name only when asked, and throws for a process
                 // that has ended since the list was taken: that one is not PowerPoint.
                 string name;
-                try { name = p.ProcessName; }
-                catch (InvalidOperationException) { continue; }
+                try
+                {
+                    name = p.ProcessName;
+                }
+                catch (InvalidOperationException)
+                {
+                    continue;
+                }
                 if (name.Equals("POWERPNT"))
                 {
                     IntPtr hwnd = p.MainWindowHandle;
