@@ -22,8 +22,9 @@ Public Class utils
             ' Errors from the registry lookup or the start are swallowed, so callers go on to exit
             ' either way.
             Process.Start(FilePath + "\powerpnt.exe")
+            Return True
         Catch ex As Exception
-
+            Return False
         End Try
 
     End Function
