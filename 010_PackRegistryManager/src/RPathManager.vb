@@ -1136,6 +1136,7 @@ Public Class RPathManager
                     File.Delete(lsConfigFilePath)
                 End If
             End If
+            Return True
 
         Catch objException As Exception
             Register.LogException("RPathManager.RemovePackInsallerConfigXMLFileOnInstallation, " & objException.Source, objException.Message, False)
