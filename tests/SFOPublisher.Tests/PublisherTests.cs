@@ -105,6 +105,17 @@ namespace SFOPublisher.Tests
         }
 
         [Fact]
+        public void FindWordOfAWordNotThereLeavesTheCursorWhereItWas()
+        {
+            SFOIMCoder coder = new SFOIMCoder(SFOIMCoder.LITTLE_ENDIAN, new byte[] { 1, 2, 3, 4 });
+            coder.readWord(1, false);
+
+            Assert.False(coder.findWord(9, 1, 8));
+            Assert.Equal(8, coder.getPointer());
+            Assert.Equal(2, coder.readWord(1, false));
+        }
+
+        [Fact]
         public void ReaderRejectsAFileThatIsNotAMovie()
         {
             byte[] text = Encoding.ASCII.GetBytes("<Activity mode=\"Publish\" />");

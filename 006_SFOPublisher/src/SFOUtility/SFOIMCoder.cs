@@ -231,6 +231,7 @@ namespace SFOPublisher.SFOUtility
 		public bool findWord(int value,int numberOfBytes, int step)
 		{
 			bool success = false;
+			int save=ptr;
 			for (;ptr<end;ptr+=step)
 			{
 				if (scanWord(numberOfBytes,false)==value)
@@ -239,6 +240,7 @@ namespace SFOPublisher.SFOUtility
 					break;
 				}
 			}
+			if (!success) ptr=save;
 			return success;
 		}
 

@@ -164,17 +164,24 @@ namespace SFOPublisher.SFOUtility
 			ObjCollSWFTags = new ArrayList();
 			ObjCollSWFSoundsTags = new ArrayList();
 
-			// Scratch file used to build each new tag body. It is deleted after every use, so each
-			// build starts from an empty file.
+			// Scratch file used to build each new tag body. It is truncated when opened and deleted
+			// after every use, so each build starts from an empty file.
 			appTempFilePath = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + @"\try.swf";
 
 			Stream BSRead = null;
 			// The reader fills ObjCollExportCharacterIDs and ObjCollSWFTags while it parses, so
 			// ImportImages must run after this read and before the write.
 			BSRead = File.OpenRead( this.strFlashPath );
-			SFOReader sfoReader = new SFOReader(new BufferedStream(BSRead), this);
-			SFO SWFFileObject = sfoReader.ReadSFO();
-			BSRead.Close();
+			SFO SWFFileObject;
+			try
+			{
+				SFOReader sfoReader = new SFOReader(new BufferedStream(BSRead), this);
+				SWFFileObject = sfoReader.ReadSFO();
+			}
+			finally
+			{
+				BSRead.Close();
+			}
 
 			// The caller sets ImagesCollection before Publish; with none there is nothing to import.
 			if (ObjCollIDXImages == null) ObjCollIDXImages = new ArrayList();
@@ -186,9 +193,15 @@ namespace SFOPublisher.SFOUtility
 				File.Delete( this.strPublishPath );
 
 			Stream stream = File.OpenWrite( this.strPublishPath );
-			SFOWriter swfWrite = new SFOWriter(stream);
-			swfWrite.Write(SWFFileObject);
-			stream.Close();
+			try
+			{
+				SFOWriter swfWrite = new SFOWriter(stream);
+				swfWrite.Write(SWFFileObject);
+			}
+			finally
+			{
+				stream.Close();
+			}
 
 			return true;
 
@@ -385,22 +398,29 @@ namespace SFOPublisher.SFOUtility
 			BinaryReader brRead = new BinaryReader(strRead,System.Text.Encoding.ASCII);
 			bytbuffer = new byte[8 + brRead.BaseStream.Length];
 			
-			Stream strWrite = File.OpenWrite( appTempFilePath );
-			BinaryWriter brWrite = new BinaryWriter(strWrite,System.Text.Encoding.UTF8);
-			// Read as a little-endian 16-bit value, these two bytes are 0x057F. That gives tag
-			// code 0x057F >> 6 = 21 (DefineBitsJPEG2) and a length field of 63, meaning a 32-bit
-			// length follows.
-			brWrite.Write(Convert.ToByte(127));
-			brWrite.Write(Convert.ToByte(5));
-			// The length counts the 2-byte character id plus the image bytes. For a 1000-byte
-			// image it is 1002.
-			brWrite.Write(Convert.ToUInt32(2 + (brRead.BaseStream.Length)));
-			brWrite.Write(Convert.ToUInt16(charid));
+			Stream strWrite = null;
+			try
+			{
+				strWrite = File.Create( appTempFilePath );
+				BinaryWriter brWrite = new BinaryWriter(strWrite,System.Text.Encoding.UTF8);
+				// Read as a little-endian 16-bit value, these two bytes are 0x057F. That gives tag
+				// code 0x057F >> 6 = 21 (DefineBitsJPEG2) and a length field of 63, meaning a 32-bit
+				// length follows.
+				brWrite.Write(Convert.ToByte(127));
+				brWrite.Write(Convert.ToByte(5));
+				// The length counts the 2-byte character id plus the image bytes. For a 1000-byte
+				// image it is 1002.
+				brWrite.Write(Convert.ToUInt32(2 + (brRead.BaseStream.Length)));
+				brWrite.Write(Convert.ToUInt16(charid));
 
-			byte[] bytes = brRead.ReadBytes((int)brRead.BaseStream.Length);
-			brWrite.Write(bytes);
-			brWrite.Close();
-			brRead.Close();
+				byte[] bytes = brRead.ReadBytes((int)brRead.BaseStream.Length);
+				brWrite.Write(bytes);
+			}
+			finally
+			{
+				if (strWrite != null) strWrite.Close();
+				brRead.Close();
+			}
 
 			strRead = null;
 			// The body is written to disk and read back as one array. The bytbuffer sized above is
@@ -431,7 +451,7 @@ namespace SFOPublisher.SFOUtility
 			int LengthFor = Convert.ToInt32(9 + scRead.sound.Length);
 			bytbuffer = new byte[6 + LengthFor];
 
-			Stream stream = File.OpenWrite( appTempFilePath );
+			Stream stream = File.Create( appTempFilePath );
 			BinaryWriter bwrite = new BinaryWriter(stream,System.Text.Encoding.UTF8);
 
 			// Reusing these bytes keeps the original tag code. They only hold when Data has at
