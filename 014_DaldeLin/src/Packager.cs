@@ -71,7 +71,7 @@ namespace DaldeLin
                                             if (shp.OLEFormat.ProgID.StartsWith("ShockwaveFlash"))
                                             {
                                                 ShockwaveFlashObjects.ShockwaveFlash shock = (ShockwaveFlashObjects.ShockwaveFlash)shp.OLEFormat.Object;
-                                                if (shock.Base.ToLower().Equals("brilanix"))
+                                                if (shock.Base != null && shock.Base.ToLower().Equals("brilanix"))
                                                 {
                                                     Customize(ref shock, shp, pptFolderPath);
                                                 }
@@ -86,9 +86,8 @@ namespace DaldeLin
                                         if (shape.OLEFormat.ProgID.StartsWith("ShockwaveFlash"))
                                         {
                                             ShockwaveFlashObjects.ShockwaveFlash shock = (ShockwaveFlashObjects.ShockwaveFlash)shape.OLEFormat.Object;
-                                            // Only top-level controls check Base for null; inside
-                                            // tagged groups a null Base throws, and the whole
-                                            // presentation pass ends in the catch of CreateZip.
+                                            // A control whose Base is null is no activity and is
+                                            // passed over, here as inside tagged groups.
                                             if (shock.Base != null)
                                             {
                                                 if (shock.Base.ToLower().Equals("brilanix"))
@@ -106,8 +105,8 @@ namespace DaldeLin
                         presentation1.Save();
                         presentation1.Close();
                     }
-                    // The archive path may lie inside the source folder; in that case the
-                    // half-written zip is listed and read as one of the entries.
+                    // The archive path may lie inside the source folder; ZipDir then leaves the
+                    // half-written zip out of its entries.
                     ZipOutputStream zip1 = new ZipOutputStream(File.Create(outPath));
                     status = ZipDir(zip1, pptFolderPath, outPath);
                     zip1.Finish();
@@ -162,6 +161,9 @@ namespace DaldeLin
                     {
                         GrpShapetemp = selectShapeFrmGroup(shape.ParentGroup);
                         GrpShapetemp.Copy();
+                        // The shapes are grouped again, in the group's place and under its name,
+                        // so the slide's shapes stay as they are while they are gone through.
+                        gshpRange.Group().Name = gShapeName;
                     }
                     else
                     {
@@ -196,7 +198,7 @@ namespace DaldeLin
                         }
                         catch (Exception ex)
                         {
-                            Console.WriteLine(ex);
+                            LogManager.Log(ex);
                         }
                         finally
                         {
@@ -259,8 +261,8 @@ namespace DaldeLin
             if (grpShape.Type == Microsoft.Office.Core.MsoShapeType.msoGroup && grpShape.Name.Contains("YBGroup"))
             {
                 gShapeName = grpShape.Name;
-                // Ungroup changes the slide itself: the group is replaced by its members, and that
-                // change is kept when the presentation is saved later.
+                // Ungroup changes the slide itself: the group is replaced by its members until the
+                // caller, once it has copied the control, groups them again.
                 gshpRange = grpShape.Ungroup();
                 foreach (Microsoft.Office.Interop.PowerPoint.Shape singleShape in gshpRange)
                 {
@@ -273,7 +275,7 @@ namespace DaldeLin
                             // If several Flash controls with base "brilanix" are in the group, the
                             // last one wins; if none match, null is returned and the caller's Copy
                             // throws, which is logged by the outer handler.
-                            if (shock.Base.ToLower().Equals("brilanix"))
+                            if (shock.Base != null && shock.Base.ToLower().Equals("brilanix"))
                                 shps = singleShape;
                         }
                     }
@@ -314,6 +316,8 @@ namespace DaldeLin
                 fileList = Directory.GetFiles(SourceFolderPath);
                 foreach (string file in fileList)
                 {
+                    if (string.Equals(Path.GetFullPath(file), Path.GetFullPath(zipFolderPath.Replace('\\', Path.DirectorySeparatorChar)), StringComparison.OrdinalIgnoreCase))
+                        continue;
                     fs = File.OpenRead(file);
                     // The whole file is loaded into memory to compute the CRC before writing the
                     // entry, so very large files need matching memory; a file over 2 GB fails the
@@ -341,6 +345,7 @@ namespace DaldeLin
             }
             catch (System.Exception ex)
             {
+                if (fs != null) fs.Close();
                 LogManager.Log(ex);
                 return false;
             }

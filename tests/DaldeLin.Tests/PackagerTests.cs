@@ -78,6 +78,44 @@ namespace DaldeLin.Tests
             Assert.Equal("linked.swf", flashes[1].Movie);
         }
 
+        // An activity in its tagged group: the packaged presentation keeps the group, with the
+        // activity's movie embedded from beside the copy.
+        [Fact]
+        public void PackageKeepsTheActivityGroup()
+        {
+            string folder = NewFolder();
+            ApplicationClass app = new ApplicationClass();
+            Presentation presentation = app.Presentations.Add();
+            Slide slide = presentation.Slides.Add(1, PpSlideLayout.ppLayoutBlank);
+            AddActivity(slide, Path.Combine(Here, "Raise Hands.swf"), true);
+            slide.Shapes[1].Select();
+            slide.Shapes.AddOLEObject(ClassName: "ShockwaveFlash.ShockwaveFlash.1").Select(Microsoft.Office.Core.MsoTriState.msoFalse);
+            app.ActiveWindow.Selection.ShapeRange.Group().Name = "YBGroup1";
+            presentation.SaveAs(Path.Combine(folder, "lesson.ppt"));
+
+            Assert.True(new Packager().CreateZip(folder, "lesson.ppt", NewFolder(), "lesson.zip", false, folder));
+
+            Shape[] shapes = new ApplicationClass().Presentations.Open(Path.Combine(folder, "lesson.ppt")).Slides[1].Shapes.Cast<Shape>().ToArray();
+            Assert.Equal("YBGroup1", Assert.Single(shapes).Name);
+            ShockwaveFlash flash = (ShockwaveFlash)shapes[0].GroupItems[1].OLEFormat.Object;
+            Assert.True(flash.EmbedMovie);
+            Assert.Equal(File.ReadAllBytes(Path.Combine(Here, "Raise Hands.swf")), File.ReadAllBytes(Path.Combine(folder, flash.Movie)));
+        }
+
+        // A zip written into the folder it packs holds the folder's files, and not itself.
+        [Fact]
+        public void ZipInTheFolderItPacksLeavesItselfOut()
+        {
+            string folder = NewFolder();
+            File.WriteAllText(Path.Combine(folder, "lesson.ppt"), "slides");
+
+            Assert.True(new Packager().CreateZip(folder, "lesson.ppt", folder, "lesson.zip", true, folder));
+
+            string unpacked = NewFolder();
+            new FastZip().ExtractZip(Path.Combine(folder, "lesson.zip"), unpacked, null);
+            Assert.Equal(new[] { "lesson.ppt" }, Directory.GetFiles(unpacked).Select(Path.GetFileName).ToArray());
+        }
+
         // A presentation file that is not there: the packager says so and writes no zip.
         [Fact]
         public void MissingPresentationFileIsReported()
