@@ -275,10 +275,10 @@ namespace GardaTia
         }
         private void init_CheckBoxes()
         {
-            _showCompleteMsg = Convert.ToBoolean(this.read_valueXML("ShowCompleteMsg"));
+            bool.TryParse(this.read_valueXML("ShowCompleteMsg"), out _showCompleteMsg);
             _activitySize = this.read_valueXML("ActivitySize");
             _activitySizeNumber = extractNumberFrmActivitySize(_activitySize);
-            _lockAspectRatio = Convert.ToBoolean(this.read_valueXML("LockAspectRatio"));
+            bool.TryParse(this.read_valueXML("LockAspectRatio"), out _lockAspectRatio);
 
             // ShowDefaultSize is true only when the stored size is exactly the default "80".
             if (_activitySizeNumber.ToLower() == _default_Slide_Size.ToLower())
