@@ -19,6 +19,7 @@ namespace GardaTia
             {
                 components.Dispose();
             }
+            System.Windows.Forms.Application.ThreadException -= new System.Threading.ThreadExceptionEventHandler(Application_ThreadException);
             base.Dispose(disposing);
         }
 

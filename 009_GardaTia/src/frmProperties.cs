@@ -107,7 +107,8 @@ namespace GardaTia
         #region Constructor
         public frmProperties()
         {
-            // This handler is registered on every construction of the form and has an empty body.
+            // An error left unhandled on the UI thread while the form is open is logged and the
+            // host goes on; the handler is removed when the form is disposed.
             Application.ThreadException += new ThreadExceptionEventHandler(Application_ThreadException);
             // The wait cursor stays set until the form is first shown.
             Cursor.Current = Cursors.WaitCursor;
@@ -119,6 +120,7 @@ namespace GardaTia
         #region Event Procedures
         private void Application_ThreadException(object sender, ThreadExceptionEventArgs e)
         {
+            LogManager.Log(e.Exception);
         }
        
         private void frmProperties_Load(object sender, EventArgs e)
@@ -142,7 +144,8 @@ namespace GardaTia
 
             // The label is resized to the measured height of its wrapped text, so the scrolling
             // panel around it can reach a long description.
-            lblActivityDescription.Height = Convert.ToInt32(lblActivityDescription.CreateGraphics().MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, lblActivityDescription.Width).Height);
+            using (Graphics g = lblActivityDescription.CreateGraphics())
+                lblActivityDescription.Height = Convert.ToInt32(g.MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, lblActivityDescription.Width).Height);
 
             // The form opens in the edit layout, with the small Quick View beside the tabs.
             btnEdit_Click(null, null);
@@ -251,7 +254,7 @@ namespace GardaTia
                 GardaTia.Swf.swfManager.WriteXml(swfFilePath, tempXmlPath);
 
                 // The copy only happens if WriteXml produced the output file. Otherwise the
-                // exception is logged and no copy is made.
+                // exception is logged, no copy is made and OutPutFile is cleared.
                 File.Copy(_outPutFile, _swfFullPath);
                 // The temporary settings file is deleted only on the success path. After an error
                 // it remains for the next build to overwrite.
@@ -261,6 +264,7 @@ namespace GardaTia
             catch (Exception ex)
             {
                 LogManager.Log(ex);
+                _outPutFile = string.Empty;
             }
             finally
             {
@@ -351,7 +355,11 @@ namespace GardaTia
             grp.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.HighQuality;
 
             // The region clips both drawing and clicks to that shape.
+            Region oldRegion = btn.Region;
             btn.Region = new Region(gp);
+            if (oldRegion != null)
+                oldRegion.Dispose();
+            gp.Dispose();
         }
 
         private void SetActivityDescription()
@@ -388,12 +396,13 @@ namespace GardaTia
 
         private void ShowPreviewMode()
         {
+            StreamWriter writer = null;
             try
             {
                 string swfFilePath = string.Empty;
                 string tempXmlPath = string.Empty;
                 tempXmlPath = ResourceHandler.AppDataPath + "\\temp";
-                StreamWriter writer = new StreamWriter(tempXmlPath);
+                writer = new StreamWriter(tempXmlPath);
                 tcMain.XmlData.Attributes["mode"].Value = "Publish";
 
                 if (((XmlElement)tcMain.XmlData).HasAttribute("slideNumber"))
@@ -440,6 +449,11 @@ namespace GardaTia
             catch (Exception ex)
             {
                 LogManager.Log(ex);
+            }
+            finally
+            {
+                if (writer != null)
+                    writer.Close();
             }
 
             // The same path is reused on every preview, so the player is first pointed at a blank
@@ -508,10 +522,11 @@ namespace GardaTia
                 // Only the first Setting/Item found is examined. Its "swfvalues" attribute is a
                 // "|"-separated list of "name*width*height" entries. An entry is chosen when its
                 // name equals the item's "value" plus ".swf": value "Quiz" matches
-                // "Quiz.swf*640*480" and sets 640 and 480. If nothing matches, the SwfName,
-                // SwfWidth and SwfHeight from an earlier call stay in force.
+                // "Quiz.swf*640*480" and sets 640 and 480. If nothing matches, the three are left
+                // empty and the SWF named after the activity is used.
                 if (((XmlElement)tcMain.XmlData.SelectSingleNode("/Activity/Tab/Setting/Item")).HasAttribute("swfvalues"))
                 {
+                    SwfName = SwfWidth = SwfHeight = string.Empty;
                     string[] swfValues = tcMain.XmlData.SelectSingleNode("/Activity/Tab/Setting/Item").Attributes["swfvalues"].Value.Split(("|").ToCharArray());
                     for (int i = 0; i < swfValues.Length; i++)
                     {
