@@ -356,7 +356,8 @@ namespace GardaTia
                 flshObj_ActivityPreview.Size = new Size(245, 183);
                 SizeF textSize = new SizeF();
                 Size szLabel = lblActivityDescription.Size;
-                textSize = lblActivityDescription.CreateGraphics().MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);
+                using (Graphics g = lblActivityDescription.CreateGraphics())
+                    textSize = g.MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);
             }
             catch (Exception ex)
             {
@@ -455,7 +456,8 @@ namespace GardaTia
                 EssentialPackDescription = No.Attributes["Description"].Value;
                 lblPackDescription.Text = EssentialPackDescription;
                 szTextLabel = lblPackDescription.Size;
-                height = lblPackDescription.CreateGraphics().MeasureString(lblPackDescription.Text, lblPackDescription.Font, szTextLabel.Width);
+                using (Graphics g = lblPackDescription.CreateGraphics())
+                    height = g.MeasureString(lblPackDescription.Text, lblPackDescription.Font, szTextLabel.Width);
                 // Fits the label height to the text measured at the label's fixed width. When the
                 // text is longer, pnlDescription's AutoScroll supplies a scrollbar.
                 lblPackDescription.Height = (int)height.Height; 
@@ -787,26 +789,26 @@ namespace GardaTia
                         TotalActivities.Add(ActivityInstance);
                     }
                 }
-
-                // The breadcrumb panel occupies the same spot as the tab strip (15, 121), so only
-                // one of them is shown at a time.
-                pnlGalleryTop.Visible = false;
-
-                pnlNavigationLinks.Visible = true;
-                
-                Label l = new Label();
-                l.Text = ">>  " + catIns.CategoryName;
-                l.TextAlign = ContentAlignment.MiddleLeft;
-                l.ForeColor = Color.Maroon;
-                l.BackColor = System.Drawing.Color.Transparent;            
-                l.Font = new Font(lblSearch.Font.Name, 8, FontStyle.Bold);
-                tooltip.SetToolTip(l, catIns.CategoryName);            
-                // Placed right after the pack link: 3 + 200 = 203 px with PackLabel's usual width.
-                l.Location = new Point((int)PackLabel.Location.X + PackLabel.Width, 5);
-                l.Width = 180;
-                l.Height = 20;            
-                pnlNavigationLinks.Controls.Add(l);
             }
+
+            // The breadcrumb panel occupies the same spot as the tab strip (15, 121), so only
+            // one of them is shown at a time.
+            pnlGalleryTop.Visible = false;
+
+            pnlNavigationLinks.Visible = true;
+            
+            Label l = new Label();
+            l.Text = ">>  " + catIns.CategoryName;
+            l.TextAlign = ContentAlignment.MiddleLeft;
+            l.ForeColor = Color.Maroon;
+            l.BackColor = System.Drawing.Color.Transparent;            
+            l.Font = new Font(lblSearch.Font.Name, 8, FontStyle.Bold);
+            tooltip.SetToolTip(l, catIns.CategoryName);            
+            // Placed right after the pack link: 3 + 200 = 203 px with PackLabel's usual width.
+            l.Location = new Point((int)PackLabel.Location.X + PackLabel.Width, 5);
+            l.Width = 180;
+            l.Height = 20;            
+            pnlNavigationLinks.Controls.Add(l);
 
             LoadAllActivities();
         }
@@ -845,7 +847,8 @@ namespace GardaTia
                 ActivityDescription = Ins.Description;
                 SizeF textSize = new SizeF();
                 Size szLabel = lblActivityDescription.Size;
-                textSize = lblActivityDescription.CreateGraphics().MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);                
+                using (Graphics g = lblActivityDescription.CreateGraphics())
+                    textSize = g.MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);                
 
                 // Holds the activity name. PropertiesForm derives Info\<name>.xml and Default
                 // Background\<name>.jpg from it.
@@ -879,7 +882,8 @@ namespace GardaTia
                 ActivityDescription = Ins.Description;
                 SizeF textSize = new SizeF();
                 Size szLabel = lblActivityDescription.Size;
-                textSize = lblActivityDescription.CreateGraphics().MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);                
+                using (Graphics g = lblActivityDescription.CreateGraphics())
+                    textSize = g.MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);                
                 for (int i = 0; i < pnlCategories.Controls.Count; i++)
                 {
                     pnlCategories.Controls[i].BackColor = System.Drawing.Color.LightGray;
@@ -982,7 +986,8 @@ namespace GardaTia
                 ActivityDescription = Ins.Description;
                 SizeF textSize = new SizeF();
                 Size szLabel = lblActivityDescription.Size;
-                textSize = lblActivityDescription.CreateGraphics().MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);
+                using (Graphics g = lblActivityDescription.CreateGraphics())
+                    textSize = g.MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szLabel.Width);
                 
                 OutPutFile = Ins.ActivityName;
                 // Clears every highlight before marking the new selection in red. The hover
@@ -1103,6 +1108,9 @@ namespace GardaTia
                 TotalActivities.Clear();
                 string temp = L.Text;
                 temp = temp.Trim();
+                // The tabs are the packs': the tab of the breadcrumb's pack stays lit, whichever of
+                // its categories is listed.
+                int pack = TotalPacks.FindIndex(p => p.PackName.Equals(PackLabel.Text));
                 // Compares trimmed label text with trimmed category names, so spacing added around
                 // a link's text does not affect the match.
                 for (i = 0; i < CategoryList.Count; i++)
@@ -1123,8 +1131,8 @@ namespace GardaTia
                             ActivityInstance.Keywords = Activity.Attributes["Keywords"].Value;
                             TotalActivities.Add(ActivityInstance);
                         }   
-                        GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
-                        GalleryTitles[i].ForeColor = Color.White;                        
+                        GalleryTitles[pack].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_over.png");
+                        GalleryTitles[pack].ForeColor = Color.White;                        
                         lblActivityName.Text = CategoryList[i].CategoryName;
                         lblActivityDescription.Text = CategoryList[i].Description; 
                         lblActivityName.Location = new Point(18, 285);
@@ -1132,7 +1140,7 @@ namespace GardaTia
                         lblActivityDescription.Width = 697;
                         btnOk.Enabled = false;
                     }
-                    else
+                    else if (i < GalleryTitles.Length && i != pack)
                     {
                         GalleryTitles[i].Image = LoadImage(ResourceHandler.CommonPath + "\\Activities\\\\Assets\\tab_disable.png");
                         GalleryTitles[i].ForeColor = Color.Black;                 
@@ -1332,7 +1340,8 @@ namespace GardaTia
                                     lblActivityDescription.Text = TotalActivitiesForSearch[itemcount].Description;
                                     ActivityDescription = TotalActivitiesForSearch[itemcount].Description;
                                     Size szTextLabel = lblActivityDescription.Size;
-                                    textSize = lblActivityDescription.CreateGraphics().MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szTextLabel.Width);
+                                    using (Graphics g = lblActivityDescription.CreateGraphics())
+                                        textSize = g.MeasureString(lblActivityDescription.Text, lblActivityDescription.Font, szTextLabel.Width);
                                 }
 
                                 // The first activity with a matching name supplies the icon and
@@ -1530,6 +1539,7 @@ namespace GardaTia
                 SwfWidth = frm.SwfWidth;
                 SwfHeight = frm.SwfHeight;
             }
+            frm.Dispose();
 
             return result;
         }
