@@ -151,6 +151,119 @@ namespace GardaTia.Addin.Tests
             Assert.Equal(360f, shape.Width);
             Assert.Equal(270f, shape.Height);
             Assert.Equal(MsoTriState.msoFalse, shape.LockAspectRatio);
+
+            // A settings file without the two flags opens with them cleared.
+            assembly.RemoveAttribute("ShowCompleteMsg");
+            assembly.RemoveAttribute("LockAspectRatio");
+            doc.Save(Path.Combine(Setup.AppData, "AssemblyInfo.xml"));
+            using (frmAppSettings settings = new frmAppSettings())
+            {
+                Assert.False(settings.ShowCompleteMsg);
+                Assert.False(settings.LockAspectRatio);
+            }
+        }
+
+        // A movie that cannot be built (the pack's binary is missing) puts nothing on the slide.
+        [Fact]
+        public void InsertStopsWhenTheMovieCannotBeBuilt()
+        {
+            Setup.Install();
+            File.Delete(Path.Combine(ResourceHandler.CommonPath, "Activities", Setup.Core, "Binaries", "Raise Hands.swf"));
+            ApplicationClass app;
+            Slide slide = Start(out app);
+            using (Driver driver = new Driver(f =>
+            {
+                if (f is QuaneFen.frmTrialBelrivo)
+                    f.BeginInvoke(new Action(((QuaneFen.frmTrialBelrivo)f).CmdContinue.PerformClick));
+                else if (f is frmActivityGallery)
+                {
+                    Invoke(f, "CategoryCntrl_DoubleClick", Setup.Field<Panel>(f, "pnlCategories").Controls[0].Controls[0]);
+                    f.BeginInvoke(new Action(Setup.Field<Button>(f, "btnOk").PerformClick));
+                }
+                else if (f is frmProperties)
+                    f.BeginInvoke(new Action(Setup.Field<Button>(f, "btnOK").PerformClick));
+                else
+                    return false;
+                return true;
+            }))
+            {
+                Driver.Click(app, "Insert Activity");
+                Assert.Equal(new[] { "frmTrialBelrivo", "frmActivityGallery", "frmProperties" }, driver.Forms);
+                Assert.Empty(driver.Messages);
+            }
+            Assert.Equal(0, slide.Shapes.Count);
+        }
+
+        // The breadcrumb's category link lists that category's activities, and the pack keeps its
+        // tab lit, in a pack with more categories than tabs.
+        [Fact]
+        public void BreadcrumbCategoryLinkListsItsActivities()
+        {
+            Setup.Install();
+            ApplicationClass app;
+            Start(out app);
+            int listed = -1;
+            System.Drawing.Color tab = System.Drawing.Color.Empty;
+            using (Driver driver = new Driver(f =>
+            {
+                if (f is QuaneFen.frmTrialBelrivo)
+                    f.BeginInvoke(new Action(((QuaneFen.frmTrialBelrivo)f).CmdContinue.PerformClick));
+                else if (f is frmActivityGallery)
+                {
+                    Invoke(f, "CategoryCntrl_DoubleClick", Setup.Field<Panel>(f, "pnlCategories").Controls[0].Controls[0]);
+                    Invoke(f, "AllActLabel_Click", new Label { Text = "Discussion" });
+                    listed = Setup.Field<Panel>(f, "pnlActivities").Controls.Count;
+                    tab = Setup.Field<Label[]>(f, "GalleryTitles")[0].ForeColor;
+                    f.BeginInvoke(new Action(Setup.Field<Button>(f, "btnCancel").PerformClick));
+                }
+                else
+                    return false;
+                return true;
+            }))
+                Driver.Click(app, "Insert Activity");
+            Assert.Equal(1, listed);
+            Assert.Equal(System.Drawing.Color.White, tab);
+        }
+
+        // The customisation form: a value without an entry of its own in the swfvalues list goes
+        // back to the activity's movie, and an error left unhandled on the UI thread is logged.
+        [Fact]
+        public void CustomisationFormFollowsTheValuesMovieAndLogsItsErrors()
+        {
+            Setup.Install();
+            PacksRecord.InitializePackRecord();
+            string template = Path.Combine(Setup.NewFolder(), "template.xml");
+            File.Copy(Path.Combine(ResourceHandler.CommonPath, "Activities", Setup.Core, "Info", "Raise Hands.xml"), template);
+            GardaTia.XmlManager.Utils.DecryptXML(template);
+            XmlDocument doc = new XmlDocument();
+            doc.Load(template);
+            XmlElement item = (XmlElement)doc.SelectSingleNode("/Activity/Tab/Setting/Item");
+            item.SetAttribute("swfvalues", "It Depends.swf*640*480");
+            item.SetAttribute("value", "It Depends");
+            using (frmProperties frm = new frmProperties { PackName = Setup.Core, ActivityName = "Raise Hands", XmlData = doc.DocumentElement })
+            {
+                frm.Show();
+                Assert.Equal("It Depends.swf", frm.SwfName);
+                item.SetAttribute("value", "Raise Hands");
+                Invoke(frm, "tcMain_Changed", null);
+                Assert.Equal(string.Empty, frm.SwfName);
+
+                // As the message loop hands on an exception that a handler threw.
+                try
+                {
+                    throw new InvalidOperationException("Left unhandled in the customisation form");
+                }
+                catch (InvalidOperationException ex)
+                {
+                    System.Windows.Forms.Application.OnThreadException(ex);
+                }
+            }
+            Assert.Contains("Left unhandled in the customisation form", File.ReadAllText(GardaTia.Logging.LogManager.LogFilePath));
+        }
+
+        private static void Invoke(Form f, string handler, object sender)
+        {
+            f.GetType().GetMethod(handler, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(f, new object[] { sender, EventArgs.Empty });
         }
     }
 }
