@@ -48,9 +48,15 @@ namespace GardaTia.UI.Tests
         }
 
         /// <summary>
-        /// Clicks the list's button, then hands each form that comes on top to the next step.
+        /// Clicks the list's button (or the given control's), then hands each form that comes on
+        /// top to the next step.
         /// </summary>
         void Run(string button, params Action<Form>[] steps)
+        {
+            Run(list, button, steps);
+        }
+
+        void Run(Control owner, string button, params Action<Form>[] steps)
         {
             int next = 0;
             Form last = null;
@@ -62,7 +68,7 @@ namespace GardaTia.UI.Tests
                 Form top = null;
                 foreach (Form f in Application.OpenForms)
                     if (f.Visible) top = f;
-                if (next >= steps.Length || top == null || top == last || !(top is frmQuestionEditor || top.GetType().Name == "MessageBoxForm"))
+                if (next >= steps.Length || top == null || top == last || !(top is frmQuestionEditor || top is frmQASettings || top.GetType().Name == "MessageBoxForm"))
                     return;
                 last = top;
                 Action<Form> step = steps[next++];
@@ -75,7 +81,7 @@ namespace GardaTia.UI.Tests
                 });
             };
             timer.Start();
-            Find<Button>(list, button).PerformClick();
+            Find<Button>(owner, button).PerformClick();
             timer.Stop();
             if (failure != null) throw failure;
             Assert.Equal(steps.Length, next);
@@ -187,6 +193,22 @@ namespace GardaTia.UI.Tests
                 Cancel(editor);
             });
             Assert.Equal("A$$||$$B", setting.ChildNodes[0].ChildNodes[1].Value);
+        }
+
+        [Fact]
+        public void AssistiveSettingsShowLookupAndFeedbackFromTheirChildren()
+        {
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml("<Question genre='questionitem' type='Text Input' showLookup='true' showHint='false' showFeedback='true'><![CDATA[Q]]><![CDATA[Paris]]><![CDATA[1]]><![CDATA[Look it up]]><![CDATA[]]><![CDATA[Well done]]></Question>");
+            AssistiveSettings settings = new AssistiveSettings();
+            settings.XmlData = doc.DocumentElement;
+            Form host = new Form();
+            host.Controls.Add(settings);
+            host.Show();
+            frmQASettings shown = null;
+            Run(settings, "btnSetting", dialog => { shown = (frmQASettings)dialog; dialog.DialogResult = DialogResult.Cancel; });
+            Assert.Equal("Look it up", shown.LookupText);
+            Assert.Equal("Well done", shown.FeedbackText);
         }
 
         [Fact]

@@ -22,19 +22,19 @@ namespace GardaTia.UI.Controls
 
         private void btnSetting_Click(object sender, EventArgs e)
         {
-			// Texts are read by position (child 3 for showFeedback, 4 for showHint, 5 for
-			// showLookup), and only when the node has more children than that index and its first
-			// child is CDATA.
+			// Texts are read by position, as the question editor writes them (child 3 for
+			// showLookup, 4 for showHint, 5 for showFeedback), and only when the node has more
+			// children than that index and its first child is CDATA.
 			frmQASettings x = new frmQASettings();
 			
 			// Each flag attribute must be present whenever its child exists, since its Value is
 			// read without a null check.
-			if(_xmlData.ChildNodes.Count>3)
+			if(_xmlData.ChildNodes.Count>5)
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showFeedback"].Value.ToLower().Equals("true"))
 					{
 						x.ShowFeedback = true;
-						x.FeedbackText = _xmlData.ChildNodes[3].Value;
+						x.FeedbackText = _xmlData.ChildNodes[5].Value;
 					}
 					
 			if(_xmlData.ChildNodes.Count>4)
@@ -45,18 +45,19 @@ namespace GardaTia.UI.Controls
 						x.HintText = _xmlData.ChildNodes[4].Value;
 					}
 					
-			if(_xmlData.ChildNodes.Count>5)
+			if(_xmlData.ChildNodes.Count>3)
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showLookup"].Value.ToLower().Equals("true"))
 					{
 						x.ShowLookup = true;
-						x.LookupText = _xmlData.ChildNodes[5].Value;
+						x.LookupText = _xmlData.ChildNodes[3].Value;
 					}
 					
 			if (x.ShowDialog() == DialogResult.OK)
 			{
 				// do nothing
 			}
+			x.Dispose();
 
         }
 
