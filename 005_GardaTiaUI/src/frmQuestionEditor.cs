@@ -324,9 +324,6 @@ namespace GardaTia.UI
         /// </summary>
         private void btnOk_Click(object sender, EventArgs e)
         {
-            // This is cleared first so that the Close call below does not bring up the save prompt
-            // in FormClosing.
-            this._checkForClose = false;
             bool doneChecking = true;
             bool blankChoice = false;
 
@@ -469,6 +466,9 @@ namespace GardaTia.UI
 
             if (doneChecking)
             {
+                // This is cleared only when the checks pass, so that the Close call below does not
+                // bring up the save prompt in FormClosing, while a refused OK still leaves it.
+                this._checkForClose = false;
                 this.DialogResult = DialogResult.OK;
                 this.Close();
             }
@@ -1227,8 +1227,8 @@ namespace GardaTia.UI
         }
 
         /// <summary>
-        /// The prompt appears only for closes that do not go through the OK or Cancel handlers,
-        /// since both of those clear _checkForClose.
+        /// The prompt appears only for closes that do not go through a passing OK or the Cancel
+        /// handler, since both of those clear _checkForClose.
         /// </summary>
         private void frmQuestionEditor_FormClosing(object sender, FormClosingEventArgs e)
         {
@@ -1240,6 +1240,7 @@ namespace GardaTia.UI
                         // If the checks in btnOk_Click fail, the form stays open with its
                         // messages.
                         this.btnOk.PerformClick();
+                        e.Cancel = (this.DialogResult != DialogResult.OK);
                         break;
                     case DialogResult.No:
                         this.btnCancel.PerformClick();

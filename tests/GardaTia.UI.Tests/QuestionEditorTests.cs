@@ -196,6 +196,24 @@ namespace GardaTia.UI.Tests
         }
 
         [Fact]
+        public void CloseAfterRefusedOkAsksToSaveAndStaysOpenWhileRefused()
+        {
+            Open();
+            ((ListView)list.Controls.Find("lvQuestions", true)[0]).Items[0].Selected = true;
+            Run("btnEdit", editor =>
+            {
+                Control row = Find<Panel>(editor, "pnlChoices").Controls[1];
+                foreach (Control c in row.Controls)
+                    if (c is Button) ((Button)c).PerformClick();
+                Question(editor).QuestionText = "";
+                Find<Button>(editor, "btnOk").PerformClick();
+                // Then the close box, which on Windows closes a dialog with the result Cancel.
+            }, Message, editor => editor.DialogResult = DialogResult.Cancel, box => box.DialogResult = DialogResult.Yes, Message, Cancel);
+            Assert.Equal(new[] { "Please enter the Question Text.", "Please enter the Question Text." }, messages);
+            Assert.Equal("A$$||$$B", setting.ChildNodes[0].ChildNodes[1].Value);
+        }
+
+        [Fact]
         public void AssistiveSettingsShowLookupAndFeedbackFromTheirChildren()
         {
             XmlDocument doc = new XmlDocument();
