@@ -1104,10 +1104,9 @@ namespace GardaTia.UI
                             temp += _choice.Key + seperator;
                         }
                     }
-                    // Trim removes any '$' or '|' characters at either end, not only the trailing
-                    // separator. For example, "A$$||$$B$$||$$" becomes "A$$||$$B", but a choice
-                    // ending in "$" loses that character too.
-                    xmlData.ChildNodes[1].Value = temp.Trim(seperator.ToCharArray());
+                    // Only the trailing separator is cut off: "A$$||$$B$$||$$" becomes "A$$||$$B",
+                    // and a choice that begins or ends with '$' or '|' keeps it.
+                    xmlData.ChildNodes[1].Value = temp.Substring(0, Math.Max(0, temp.Length - seperator.Length));
                 }
 
             if (xmlData.ChildNodes.Count > 2)

@@ -126,6 +126,7 @@ namespace GardaTia.UI.Tests
 
         [Theory]
         [InlineData("Multiple Choice Question", "A=1;B=0", "A$$||$$B", "1$$||$$0")]
+        [InlineData("Multiple Choice Question", "$5=1;10|=0", "$5$$||$$10|", "1$$||$$0")]
         [InlineData("Multiple Choice Multiple Answer Question", "A=1;B=1;C=0", "A$$||$$B$$||$$C", "1$$||$$1$$||$$0")]
         [InlineData("True or False Question", "True=0;False=1", "True$$||$$False", "0$$||$$1")]
         [InlineData("Fun Family Question", "Red*__*A*__*5=0;Blue*__*B*__*3=0", "Red*__*A*__*5$$||$$Blue*__*B*__*3", "0$$||$$0")]
