@@ -146,6 +146,7 @@ namespace GardaTia.UI
                 foreach (Control control in this.grpMain.Controls)
                 {
                     this.grpMain.Controls.Remove(control);
+                    control.Dispose();
                 }
                 this.CreateControls(this.grpMain);
                 checkAgain = true;
@@ -1181,9 +1182,8 @@ namespace GardaTia.UI
         }
 
         /// <summary>
-        /// Only the type attribute, the CDATA children and the DifficultyLevel and QuestionScore
-        /// attributes are copied back. Other attributes written by UpdateNode (showLookup,
-        /// showHint, showFeedback, answerText) are left as edited.
+        /// The type attribute, the CDATA children and the DifficultyLevel, QuestionScore,
+        /// showLookup, showHint, showFeedback and answerText attributes are copied back.
         /// </summary>
         private void CancelChanges(XmlNode tempNode)
         {
@@ -1204,6 +1204,11 @@ namespace GardaTia.UI
                 if (((XmlElement)tempNode).HasAttribute("QuestionScore"))
                 {
                     this._xmlData.Attributes["QuestionScore"].Value = tempNode.Attributes["QuestionScore"].Value;
+                }
+                foreach (string name in new string[] { "showLookup", "showHint", "showFeedback", "answerText" })
+                {
+                    if (((XmlElement)tempNode).HasAttribute(name))
+                        this._xmlData.Attributes[name].Value = tempNode.Attributes[name].Value;
                 }
             }
         }

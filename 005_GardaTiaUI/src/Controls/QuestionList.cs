@@ -401,6 +401,8 @@ namespace GardaTia.UI.Controls
 							}
 						}
 						_xmlData.RemoveChild(_xmlData.ChildNodes[index]);
+						if (Changed != null)
+							Changed(this, null);
 					}
 				}
 				else
@@ -633,6 +635,7 @@ namespace GardaTia.UI.Controls
 					if (Changed != null)
 						Changed(this, null);
 				}
+				fqe.Dispose();
 				// Cleared so a later Edit or Delete needs a fresh selection.
 				SelectedItem = null;
 			}
@@ -764,6 +767,7 @@ namespace GardaTia.UI.Controls
 				btnEdit.Enabled = (lvQuestions.Items.Count > 0);
 			    SelectedItem = null;
 			}
+			fqe.Dispose();
 		}
 
 		#endregion
