@@ -60,7 +60,9 @@ namespace GardaTia.UI.Controls
 
             // The header wraps at 132 pixels wide, and the control's height follows the wrapped
             // label.
-            SizeF size = lblHeader.CreateGraphics().MeasureString(HeaderText, lblHeader.Font, 132);
+            SizeF size;
+            using (Graphics g = lblHeader.CreateGraphics())
+                size = g.MeasureString(HeaderText, lblHeader.Font, 132);
             lblHeader.Size = new Size((int)Math.Ceiling(size.Width), (int)Math.Ceiling(size.Height));
             this.Height = lblHeader.Top + lblHeader.Height + 2;
 
@@ -77,6 +79,12 @@ namespace GardaTia.UI.Controls
             // Populating Popup Dialog.
             string root = Resources.ResourceHandler.CommonPath + @"\" + @"Activities\Assets" + @"\" + _xmlData.Attributes["genre"].Value; 
          
+            // A previous popup and its tiles are released before they are replaced.
+            if (popup != null)
+                popup.Dispose();
+            if (pnl != null)
+                pnl.Dispose();
+            popup = null;
             pnl = new Panel();
 
             if (((XmlElement)_xmlData).HasAttribute("suffix") && !String.IsNullOrEmpty(_xmlData.Attributes["suffix"].Value))
@@ -122,8 +130,13 @@ namespace GardaTia.UI.Controls
 
         private void btnPopup_Click(object sender, EventArgs e)
         {
+            // Without data, or without a CDATA list of choices, there is no popup to show.
+            if (popup == null)
+                return;
             popup.Show();
             FlashWrapper f;
+            // An empty suffix strips nothing (Replace takes no empty string).
+            string suffix = _suffix.Length > 0 ? _suffix : " ";
 
             foreach (Control w in pnl.Controls)
                 if (w is FlashWrapper)
@@ -131,7 +144,7 @@ namespace GardaTia.UI.Controls
                     f = w as FlashWrapper;
                     // The suffix is stripped and case ignored, so the current style scrolls into
                     // view.
-                    if (f.Style.Replace(_suffix, " ").Trim().ToLower().Equals(txtStyle.Text.Replace(_suffix, " ").Trim().ToLower()))
+                    if (f.Style.Replace(suffix, " ").Trim().ToLower().Equals(txtStyle.Text.Replace(suffix, " ").Trim().ToLower()))
                         pnl.AutoScrollPosition = new Point(f.Left, f.Top);
                 }
         }
@@ -145,8 +158,11 @@ namespace GardaTia.UI.Controls
 
         private void txtStyle_TextChanged(object sender, EventArgs e)
         {
-            // Trim removes any suffix characters from both ends, not the suffix as a whole string.
-            _xmlData.Attributes["value"].Value = txtStyle.Text.Trim(_suffix.ToCharArray()).Trim();
+            // The suffix shown after the style (" " + suffix) is removed as a whole string.
+            string style = txtStyle.Text.Trim();
+            if (_suffix.Length > 0 && style.EndsWith(" " + _suffix))
+                style = style.Substring(0, style.Length - _suffix.Length);
+            _xmlData.Attributes["value"].Value = style.Trim();
                if (Changed != null)
                           Changed(this, e);
         }
