@@ -125,7 +125,8 @@ namespace GardaTia.UI.Controls
                 Size curControlSize = lblString.Size;
                 // The name is measured wrapped to the label's current width, so a long name grows
                 // the label downward rather than sideways.
-                stringSize = lblString.CreateGraphics().MeasureString(GroupName, this.Font, curControlSize.Width);
+                using (Graphics g = lblString.CreateGraphics())
+                    stringSize = g.MeasureString(GroupName, this.Font, curControlSize.Width);
                 lblString.Height = (int)stringSize.Height;
                 // The control's height changes by the same amount the label does. For example, a
                 // label 13 high whose wrapped name measures 26 makes a 24-high control 37 high.
@@ -143,7 +144,7 @@ namespace GardaTia.UI.Controls
             if (cntrlNode.Attributes["type"].Value.ToLower() == "number")
             {
                 // If parsing fails, tempI stays 0, so empty or unparsable text is clamped as if it
-                // were 0.
+                // were 0; empty text is stored as the minimum below.
                 long.TryParse(txtString.Text.Trim(), out tempI);
                 // The stored "value" is clamped to min..max here, before the warning block below
                 // resets the text box to match.
@@ -188,6 +189,7 @@ namespace GardaTia.UI.Controls
                     MessageBox.Show("Please enter the value.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     txtString.Focus();
                     txtString.Text = cntrlNode.Attributes["min"].Value;
+                    cntrlNode.Attributes["value"].Value = cntrlNode.Attributes["min"].Value;
                
                 }
                
