@@ -138,8 +138,9 @@ namespace GardaTia.UI.Controls
                     SizeF stringSize = new SizeF();
                     // Measures the text wrapped at the label's fixed 360 px width, so the height
                     // fits every wrapped line. The extra 2 px keeps descenders from being clipped.
-                    stringSize = lblHelp.CreateGraphics().MeasureString(
-                    lblHelp.Text, this.Font, size.Width);
+                    using (Graphics g = lblHelp.CreateGraphics())
+                        stringSize = g.MeasureString(
+                        lblHelp.Text, this.Font, size.Width);
                     lblHelp.Height = ((int)stringSize.Height) + 2;
                     this.Controls.Add(lblHelp);
                     // The panel grows by the label height plus 4 px of spacing.
@@ -815,6 +816,7 @@ namespace GardaTia.UI.Controls
                                     if (((XmlElement)controlString.XmlData).HasAttribute("dependentOf"))
                                     {
                                         this.Controls.RemoveAt(i);
+                                        control.Dispose();
                                         controlCount = this.Controls.Count;
                                         i = 0;
                                         continue;
@@ -837,6 +839,7 @@ namespace GardaTia.UI.Controls
                                     continue;
 
                                 this.Controls.RemoveAt(i);
+                                control.Dispose();
                                 controlCount = this.Controls.Count;
                                 i = 0;
 
@@ -853,19 +856,26 @@ namespace GardaTia.UI.Controls
                                     ((XmlElement)comboControl.XmlData).HasAttribute("dependentOf") && control.Controls[0].Text != "Theme")
                                 {
                                     this.Controls.RemoveAt(i);
+                                    // The combo raising this selection is not disposed while it does.
+                                    if (control != comboctrl)
+                                        control.Dispose();
                                     controlCount = this.Controls.Count;
                                     i = 0;
                                     continue;
                                 }
                             }
-                            // Combos captioned "Start Timer", "All Notes Style" or "Theme" are
-                            // removed whether or not they are dependent.
-                            if ((control is ComboBoxControl && control.Controls[0].Text == "Start Timer") ||
+                            // Dependent combos captioned "Start Timer", "All Notes Style" or "Theme"
+                            // are removed here, to be rebuilt below; non-dependent combos stay.
+                            if (comboControl != null && ((XmlElement)comboControl.XmlData).HasAttribute("dependentOf") &&
+                                    ((control is ComboBoxControl && control.Controls[0].Text == "Start Timer") ||
                                     (control is ComboBoxControl && control.Controls[0].Text == "All Notes Style") ||
-                                    (control is ComboBoxControl && control.Controls[0].Text == "Theme"))
+                                    (control is ComboBoxControl && control.Controls[0].Text == "Theme")))
                             {
 
                                 this.Controls.RemoveAt(i);
+                                // The combo raising this selection is not disposed while it does.
+                                if (control != comboctrl)
+                                    control.Dispose();
                                 controlCount = this.Controls.Count;
                                 i = 0;
                             }
@@ -1780,10 +1790,10 @@ namespace GardaTia.UI.Controls
 
                                 // Image.FromFile throws if the theme file does not exist, after
                                 // the entry above has already been added.
-                                System.Drawing.Image img = System.Drawing.Image.FromFile(imageFullPath);
                                 // Builds "file*width*height", the same form that the '*' split in
                                 // the image handling reads back. For example, "blue.jpg*1024*768".
-                                iFileName = iFileName + "*" + img.Width + "*" + img.Height;
+                                using (System.Drawing.Image img = System.Drawing.Image.FromFile(imageFullPath))
+                                    iFileName = iFileName + "*" + img.Width + "*" + img.Height;
                             }
                             catch (Exception ex)
                             {
