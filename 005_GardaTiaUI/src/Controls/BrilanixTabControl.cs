@@ -70,7 +70,12 @@ namespace GardaTia.UI.Controls
         /// </summary>
         private void Parse(XmlNode activityNode)
         {
+            // The old pages and their editors are released once cleared.
+            TabPage[] oldPages = new TabPage[TabPages.Count];
+            ((System.Collections.ICollection)TabPages).CopyTo(oldPages, 0);
             TabPages.Clear();
+            foreach (TabPage oldPage in oldPages)
+                oldPage.Dispose();
 
             // Case-insensitive substring match, so any node whose name contains "activity" passes.
             if (!activityNode.Name.ToLower().Contains("activity"))
@@ -163,9 +168,13 @@ namespace GardaTia.UI.Controls
                                     updown.Size = new Size(40, 20);
                                     updown.Maximum = mval;
                                     updown.Value = defaultvalue;
+                                    // The box writes its value back into defaultvalue, which it is
+                                    // read from.
+                                    updown.Tag = node;
+                                    updown.ValueChanged += new EventHandler(updown_ValueChanged);
                                     // Centres the box vertically on the label: a 23-pixel label
-                                    // and 20-pixel box gives an offset of (23-20)/2 = 1 upward.
-                                    updown.Location = new Point(label.Location.X + label.Width + 5, label.Location.Y - (label.Height - updown.Height) / 2);
+                                    // and 20-pixel box gives an offset of (23-20)/2 = 1 downward.
+                                    updown.Location = new Point(label.Location.X + label.Width + 5, label.Location.Y + (label.Height - updown.Height) / 2);
                                     currentTab.Controls.Add(label);
                                     currentTab.Controls.Add(updown);
                                 }
@@ -183,7 +192,9 @@ namespace GardaTia.UI.Controls
                                 updown.Size = new Size(40, 20);
                                 updown.Maximum = mval;
                                 updown.Value = defaultvalue;
-                                updown.Location = new Point(label.Location.X + label.Width + 5, label.Location.Y - (label.Height - updown.Height) / 2);
+                                updown.Tag = node;
+                                updown.ValueChanged += new EventHandler(updown_ValueChanged);
+                                updown.Location = new Point(label.Location.X + label.Width + 5, label.Location.Y + (label.Height - updown.Height) / 2);
                                 currentTab.Controls.Add(label);
                                 currentTab.Controls.Add(updown);
                             }
@@ -196,9 +207,8 @@ namespace GardaTia.UI.Controls
                                     imgctrl = new ImageControl();
                                     imgctrl.Changed += new EventHandler(imgctrl_Changed);
                                     imgctrl.XmlData = node;
-                                    // This assigns the tab control's own Name, not the editor's,
-                                    // so after parsing it holds the name of the last such item.
-                                    Name = node.Attributes["name"].Value;
+                                    // Each editor is named after its item.
+                                    imgctrl.Name = node.Attributes["name"].Value;
                                     imgctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(imgctrl);
                                 }
@@ -208,7 +218,7 @@ namespace GardaTia.UI.Controls
                                 imgctrl = new ImageControl();
                                 imgctrl.Changed += new EventHandler(imgctrl_Changed);
                                 imgctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                imgctrl.Name = node.Attributes["name"].Value;
                                 imgctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(imgctrl);
                             }
@@ -223,7 +233,7 @@ namespace GardaTia.UI.Controls
                                     // back into its XML node before raising Changed.
                                     combo.SelectedValueChanged += new EventHandler(cmb_SelectedValueChanged);
                                     combo.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    combo.Name = node.Attributes["name"].Value;
                                     combo.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(combo);
                                 }
@@ -233,7 +243,7 @@ namespace GardaTia.UI.Controls
                                 combo = new ComboBoxControl();
                                 combo.SelectedValueChanged += new EventHandler(cmb_SelectedValueChanged);
                                 combo.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                combo.Name = node.Attributes["name"].Value;
                                 combo.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(combo);
                             }
@@ -245,7 +255,7 @@ namespace GardaTia.UI.Controls
                                 {
                                     blnctrl = new BooleanControl();
                                     blnctrl.Changed += new EventHandler(blnctrl_Changed);
-                                    Name = node.Attributes["name"].Value;
+                                    blnctrl.Name = node.Attributes["name"].Value;
                                     blnctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(blnctrl);
                                     // Data is assigned after the control is placed and added,
@@ -257,7 +267,7 @@ namespace GardaTia.UI.Controls
                             {
                                 blnctrl = new BooleanControl();
                                 blnctrl.Changed += new EventHandler(blnctrl_Changed);
-                                Name = node.Attributes["name"].Value;
+                                blnctrl.Name = node.Attributes["name"].Value;
                                 blnctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(blnctrl);
                                 blnctrl.XmlData = node;
@@ -271,7 +281,7 @@ namespace GardaTia.UI.Controls
                                     chctrl = new Choice();
                                     chctrl.Changed += new EventHandler(chctrl_Changed);
                                     chctrl.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    chctrl.Name = node.Attributes["name"].Value;
                                     chctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(chctrl);
                                 }
@@ -281,7 +291,7 @@ namespace GardaTia.UI.Controls
                                 chctrl = new Choice();
                                 chctrl.Changed += new EventHandler(chctrl_Changed);
                                 chctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                chctrl.Name = node.Attributes["name"].Value;
                                 chctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(chctrl);
                             }
@@ -294,7 +304,7 @@ namespace GardaTia.UI.Controls
                                     clrctrl = new ColorDlg();
                                     clrctrl.Changed += new EventHandler(clrctrl_Changed);
                                     clrctrl.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    clrctrl.Name = node.Attributes["name"].Value;
                                     clrctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(clrctrl);
                                 }
@@ -304,7 +314,7 @@ namespace GardaTia.UI.Controls
                                 clrctrl = new ColorDlg();
                                 clrctrl.Changed += new EventHandler(clrctrl_Changed);
                                 clrctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                clrctrl.Name = node.Attributes["name"].Value;
                                 clrctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(clrctrl);
                             }
@@ -317,7 +327,7 @@ namespace GardaTia.UI.Controls
                                     fntctrl = new FontDlg();
                                     fntctrl.Changed += new EventHandler(fntctrl_Changed);
                                     fntctrl.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    fntctrl.Name = node.Attributes["name"].Value;
                                     fntctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(fntctrl);
                                 }
@@ -327,7 +337,7 @@ namespace GardaTia.UI.Controls
                                 fntctrl = new FontDlg();
                                 fntctrl.Changed += new EventHandler(fntctrl_Changed);
                                 fntctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                fntctrl.Name = node.Attributes["name"].Value;
                                 fntctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(fntctrl);
                             }
@@ -340,7 +350,7 @@ namespace GardaTia.UI.Controls
                                     strctrl = new StringControl();
                                     strctrl.Changed += new EventHandler(strctrl_Changed);
                                     strctrl.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    strctrl.Name = node.Attributes["name"].Value;
                                     strctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(strctrl);
                                 }
@@ -350,7 +360,7 @@ namespace GardaTia.UI.Controls
                                 strctrl = new StringControl();
                                 strctrl.Changed += new EventHandler(strctrl_Changed);
                                 strctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                strctrl.Name = node.Attributes["name"].Value;
                                 strctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(strctrl);
                             }
@@ -364,7 +374,7 @@ namespace GardaTia.UI.Controls
                                     // Number items reuse the string editor and its change handler.
                                     numctrl.Changed += new EventHandler(strctrl_Changed);
                                     numctrl.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    numctrl.Name = node.Attributes["name"].Value;
                                     numctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(numctrl);
                                 }
@@ -374,7 +384,7 @@ namespace GardaTia.UI.Controls
                                 numctrl = new StringControl();
                                 numctrl.Changed += new EventHandler(strctrl_Changed);
                                 numctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                numctrl.Name = node.Attributes["name"].Value;
                                 numctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(numctrl);
                             }
@@ -387,7 +397,7 @@ namespace GardaTia.UI.Controls
                                     txtctrl = new TextBoxControl();
                                     txtctrl.Changed += new EventHandler(txtctrl_Changed);
                                     txtctrl.XmlData = node;
-                                    Name = node.Attributes["name"].Value;
+                                    txtctrl.Name = node.Attributes["name"].Value;
                                     txtctrl.Location = GetLocation(currentTab);
                                     currentTab.Controls.Add(txtctrl);
                                 }
@@ -397,7 +407,7 @@ namespace GardaTia.UI.Controls
                                 txtctrl = new TextBoxControl();
                                 txtctrl.Changed += new EventHandler(txtctrl_Changed);
                                 txtctrl.XmlData = node;
-                                Name = node.Attributes["name"].Value;
+                                txtctrl.Name = node.Attributes["name"].Value;
                                 txtctrl.Location = GetLocation(currentTab);
                                 currentTab.Controls.Add(txtctrl);
                             }
@@ -518,6 +528,17 @@ namespace GardaTia.UI.Controls
             }
         }
 
+        private void updown_ValueChanged(object sender, EventArgs e)
+        {
+            NumericUpDown updown = sender as NumericUpDown;
+            ((XmlNode)updown.Tag).Attributes["defaultvalue"].Value = updown.Value.ToString();
+
+            if (Changed != null)
+            {
+                Changed(this, null);
+            }
+        }
+
         private void imgctrl_Changed(object sender, EventArgs e)
         {
             if (Changed != null)
@@ -599,9 +620,9 @@ namespace GardaTia.UI.Controls
                 {
                     bpop.XmlData = frm.XmlData;
                     XmlNode pNode = null;
-                    // Looks up the live "Popup" element by name in the whole document; the match
-                    // is case-sensitive and the first same-named popup wins.
-                    XmlNodeList popups = bpop.XmlData.OwnerDocument.GetElementsByTagName("Popup");
+                    // Looks up the live popup element, spelt as this one, by name in the whole
+                    // document; the first same-named popup wins.
+                    XmlNodeList popups = bpop.XmlData.OwnerDocument.GetElementsByTagName(bpop.XmlData.Name);
 
                     foreach (XmlNode popup in popups)
                     {
@@ -620,6 +641,7 @@ namespace GardaTia.UI.Controls
                     if (Changed != null)
                         Changed(this, null);
                 }
+                frm.Dispose();
             }
         }
 
