@@ -37,6 +37,21 @@ namespace GardaTia.UI.Tests
             typeof(Control).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(c, new object[] { EventArgs.Empty });
         }
 
+        // Runs the action while a timer closes each dialog or message box that comes up with OK.
+        private static void AnsweringOk(Action action)
+        {
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToArray())
+                    f.DialogResult = DialogResult.OK;
+            };
+            timer.Start();
+            try { action(); }
+            finally { timer.Stop(); }
+        }
+
         [Fact]
         public void TabControlBuildsOneTabPerTabWithItsFields()
         {
@@ -53,23 +68,54 @@ namespace GardaTia.UI.Tests
         }
 
         [Fact]
+        public void TabControlWritesUpDownAndBriefPopupEditsIntoTheTemplate()
+        {
+            // Popup elements in lower case, which the parsing accepts.
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(LoadTemplate().OuterXml.Replace("<Popup ", "<popup ").Replace("</Popup>", "</popup>"));
+            BrilanixTabControl tabs = new BrilanixTabControl();
+            tabs.XmlData = doc.DocumentElement;
+            int changed = 0;
+            tabs.Changed += (s, e) => changed++;
+            Form host = new Form();
+            host.Controls.Add(tabs);
+            host.Show();
+
+            tabs.TabPages[1].Controls.OfType<NumericUpDown>().Single().Value = 4;
+            Assert.Equal("4", Item(doc, "Number of Teams").Attributes["defaultvalue"].Value);
+            Assert.Equal(1, changed);
+
+            BriefPopup scoring = tabs.TabPages[1].Controls.OfType<BriefPopup>().Single();
+            AnsweringOk(() => Raise(scoring.Controls.OfType<Button>().Single(), "OnClick"));
+            Assert.Same(scoring.XmlData, doc.SelectSingleNode("//popup[@name='Scoring']"));
+            Assert.Equal(2, changed);
+            host.Dispose();
+        }
+
+        [Fact]
         public void HookedComboAddsAndRemovesItsDependentFields()
         {
             XmlDocument doc = LoadTemplate();
+            // A combo of its own that is no dependent stays whatever its caption.
+            XmlDocumentFragment timer = doc.CreateDocumentFragment();
+            timer.InnerXml = "<Item type=\"combo\" name=\"Start Timer\" value=\"No\"><![CDATA[Yes|No]]></Item>";
+            Item(doc, "Number of Rounds").ParentNode.InsertBefore(timer, Item(doc, "Number of Rounds"));
             NormalSettings settings = new NormalSettings();
             int changed = 0;
             settings.Changed += (s, e) => changed++;
             settings.XmlData = doc.SelectSingleNode("//Setting[@name='Rounds']");
-            Func<string[]> fields = () => settings.Controls.OfType<StringControl>().Select(c => c.GroupName).ToArray();
-            ComboBoxControl combo = settings.Controls.OfType<ComboBoxControl>().Single();
+            Func<string[]> fields = () => settings.Controls.OfType<StringControl>().Select(c => c.GroupName)
+                .Concat(settings.Controls.OfType<ComboBoxControl>().Select(c => c.XmlData.Attributes["name"].Value)).ToArray();
+            ComboBoxControl combo = settings.Controls.OfType<ComboBoxControl>().Single(c => c.XmlData.Attributes["hookId"] != null);
 
-            Assert.Equal(new[] { "Title", "Round 1 Title", "Round 2 Title" }, fields());
+            Assert.Equal(new[] { "Title", "Round 1 Title", "Round 2 Title", "Start Timer", "Number of Rounds" }, fields());
             combo.SelectedIndex = 2;
-            Assert.Equal(new[] { "Title", "Round 1 Title", "Round 2 Title", "Round 3 Title" }, fields());
+            Assert.Equal(new[] { "Title", "Round 1 Title", "Round 2 Title", "Round 3 Title", "Start Timer", "Number of Rounds" }, fields());
             combo.SelectedIndex = 0;
-            Assert.Equal(new[] { "Title", "Round 1 Title" }, fields());
+            Assert.Equal(new[] { "Title", "Round 1 Title", "Start Timer", "Number of Rounds" }, fields());
             Assert.Equal("1", Item(doc, "Number of Rounds").Attributes["value"].Value);
-            Assert.Equal(3, changed);
+            // Each combo raises Changed once as it loads, then on each selection.
+            Assert.Equal(4, changed);
         }
 
         [Fact]
@@ -120,12 +166,23 @@ namespace GardaTia.UI.Tests
             Raise(text.txtText, "OnLeave");
             Assert.Equal("Hands up!", Item(doc, "Instructions").InnerText);
             Assert.True(changed);
+
+            // A cleared number box whose range holds 0 shows and stores the minimum.
+            XmlElement time = (XmlElement)Item(doc, "Time per Question");
+            time.SetAttribute("min", "0");
+            StringControl number = new StringControl();
+            number.XmlData = time;
+            number.txtString.Text = "";
+            AnsweringOk(() => Raise(number.txtString, "OnLeave"));
+            Assert.Equal("0", number.txtString.Text);
+            Assert.Equal("0", time.GetAttribute("value"));
         }
 
         [Fact]
         public void PickingAStyleTileSetsTheSuperComboValue()
         {
             XmlDocument doc = LoadTemplate();
+            Item(doc, "Board Style").FirstChild.Value = "Classic|Chalk|Steel";
             SuperCombo combo = new SuperCombo();
             combo.XmlData = Item(doc, "Board Style");
             bool changed = false;
@@ -136,6 +193,25 @@ namespace GardaTia.UI.Tests
             Raise(chalk, "OnClick");
             Assert.Equal("Chalk", Item(doc, "Board Style").Attributes["value"].Value);
             Assert.True(changed);
+            // A style spelt with the suffix's letters keeps them.
+            Raise(tiles.Controls.OfType<FlashWrapper>().Single(t => t.Style == "Steel Style"), "OnClick");
+            Assert.Equal("Steel", Item(doc, "Board Style").Attributes["value"].Value);
+        }
+
+        [Fact]
+        public void StyleButtonOpensTheTilesOnlyOnceTheyAreBuilt()
+        {
+            // Before any data there are no tiles to show.
+            SuperCombo combo = new SuperCombo();
+            Raise(combo.btnPopup, "OnClick");
+
+            XmlDocument doc = LoadTemplate();
+            ((XmlElement)Item(doc, "Board Style")).RemoveAttribute("suffix");
+            combo.XmlData = Item(doc, "Board Style");
+            Raise(combo.btnPopup, "OnClick");
+            Popup popup = (Popup)typeof(SuperCombo).GetField("popup", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(combo);
+            Assert.True(popup.Visible);
+            popup.Hide();
         }
     }
 }
