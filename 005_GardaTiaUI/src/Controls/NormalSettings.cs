@@ -680,11 +680,11 @@ namespace GardaTia.UI.Controls
                     // document until the insert below.
                     brief.XmlData = items.XmlData;
                     XmlNode popupNode = null;
-                    // Searches the whole owner document, not just this section, for <Popup>
-                    // elements. The first one whose "name" matches is treated as the node to
+                    // Searches the whole owner document, not just this section, for popup
+                    // elements spelt as this one. The first one whose "name" matches is the node to
                     // replace. Names must therefore be unique across the document. If none
                     // matches, popupNode stays null and the next lines throw.
-                    XmlNodeList popupNodes = brief.XmlData.OwnerDocument.GetElementsByTagName("Popup");
+                    XmlNodeList popupNodes = brief.XmlData.OwnerDocument.GetElementsByTagName(brief.XmlData.Name);
                     foreach (XmlNode node in popupNodes)
                     {
                         if (node.Attributes["name"].Value.Equals(brief.XmlData.Attributes["name"].Value))
@@ -700,6 +700,7 @@ namespace GardaTia.UI.Controls
                     if (Changed != null)
                         Changed(this, null);
                 }
+                items.Dispose();
             }
         }
         private void sc_Changed(object sender, EventArgs e)
