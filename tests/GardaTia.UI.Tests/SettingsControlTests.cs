@@ -96,7 +96,7 @@ namespace GardaTia.UI.Tests
         public void HookedComboAddsAndRemovesItsDependentFields()
         {
             XmlDocument doc = LoadTemplate();
-            // A combo of its own that is no dependent stays whatever its caption.
+            // A combo that is no dependent stays, whatever its caption.
             XmlDocumentFragment timer = doc.CreateDocumentFragment();
             timer.InnerXml = "<Item type=\"combo\" name=\"Start Timer\" value=\"No\"><![CDATA[Yes|No]]></Item>";
             Item(doc, "Number of Rounds").ParentNode.InsertBefore(timer, Item(doc, "Number of Rounds"));
