@@ -187,9 +187,9 @@ namespace GardaTia.DataExtraction
                 }
                 else
                 {
-                    // File.Copy does not overwrite. If Extracted.swf is left behind by an activity
-                    // whose XML could not be read, the next copy throws.
-                    File.Copy(Path.Combine(PresentationPath, shwFlash.Movie), Path.Combine(ResourceHandler.AppDataPath, "Extracted.swf"));
+                    // Overwrites an Extracted.swf left behind by an activity whose XML could not
+                    // be read.
+                    File.Copy(Path.Combine(PresentationPath, shwFlash.Movie), Path.Combine(ResourceHandler.AppDataPath, "Extracted.swf"), true);
                     swfFullPath = Path.Combine(ResourceHandler.AppDataPath, "Extracted.swf");
 
                 }

@@ -111,6 +111,38 @@ namespace GardaTia.DataExtraction.Tests
             Assert.Equal("\r -- \r", presentation.Slides[2].NotesPage.Shapes.Placeholders[2].TextFrame.TextRange.Text);
         }
 
+        // Linked activities (their movies beside the presentation): one whose movie holds no
+        // settings gives no data, and the one after it is still read.
+        [Fact]
+        public void ExtractReadsTheLinkedActivityAfterOneWithoutSettings()
+        {
+            Setup.Install();
+            ApplicationClass app = new ApplicationClass();
+            Presentation presentation = app.Presentations.Add();
+            string folder = Setup.NewFolder();
+            string[] movies = { Path.Combine(ResourceHandler.CommonPath, "Activities", Setup.Core, "Binaries", "Raise Hands.swf"), Setup.Publish("Q2", "sol-linked") };
+            for (int i = 0; i < movies.Length; i++)
+            {
+                File.Copy(movies[i], Path.Combine(folder, i + ".swf"));
+                ShockwaveFlash flash = (ShockwaveFlash)Connect.InsertMovie(presentation.Slides.Add(i + 1, PpSlideLayout.ppLayoutBlank), "Raise Hands", movies[i]).OLEFormat.Object;
+                flash.EmbedMovie = false;
+                flash.Movie = i + ".swf";
+            }
+            presentation.SaveAs(Path.Combine(folder, "Lesson.ppt"));
+            Directory.CreateDirectory(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder);
+            string sol = Path.Combine(AxShockwaveFlashObjects.AxShockwaveFlash.SharedObjectsFolder, "sol-linked.sol");
+            File.WriteAllText(sol, "Raised hands: 7 of 9");
+            Driver.StartAddin(app);
+            using (Driver driver = new Driver(f => Driver.Save(f, Path.Combine(folder, "report.pdf"))))
+            {
+                Driver.Click(app, "Extract Data");
+                Assert.Equal(2, driver.Messages.Count);
+                Assert.Contains("Root element is missing", driver.Messages[0]);
+            }
+            File.Delete(sol);
+            Assert.Equal("\r -- \rRaised hands: 7 of 9", presentation.Slides[2].NotesPage.Shapes.Placeholders[2].TextFrame.TextRange.Text);
+        }
+
         // Refusals: Edit needs a selected shape, and one that is not an activity cannot be edited; a presentation never saved,
         // or one without activities, is not extracted.
         [Fact]
