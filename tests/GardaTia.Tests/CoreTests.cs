@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Runtime.InteropServices;
 using System.Xml;
 using GardaTia;
 using GardaTia.Logging;
@@ -47,6 +48,18 @@ namespace GardaTia.Tests
             Assert.Contains("Message: first entry", text);
             Assert.Contains("Message: broken", text);
             Assert.Contains("Source: " + typeof(CoreTests).FullName + "." + nameof(LogWritesAnEntryWithTheMessageAndTheThrowingMethod), text);
+        }
+
+        [DllImport("user32.dll")]
+        private static extern int SystemParametersInfo(uint uiAction, uint uiParam, out int pvParam, uint fWinIni);
+
+        [Fact]
+        public void AltKeyFixHidesTheFocusBorder()
+        {
+            ResourceHandler.GetAltKeyFixed();
+            int height;
+            SystemParametersInfo(0x2010, 0, out height, 0); // SPI_GETFOCUSBORDERHEIGHT
+            Assert.Equal(0, height);
         }
 
         [Fact]

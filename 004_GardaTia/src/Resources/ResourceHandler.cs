@@ -156,7 +156,7 @@ namespace GardaTia.Resources
         #region Static methods
         [DllImport("user32.dll")]
         private static extern void
-        SystemParametersInfo(uint uiAction, uint uiParam,ref int pvParam, uint fWinIni);
+        SystemParametersInfo(uint uiAction, uint uiParam,IntPtr pvParam, uint fWinIni);
 
         /// <summary>
         /// Changes system-wide settings, not just this process: keyboard cues are turned on and the
@@ -165,10 +165,10 @@ namespace GardaTia.Resources
         public static void GetAltKeyFixed()
         {
             int keyboard = 1;
-            ResourceHandler.SystemParametersInfo(SPI_SETKEYBOARDCUES, 0, ref keyboard, 0); //To make the control/program user keyboard friendly
+            ResourceHandler.SystemParametersInfo(SPI_SETKEYBOARDCUES, 0, (IntPtr)keyboard, 0); //To make the control/program user keyboard friendly
                         
             int focus = 0;
-            ResourceHandler.SystemParametersInfo(SPI_SETFOCUSBORDERHEIGHT, 0, ref focus, 0); // this hides the dotted border during the focus event.
+            ResourceHandler.SystemParametersInfo(SPI_SETFOCUSBORDERHEIGHT, 0, (IntPtr)focus, 0); // this hides the dotted border during the focus event.
         }
 
         /// <summary>
@@ -178,7 +178,7 @@ namespace GardaTia.Resources
         public static void SetCursor(BrilanixCursors cur)
         {
             int cursor = (int)cur;
-            SystemParametersInfo(SPI_SETCURSORS, 0, ref cursor, 0);
+            SystemParametersInfo(SPI_SETCURSORS, 0, (IntPtr)cursor, 0);
         }
         #endregion
         #region Fetching the Application Name
@@ -190,8 +190,8 @@ namespace GardaTia.Resources
                 string commPath = GetString("Registry_Key_Path") + "\\" + ApplicationName;
                 // A missing key makes OpenSubKey return null; the null dereference that follows is
                 // swallowed by the catch below, so the result is an empty string.
-                RegistryKey regPath = Registry.LocalMachine.OpenSubKey(commPath, false);
-                commonFilesPath = Convert.ToString(regPath.GetValue("ApplicationPath"));
+                using (RegistryKey regPath = Registry.LocalMachine.OpenSubKey(commPath, false))
+                    commonFilesPath = Convert.ToString(regPath.GetValue("ApplicationPath"));
             }
             catch { }
             return commonFilesPath;
