@@ -10,8 +10,8 @@ namespace GardaTia.XmlManager
 
 		public static bool EncryptXML(string pstrFilePath)
 		{
-			StreamReader xmlFile;
-			StreamWriter enXmlFile;
+			StreamReader xmlFile = null;
+			StreamWriter enXmlFile = null;
 			string xmlFileData = string.Empty;
 			string encrXmlFileData = string.Empty;
 
@@ -32,17 +32,18 @@ namespace GardaTia.XmlManager
 					// Close Xml file
 					xmlFile.Close();
 
-					// Delete the original file
-					File.Delete(pstrFilePath);
-
-					// Create a new encrypted file
-					enXmlFile = File.CreateText(pstrFilePath);
+					// Create a new encrypted file beside the original
+					enXmlFile = File.CreateText(pstrFilePath + ".tmp");
 
 					// Write the encrypted data to the file
 					enXmlFile.Write(encrXmlFileData);
 
 					// Close Xml file
 					enXmlFile.Close();
+
+					// Delete the original file and put the encrypted one in its place
+					File.Delete(pstrFilePath);
+					File.Move(pstrFilePath + ".tmp", pstrFilePath);
 				}
 
 				return true;
@@ -53,6 +54,11 @@ namespace GardaTia.XmlManager
 			}
 			finally
 			{
+				if (xmlFile != null)
+					xmlFile.Close();
+				if (enXmlFile != null)
+					enXmlFile.Close();
+
 				GC.Collect();
 			}
 		}
@@ -99,8 +105,8 @@ namespace GardaTia.XmlManager
 
 		public static bool DecryptXML(string pstrFilePath)
 		{
-			StreamReader se_xmlFile;
-			StreamWriter de_xmlFile;
+			StreamReader se_xmlFile = null;
+			StreamWriter de_xmlFile = null;
 			string se_xmlFileData = string.Empty;
 			string de_xmlFileData = string.Empty;
 
@@ -120,17 +126,18 @@ namespace GardaTia.XmlManager
 					// Close Xml file
 					se_xmlFile.Close();
 
-					// Delete the encrypted file
-					File.Delete(pstrFilePath);
-
-					// Create the decrypted file
-					de_xmlFile = File.CreateText(pstrFilePath);
+					// Create the decrypted file beside the encrypted one
+					de_xmlFile = File.CreateText(pstrFilePath + ".tmp");
 
 					// Write the decrypted data to the file
 					de_xmlFile.Write(de_xmlFileData);
 
 					// Close Xml file
 					de_xmlFile.Close();
+
+					// Delete the encrypted file and put the decrypted one in its place
+					File.Delete(pstrFilePath);
+					File.Move(pstrFilePath + ".tmp", pstrFilePath);
 				}
 
 				return true;
@@ -138,6 +145,13 @@ namespace GardaTia.XmlManager
 			catch (Exception)
 			{
 				return false;
+			}
+			finally
+			{
+				if (se_xmlFile != null)
+					se_xmlFile.Close();
+				if (de_xmlFile != null)
+					de_xmlFile.Close();
 			}
 		}
 
