@@ -39,8 +39,8 @@ cd "$dir"
 # so a file that is tested that way gets a link of that name to its path (as c:\IPAddress.txt).
 mkdir -p C:/Temp c:/ybtemp Macromed/Flash/FlashPlayerTrust
 PATH="$dir:$PATH" MONO_IOMAP=all mono "$repo/stubs/InstallUtil/bin/Debug/InstallUtil.exe" "/target=$dir/" AddinSetupCustomAction.dll
-# The custom action rolls back what failed and ends well all the same: without the core pack's
-# trial licence the install has failed.
+# The custom action does not read how prm ended: without the core pack's trial licence the install
+# has failed.
 [ -f /usr/share/YawnBuster/Interactivities/YBEAB.lic ] || { echo "install.sh: the setup's custom action installed no core pack" >&2; exit 1; }
 # The launcher's settings file, which prm installed.
 [ ! -f C:/Temp/YBSettings.xml ] || ln -sf C:/Temp/YBSettings.xml 'C:\Temp\YBSettings.xml'

@@ -181,7 +181,7 @@ namespace AddinSetupCustomAction
             base.Install(stateSaver);
             // Install path passed in as custom action data. It is stored in the registry, used as
             // the working directory for prm and as the source of the copied files. If it is null,
-            // SetValue throws and the catch below rolls back.
+            // SetValue throws and the install fails.
             string prmstr = Context.Parameters["target"];
             try
             {
@@ -240,7 +240,7 @@ namespace AddinSetupCustomAction
                             //Ensure Flash Install
                             if (!(detectFlash()))
                             {
-                                base.Rollback(stateSaver);
+                                throw new System.Configuration.Install.InstallException("Flash not found");
                             }
 
                             //Copy required files to System folder (cmbuild)
@@ -279,22 +279,26 @@ namespace AddinSetupCustomAction
                         }
                         else
                         {
-                            base.Rollback(stateSaver);
+                            throw new System.Configuration.Install.InstallException("Programs not closed");
                         }
+                    }
+                    else
+                    {
+                        throw new System.Configuration.Install.InstallException("CAPICOM not registered");
                     }
                 }
                 else
                 {
                     LogManager.Log("Install Error:User is not admin user.");
-                    base.Rollback(stateSaver);
+                    throw new System.Configuration.Install.InstallException("User is not admin user");
                 }
             }
             catch (Exception ex)
             {
-                // Any exception in the steps above is logged and turned into a rollback instead of
-                // being passed to the installer.
+                // Any exception in the steps above is logged and passed on, so the installer rolls
+                // back and reports the failure.
                 LogManager.Log(ex);
-                base.Rollback(stateSaver);
+                throw;
             }
         }
 
@@ -659,7 +663,7 @@ namespace AddinSetupCustomAction
             bool blnFlag = principle.IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator);
             if (!blnFlag)
             {
-                // The user sees this message here; callers only log and roll back.
+                // The user sees this message here; callers only log and fail.
                 string message = ResourceHandler.GetString("AUTHENTICATION_ISSUE");
                 string title = ResourceHandler.ApplicationName;
                 //Display the error message

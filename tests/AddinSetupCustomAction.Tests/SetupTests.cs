@@ -1,9 +1,12 @@
 using System;
+using System.Collections;
+using System.Configuration.Install;
 using System.Diagnostics;
 using System.IO;
 using System.Threading;
 using System.Xml;
 using Microsoft.Win32;
+using GardaTia.Tests;
 using Xunit;
 
 // The setup's custom action as the README's commands run it: setup/install.sh lays the install
@@ -68,5 +71,27 @@ public class SetupTests : IDisposable
         }
         Assert.False(Directory.Exists(_dir));
         Assert.False(File.Exists(AllUsers + "/AssemblyInfo.xml"));
+    }
+
+    [Fact]
+    public void InstallThatFailsOrIsCancelledEndsAsAFailure()
+    {
+        // RegSvr32, which the custom action starts, is found on the PATH, as in the install folder.
+        Environment.SetEnvironmentVariable("PATH", Repo + "/stubs/RegSvr32:" + Environment.GetEnvironmentVariable("PATH"));
+        Directory.CreateDirectory(_dir);
+        // A step fails: the install folder holds no install image to copy di_Blowfish.dll from.
+        Assert.Equal(1, Run("mono", Repo + "/stubs/InstallUtil/bin/Debug/InstallUtil.exe /target=" + _dir + "/ " + Repo + "/001_AddinSetupCustomAction/src/bin/Debug/AddinSetupCustomAction.dll"));
+
+        // PowerPoint is open (the stand-in, run by a copy of Mono named POWERPNT as the install
+        // lays it) and the prompt to close it is closed without Try Again.
+        Run("cp", "/usr/bin/mono " + _dir + "/POWERPNT");
+        using (Process powerpnt = Process.Start(_dir + "/POWERPNT", Repo + "/stubs/powerpnt/bin/Debug/powerpnt.exe"))
+        using (new Driver(f => { f.Close(); return true; }))
+        {
+            AddinSetupCustomAction.AddinSetupCustomAction setup = new AddinSetupCustomAction.AddinSetupCustomAction();
+            setup.Context = new InstallContext(null, new[] { "target=" + _dir + "/" });
+            try { Assert.Throws<InstallException>(() => setup.Install(new Hashtable())); }
+            finally { powerpnt.Kill(); }
+        }
     }
 }
