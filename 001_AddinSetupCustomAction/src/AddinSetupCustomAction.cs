@@ -454,11 +454,15 @@ namespace AddinSetupCustomAction
                         throw new System.Configuration.Install.InstallException("Programs not closed");
                     }
                 }
+                else
+                {
+                    throw new System.Configuration.Install.InstallException("CAPICOM not registered");
+                }
             }
             else
             {
                 LogManager.Log("Uninstall Error:User is not admin user.");
-                base.Rollback(savedState);
+                throw new System.Configuration.Install.InstallException("User is not admin user");
             }
         }
 
