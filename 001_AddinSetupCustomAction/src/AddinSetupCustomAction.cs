@@ -469,9 +469,10 @@ namespace AddinSetupCustomAction
         private bool OnlyEssentialPresent()
         {
             bool status = false;
+            RegistryKey rKeyHLM = null;
             try
             {
-                RegistryKey rKeyHLM = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Northwind Software\" + ResourceHandler.ApplicationName);
+                rKeyHLM = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Northwind Software\" + ResourceHandler.ApplicationName);
                 if (rKeyHLM != null)
                 {
                     string packmetadataPath = (string)rKeyHLM.GetValue("IMPackMetaDataPath");
@@ -492,13 +493,17 @@ namespace AddinSetupCustomAction
                     {
                         status = false;
                     }
-                    rKeyHLM.Close();
                 }
             }
             catch (Exception ex)
             {
                 LogManager.Log(ex);
                 status = false;
+            }
+            finally
+            {
+                if (rKeyHLM != null)
+                    rKeyHLM.Close();
             }
             return status;
         }
