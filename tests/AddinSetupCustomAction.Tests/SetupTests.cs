@@ -3,6 +3,7 @@ using System.Collections;
 using System.Configuration.Install;
 using System.Diagnostics;
 using System.IO;
+using System.Reflection;
 using System.Threading;
 using System.Xml;
 using Microsoft.Win32;
@@ -37,6 +38,12 @@ public class SetupTests : IDisposable
     {
         try { Run("rm", "-rf " + _dir); Run(Repo + "/tests/Shared/install.sh", ""); }
         finally { _lock.Dispose(); File.Delete(LockFile); }
+        // Mono keeps the registry keys that this process has read (the suite reads the setup's key
+        // when the custom action runs here) in memory: it forgets them, to read what the next
+        // install writes.
+        Type handlers = typeof(object).Assembly.GetType("Microsoft.Win32.KeyHandler");
+        foreach (string field in new[] { "key_to_handler", "dir_to_handler" })
+            ((Hashtable)handlers.GetField(field, BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Clear();
     }
 
     static int Run(string program, string arguments)
