@@ -296,8 +296,8 @@ Public Class ActivationWizard
             messageString = Utils.GetStringForBrilanix("Software_Core_Pack_Screen_Display_Name")
         End If
 
-        ' If Item is selected change to unselect then select it back
-        If StrComp(CStr(clbPackList.Items(nCorePackIndex)), _
+        ' If Item is selected change to unselect then select it back. An empty list has no item 0.
+        If clbPackList.Items.Count <> 0 AndAlso StrComp(CStr(clbPackList.Items(nCorePackIndex)), _
                    messageString, _
                    CompareMethod.Binary) = 0 Then
             If clbPackList.GetItemChecked(nCorePackIndex) = False Then

@@ -64,6 +64,31 @@ Public Class WizardTests
         End Using
     End Sub
 
+    ' A resumed request opens on the response page with the pack list still empty: focus leaves
+    ' that list, shown here, without an error and without asking to close.
+    <Fact>
+    Public Sub LeavingTheEmptyPackListOfAResumedRequest()
+        Install(5)
+        Using driver As New Driver()
+            Dim w As New ActivationWizard()
+            w.Show()
+            ToRequest(w, False)
+            w.Dispose()
+            w = New ActivationWizard()
+            w.Show()
+            Assert.Empty(w.clbPackList.Items)
+            w.grpPackSelect.Visible = True
+            w.clbPackList.Focus()
+            Application.DoEvents()
+            Assert.True(w.clbPackList.Focused)
+            w.btnNext2.Focus()
+            Application.DoEvents()
+            Assert.True(w.btnNext2.Focused)
+            Assert.Equal({Utils.GetString("WARNING_ACT")}, driver.Messages)
+            w.Dispose()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub DeactivationWithNoActivatedPackSaysSoAndCloses()
         Install(5)
