@@ -226,11 +226,10 @@ namespace GardaTia
                 string UID = Guid.NewGuid().ToString();
                 ((XmlElement)tcMain.XmlData).SetAttribute("solname", UID);
 
-                // The settings travel as the ASCII bytes of the XML, Base64-encoded and wrapped in
-                // "$$YB" and "YB$$" markers. For example, "<a/>" becomes "PGEvPg==", which is
-                // written as "$$YBPGEvPg==YB$$". Characters outside ASCII do not survive this step
-                // unchanged.
-                byte[] B64 = System.Text.Encoding.ASCII.GetBytes(tcMain.XmlData.OuterXml);
+                // The settings travel as the UTF-8 bytes of the XML, the movie's text encoding,
+                // Base64-encoded and wrapped in "$$YB" and "YB$$" markers. For example, "<a/>"
+                // becomes "PGEvPg==", which is written as "$$YBPGEvPg==YB$$".
+                byte[] B64 = System.Text.Encoding.UTF8.GetBytes(tcMain.XmlData.OuterXml);
                 string encodedStr = Convert.ToBase64String(B64);
                 string str = "$$YB" + encodedStr + "YB$$";
                 writer.Write(str);
@@ -425,7 +424,7 @@ namespace GardaTia
                     ((XmlElement)tcMain.XmlData).SetAttribute("license", ResourceHandler.SetupTypes.FullTrial.ToString());
                 }
 
-                byte[] B64 = System.Text.Encoding.ASCII.GetBytes(tcMain.XmlData.OuterXml);
+                byte[] B64 = System.Text.Encoding.UTF8.GetBytes(tcMain.XmlData.OuterXml);
                 string encodedStr = Convert.ToBase64String(B64);
                 string str = "$$YB" + encodedStr + "YB$$";
                 writer.Write(str);
@@ -509,7 +508,7 @@ namespace GardaTia
                 {
                     ((XmlElement)tcMain.XmlData).SetAttribute("license", ResourceHandler.SetupTypes.FullTrial.ToString());
                 }
-                byte[] B64 = System.Text.Encoding.ASCII.GetBytes(tcMain.XmlData.OuterXml);
+                byte[] B64 = System.Text.Encoding.UTF8.GetBytes(tcMain.XmlData.OuterXml);
                 string encodedStr = Convert.ToBase64String(B64);
                 string str = "$$YB" + encodedStr + "YB$$";
                 xmlWrtr.Write(str);

@@ -34,14 +34,15 @@ namespace GardaTia.DataExtraction.Tests
             return app.Presentations.Open(file);
         }
 
-        // Edit: the settings are read back from the embedded movie, the customisation form opens
-        // with them, and OK gives the shape a rebuilt movie with the same settings.
+        // Edit: the settings, here with a letter outside ASCII, are read back from the embedded
+        // movie, the customisation form opens with them, and OK gives the shape a rebuilt movie
+        // with the same settings.
         [Fact]
         public void EditRebuildsTheSelectedActivityFromItsSettings()
         {
             Setup.Install();
             ApplicationClass app = new ApplicationClass();
-            Presentation presentation = SavedPresentation(app, Setup.Publish("Name the largest ocean.", "sol-edit"));
+            Presentation presentation = SavedPresentation(app, Setup.Publish("Name the largest océan.", "sol-edit"));
             Driver.StartAddin(app);
             Shape shape = presentation.Slides[1].Shapes[1];
             shape.Select();
@@ -64,13 +65,13 @@ namespace GardaTia.DataExtraction.Tests
                 Assert.Equal(new[] { "frmTrialBelrivo", "frmProperties" }, driver.Forms);
                 Assert.Empty(driver.Messages);
             }
-            Assert.StartsWith("Name the largest ocean.", question);
+            Assert.StartsWith("Name the largest océan.", question);
 
             ShockwaveFlash flash = (ShockwaveFlash)shape.OLEFormat.Object;
             Assert.True(flash.EmbedMovie);
             Assert.Equal("Raise Hands$" + Path.GetFileNameWithoutExtension(flash.Movie), flash.SWRemote);
             XmlNode activity = GardaTia.Swf.swfManager.ReadXml(flash.Movie);
-            Assert.StartsWith("Name the largest ocean.", activity.SelectSingleNode("//Question").InnerText);
+            Assert.StartsWith("Name the largest océan.", activity.SelectSingleNode("//Question").InnerText);
             Assert.NotEqual("sol-edit", activity.Attributes["solname"].Value);
             Assert.Equal(MsoTriState.msoFalse, presentation.Saved);
         }

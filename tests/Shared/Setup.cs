@@ -83,7 +83,7 @@ namespace GardaTia.Tests
                 .Replace("mode=\"Edit\"", "mode=\"Publish\" solname=\"" + solname + "\"");
             xml = xml.Substring(xml.IndexOf("<Activity", StringComparison.Ordinal));
             string data = Path.Combine(NewFolder(), "data");
-            File.WriteAllText(data, "$$YB" + Convert.ToBase64String(Encoding.ASCII.GetBytes(xml)) + "YB$$");
+            File.WriteAllText(data, "$$YB" + Convert.ToBase64String(Encoding.UTF8.GetBytes(xml)) + "YB$$");
             GardaTia.Swf.swfManager.OutPutFile = Path.Combine(Path.GetDirectoryName(data), Guid.NewGuid() + ".swf");
             GardaTia.Swf.swfManager.WriteXml(Path.Combine(ResourceHandler.CommonPath, "Activities", Core, "Binaries", "Raise Hands.swf"), data);
             return GardaTia.Swf.swfManager.OutPutFile;

@@ -72,7 +72,7 @@ namespace GardaTia.Swf
 			start += 4;
 			int end = movie.IndexOf("YB$$", start, StringComparison.Ordinal);
 			XmlDocument doc = new XmlDocument();
-			doc.LoadXml(Encoding.ASCII.GetString(Convert.FromBase64String(movie.Substring(start, end - start))));
+			doc.LoadXml(Encoding.UTF8.GetString(Convert.FromBase64String(movie.Substring(start, end - start))));
 			return doc.DocumentElement;
 		}
 
