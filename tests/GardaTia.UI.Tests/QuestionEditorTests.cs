@@ -124,6 +124,13 @@ namespace GardaTia.UI.Tests
             Find<Button>(editor, "btnCancel").PerformClick();
         }
 
+        // The delete button of the second choice's row.
+        static void DeleteSecondChoice(Form editor)
+        {
+            foreach (Control c in Find<Panel>(editor, "pnlChoices").Controls[1].Controls)
+                if (c is Button) ((Button)c).PerformClick();
+        }
+
         [Theory]
         [InlineData("Multiple Choice Question", "A=1;B=0", "A$$||$$B", "1$$||$$0")]
         [InlineData("Multiple Choice Question", "$5=1;10|=0", "$5$$||$$10|", "1$$||$$0")]
@@ -187,9 +194,7 @@ namespace GardaTia.UI.Tests
             Run("btnEdit", editor =>
             {
                 // Deleting a row writes the question at once; Cancel puts the stored one back.
-                Control row = Find<Panel>(editor, "pnlChoices").Controls[1];
-                foreach (Control c in row.Controls)
-                    if (c is Button) ((Button)c).PerformClick();
+                DeleteSecondChoice(editor);
                 Assert.Equal("A", setting.ChildNodes[0].ChildNodes[1].Value);
                 Cancel(editor);
             });
@@ -203,9 +208,7 @@ namespace GardaTia.UI.Tests
             ((ListView)list.Controls.Find("lvQuestions", true)[0]).Items[0].Selected = true;
             Run("btnEdit", editor =>
             {
-                Control row = Find<Panel>(editor, "pnlChoices").Controls[1];
-                foreach (Control c in row.Controls)
-                    if (c is Button) ((Button)c).PerformClick();
+                DeleteSecondChoice(editor);
                 Question(editor).QuestionText = "";
                 Find<Button>(editor, "btnOk").PerformClick();
                 // Then the close box, which on Windows closes a dialog with the result Cancel.
