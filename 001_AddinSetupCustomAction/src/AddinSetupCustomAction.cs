@@ -313,12 +313,12 @@ namespace AddinSetupCustomAction
             try
             {
                 string sysPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.System);
-                string regsvrException = Path.Combine(sysPath, "RegSvr32.exe");
+                string regsvrPath = Path.Combine(sysPath, "RegSvr32.exe");
                 string regCapicom = Path.Combine(sysPath, "CAPICOM.dll");
                 ProcessStartInfo procRunRegSvr = new ProcessStartInfo();
                 Process processRunRegSvr = new Process();
                 //Registration process
-                procRunRegSvr.FileName = regsvrException;
+                procRunRegSvr.FileName = regsvrPath;
                 // /s stops regsvr32 from showing its result dialog.
                 procRunRegSvr.Arguments = regCapicom + " /s";//for silent install
 
