@@ -255,8 +255,7 @@ namespace AddinSetupCustomAction
                             processStartInfo.FileName = "prm";
                             // Quotes keep a pack name with spaces as one argument: a name Core
                             // Pack gives i "Core Pack".
-                            string arg_str = "i " + "\"" + strCorePackName + "\"";
-                            processStartInfo.Arguments = arg_str;
+                            processStartInfo.Arguments = "i " + "\"" + strCorePackName + "\"";
                             processStartInfo.WorkingDirectory = prmstr;
                             processStartInfo.WindowStyle= System.Diagnostics.ProcessWindowStyle.Normal;
                             processStartInfo.CreateNoWindow = false;
@@ -426,8 +425,7 @@ namespace AddinSetupCustomAction
                         // is still activated. Same lookup rule as in Install.
                         ProcessStartInfo processStartInfo = new ProcessStartInfo();
                         processStartInfo.FileName = "prm";
-                        string arg_str = "u " + "\"" + strProductName + "\"";
-                        processStartInfo.Arguments = arg_str;
+                        processStartInfo.Arguments = "u " + "\"" + strProductName + "\"";
                         processStartInfo.WorkingDirectory = prmstr;
                         processStartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Normal;
                         processStartInfo.CreateNoWindow = false;
