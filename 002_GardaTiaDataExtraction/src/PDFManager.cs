@@ -72,9 +72,9 @@ namespace GardaTia.DataExtraction
                     }
                     else
                     {
-                        foreach (SlideNote xmlDoc in _noteList)
+                        foreach (SlideNote note in _noteList)
                         {
-                            notesText = xmlDoc.NoteText;
+                            notesText = note.NoteText;
                             // Notes without text still get their own page, so page numbers keep
                             // matching the activities.
                             if (String.IsNullOrEmpty(notesText))
