@@ -271,13 +271,13 @@ namespace GardaTia.DataExtraction
                 throw new ArgumentException("Object must be serializable.");
             }
 
-            BinaryFormatter serializationStream = new BinaryFormatter();
+            BinaryFormatter formatter = new BinaryFormatter();
             MemoryStream memoryStreamForSerialise = new MemoryStream();
 
-            serializationStream.Serialize(memoryStreamForSerialise, cloneThis);
+            formatter.Serialize(memoryStreamForSerialise, cloneThis);
             memoryStreamForSerialise.Flush();
             memoryStreamForSerialise.Position = 0;
-            return serializationStream.Deserialize(memoryStreamForSerialise);
+            return formatter.Deserialize(memoryStreamForSerialise);
         }
 
         #endregion
