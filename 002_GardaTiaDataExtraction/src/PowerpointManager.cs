@@ -134,7 +134,7 @@ namespace GardaTia.DataExtraction
                 // Stays null when the clipboard holds no data object or no "Office Drawing Shape
                 // Format" entry. The length check further down then throws, and the outer catch
                 // reports it.
-                byte[] actsDesigned = null;
+                byte[] shapeBytes = null;
                 if (Clipboard.GetDataObject() != null)
                 {
                     // FileMode.CreateNew fails if the file already exists, so any earlier
@@ -151,8 +151,8 @@ namespace GardaTia.DataExtraction
                         if (Clipboard.ContainsData("Office Drawing Shape Format"))
                         {
                             MemoryStream clp = (MemoryStream)Clipboard.GetData("Office Drawing Shape Format");
-                            actsDesigned = clp.ToArray();
-                            bw.Write(actsDesigned);
+                            shapeBytes = clp.ToArray();
+                            bw.Write(shapeBytes);
                         }
 
                     }
@@ -179,7 +179,7 @@ namespace GardaTia.DataExtraction
                 slideId = slideWorkingOn.SlideNumber;
                 // A shape payload larger than 7168 bytes goes through the movie extraction route.
                 // A smaller one has its movie file copied from beside the presentation.
-                if (actsDesigned.Length > 7168)
+                if (shapeBytes.Length > 7168)
                 {
                     // Logic to retrieve based on movie
                     swfFullPath = swfManager.ExtractFlash();
