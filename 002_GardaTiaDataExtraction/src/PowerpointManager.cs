@@ -312,16 +312,13 @@ namespace GardaTia.DataExtraction
             PresentationPath = presentationPath;
             XmlNode xmlDoc;
             string datePostfix = string.Empty;
-            string slideNoteText = string.Empty;
-            Shape sldNoteShape;
             SlideNote slideNote = null;
             _noteList = new ArrayList();
             int numberOfActivities = 0;
             foreach (var activity in _activities)
             {
                 slideNote = new SlideNote();
-                sldNoteShape = activity.Value;
-                slideNote.Slide = sldNoteShape.Parent as Slide;
+                slideNote.Slide = activity.Value.Parent as Slide;
 
                 xmlDoc = readActivityXMLFromSWF(activity);
                 var guId = getGuid(xmlDoc);
@@ -333,8 +330,7 @@ namespace GardaTia.DataExtraction
                     _smartFlash = new SmartFlashForm();
                     _smartFlash.SOLNAME = guId;
                     _smartFlash.ShowDialog();
-                    slideNoteText = _smartFlash.SOLDATA;
-                    slideNote.NoteText = slideNoteText;
+                    slideNote.NoteText = _smartFlash.SOLDATA;
                     _noteList.Add(slideNote);
                     _smartFlash.Dispose();
                     _smartFlash = null;
