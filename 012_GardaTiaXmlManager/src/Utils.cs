@@ -63,7 +63,7 @@ namespace GardaTia.XmlManager
 			}
 		}
 
-		private static string EncryptActivityXML(string pstrEncryptedData)
+		private static string EncryptActivityXML(string pstrXmlData)
 		{
 			CAPICOM.EncryptedData objEncryptedData = null;
 			string encryptedData = string.Empty;
@@ -81,7 +81,7 @@ namespace GardaTia.XmlManager
 					objEncryptedData.Algorithm.KeyLength = CAPICOM.CAPICOM_ENCRYPTION_KEY_LENGTH.CAPICOM_ENCRYPTION_KEY_LENGTH_40_BITS;
 
 					// Set the data to encrypt
-					objEncryptedData.Content = pstrEncryptedData;
+					objEncryptedData.Content = pstrXmlData;
 
 					// Set the encryption password
 					objEncryptedData.SetSecret(ENCRYPTION_PASSWORD, CAPICOM.CAPICOM_SECRET_TYPE.CAPICOM_SECRET_PASSWORD);
