@@ -44,10 +44,10 @@ namespace DaldeLin
             ApplicationClass Application = null;
             try
             {
-                string zipFile = pptFolderPath + @"\" + pptFileName;
+                string pptFile = pptFolderPath + @"\" + pptFileName;
                 string outPath = zipFolderPath + @"\" + zipFileName;
 
-                if (File.Exists(zipFile))
+                if (File.Exists(pptFile))
                 {
                     // The presentation is only opened and customized when the flag is false;
                     // otherwise the folder is zipped as it stands.
@@ -55,7 +55,7 @@ namespace DaldeLin
                     {
                         _activePresentationPath = ActivePresentationPath;
                         Application = new ApplicationClass();
-                        presentation1 = Application.Presentations.OpenOld(zipFile, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse);
+                        presentation1 = Application.Presentations.OpenOld(pptFile, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse);
                         foreach (Slide SlideEach in presentation1.Slides)
                         {
                             int shpCount = SlideEach.Shapes.Count;
