@@ -296,7 +296,7 @@ namespace DaldeLin
         /// Only files directly in the folder are packed, without subfolders, each stored under its
         /// bare file name with the current time.
         /// </summary>
-        private bool ZipDir(ZipOutputStream strmZipOutputStream, string SourceFolderPath, string zipFolderPath)
+        private bool ZipDir(ZipOutputStream strmZipOutputStream, string SourceFolderPath, string zipFilePath)
         {
 
             int sIndex = 0;
@@ -316,14 +316,14 @@ namespace DaldeLin
                 fileList = Directory.GetFiles(SourceFolderPath);
                 foreach (string file in fileList)
                 {
-                    if (string.Equals(Path.GetFullPath(file), Path.GetFullPath(zipFolderPath.Replace('\\', Path.DirectorySeparatorChar)), StringComparison.OrdinalIgnoreCase))
+                    if (string.Equals(Path.GetFullPath(file), Path.GetFullPath(zipFilePath.Replace('\\', Path.DirectorySeparatorChar)), StringComparison.OrdinalIgnoreCase))
                         continue;
                     fs = File.OpenRead(file);
                     // The whole file is loaded into memory to compute the CRC before writing the
                     // entry, so very large files need matching memory; a file over 2 GB fails the
                     // array allocation.
                     buffer = new byte[fs.Length];
-                    serverPathLength = zipFolderPath.Length;
+                    serverPathLength = zipFilePath.Length;
                     tempFileName = file;
                     fs.Read(buffer, 0, buffer.Length);
 
