@@ -25,7 +25,7 @@ namespace DaldeLin
         string _activityName = string.Empty;
         string _activePresentationPath = string.Empty;
         KeyValuePair<ShockwaveFlashObjects.ShockwaveFlash, Microsoft.Office.Interop.PowerPoint.Shape> _activityToCustomize;
-        Presentation presentation1 = null;
+        Presentation presentation = null;
         string gShapeName = string.Empty;
         string gActivityName = string.Empty;
         string gPicName = string.Empty;
@@ -55,8 +55,8 @@ namespace DaldeLin
                     {
                         _activePresentationPath = ActivePresentationPath;
                         Application = new ApplicationClass();
-                        presentation1 = Application.Presentations.OpenOld(pptFile, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse);
-                        foreach (Slide SlideEach in presentation1.Slides)
+                        presentation = Application.Presentations.OpenOld(pptFile, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse);
+                        foreach (Slide SlideEach in presentation.Slides)
                         {
                             int shpCount = SlideEach.Shapes.Count;
                             foreach (Microsoft.Office.Interop.PowerPoint.Shape shape in SlideEach.Shapes)
@@ -102,15 +102,15 @@ namespace DaldeLin
                         }
                         // Saving must happen before zipping so the embedded movie settings are
                         // part of the packed file.
-                        presentation1.Save();
-                        presentation1.Close();
+                        presentation.Save();
+                        presentation.Close();
                     }
                     // The archive path may lie inside the source folder; ZipDir then leaves the
                     // half-written zip out of its entries.
-                    ZipOutputStream zip1 = new ZipOutputStream(File.Create(outPath));
-                    status = ZipDir(zip1, pptFolderPath, outPath);
-                    zip1.Finish();
-                    zip1.Close();
+                    ZipOutputStream zipStream = new ZipOutputStream(File.Create(outPath));
+                    status = ZipDir(zipStream, pptFolderPath, outPath);
+                    zipStream.Finish();
+                    zipStream.Close();
                 }
                 else
                 {
