@@ -144,7 +144,7 @@ namespace DaldeLin
             {
                 ShockwaveFlashObjects.ShockwaveFlash shckwav = shock;
                 shape = _shp;
-                Microsoft.Office.Interop.PowerPoint.Shape GrpShapetemp = null;
+                Microsoft.Office.Interop.PowerPoint.Shape shapeFromGroup = null;
                 Cursor.Current = Cursors.WaitCursor;
                 Clipboard.Clear();
                 try
@@ -156,11 +156,11 @@ namespace DaldeLin
                     // PowerPoint refuses Copy on a shape that is part of a group, so this message
                     // is matched to fall back to ungrouping the parent group and copying the
                     // tagged Flash control found there; any other COM error is rethrown.
-                    string temp = "cannot perform this action on part of a group shape";
-                    if (ex.Message.ToLower().Contains(temp.ToLower()))
+                    string partOfGrp = "cannot perform this action on part of a group shape";
+                    if (ex.Message.ToLower().Contains(partOfGrp.ToLower()))
                     {
-                        GrpShapetemp = selectShapeFrmGroup(shape.ParentGroup);
-                        GrpShapetemp.Copy();
+                        shapeFromGroup = selectShapeFrmGroup(shape.ParentGroup);
+                        shapeFromGroup.Copy();
                         // The shapes are grouped again, in the group's place and under its name,
                         // so the slide's shapes stay as they are while they are gone through.
                         gshpRange.Group().Name = gShapeName;
@@ -223,8 +223,7 @@ namespace DaldeLin
                 {
                     // A new GUID name keeps each extracted movie unique, so File.Copy never
                     // collides with an earlier activity's file in the same folder.
-                    Guid myUniqueId = Guid.NewGuid();
-                    string swfFileName = myUniqueId + ".swf";
+                    string swfFileName = Guid.NewGuid() + ".swf";
                     // The 7168-byte threshold on the clipboard shape data is what decides whether
                     // the extracted movie is copied into the folder and embedded; smaller payloads
                     // leave the control's movie setting untouched.
@@ -257,7 +256,7 @@ namespace DaldeLin
         /// </summary>
         private Microsoft.Office.Interop.PowerPoint.Shape selectShapeFrmGroup(Microsoft.Office.Interop.PowerPoint.Shape grpShape)
         {
-            Microsoft.Office.Interop.PowerPoint.Shape shps = null;
+            Microsoft.Office.Interop.PowerPoint.Shape flashShape = null;
             if (grpShape.Type == Microsoft.Office.Core.MsoShapeType.msoGroup && grpShape.Name.Contains("YBGroup"))
             {
                 gShapeName = grpShape.Name;
@@ -276,7 +275,7 @@ namespace DaldeLin
                             // last one wins; if none match, null is returned and the caller's Copy
                             // throws, which is logged by the outer handler.
                             if (shock.Base != null && shock.Base.ToLower().Equals("brilanix"))
-                                shps = singleShape;
+                                flashShape = singleShape;
                         }
                     }
                     else
@@ -287,7 +286,7 @@ namespace DaldeLin
                         }
                     }
                 }
-                return shps;
+                return flashShape;
             }
             else
                 return grpShape;
