@@ -134,7 +134,7 @@ namespace GardaTia.DataExtraction
                 // Stays null when the clipboard holds no data object or no "Office Drawing Shape
                 // Format" entry. The length check further down then throws, and the outer catch
                 // reports it.
-                byte[] actsDesigned = null;
+                byte[] shapeBytes = null;
                 if (Clipboard.GetDataObject() != null)
                 {
                     // FileMode.CreateNew fails if the file already exists, so any earlier
@@ -151,8 +151,8 @@ namespace GardaTia.DataExtraction
                         if (Clipboard.ContainsData("Office Drawing Shape Format"))
                         {
                             MemoryStream clp = (MemoryStream)Clipboard.GetData("Office Drawing Shape Format");
-                            actsDesigned = clp.ToArray();
-                            bw.Write(actsDesigned);
+                            shapeBytes = clp.ToArray();
+                            bw.Write(shapeBytes);
                         }
 
                     }
@@ -179,7 +179,7 @@ namespace GardaTia.DataExtraction
                 slideId = slideWorkingOn.SlideNumber;
                 // A shape payload larger than 7168 bytes goes through the movie extraction route.
                 // A smaller one has its movie file copied from beside the presentation.
-                if (actsDesigned.Length > 7168)
+                if (shapeBytes.Length > 7168)
                 {
                     // Logic to retrieve based on movie
                     swfFullPath = swfManager.ExtractFlash();
@@ -271,13 +271,13 @@ namespace GardaTia.DataExtraction
                 throw new ArgumentException("Object must be serializable.");
             }
 
-            BinaryFormatter serializationStream = new BinaryFormatter();
+            BinaryFormatter formatter = new BinaryFormatter();
             MemoryStream memoryStreamForSerialise = new MemoryStream();
 
-            serializationStream.Serialize(memoryStreamForSerialise, cloneThis);
+            formatter.Serialize(memoryStreamForSerialise, cloneThis);
             memoryStreamForSerialise.Flush();
             memoryStreamForSerialise.Position = 0;
-            return serializationStream.Deserialize(memoryStreamForSerialise);
+            return formatter.Deserialize(memoryStreamForSerialise);
         }
 
         #endregion
@@ -312,16 +312,13 @@ namespace GardaTia.DataExtraction
             PresentationPath = presentationPath;
             XmlNode xmlDoc;
             string datePostfix = string.Empty;
-            string slideNoteText = string.Empty;
-            Shape sldNoteShape;
             SlideNote slideNote = null;
             _noteList = new ArrayList();
             int numberOfActivities = 0;
             foreach (var activity in _activities)
             {
                 slideNote = new SlideNote();
-                sldNoteShape = activity.Value;
-                slideNote.Slide = sldNoteShape.Parent as Slide;
+                slideNote.Slide = activity.Value.Parent as Slide;
 
                 xmlDoc = readActivityXMLFromSWF(activity);
                 var guId = getGuid(xmlDoc);
@@ -333,8 +330,7 @@ namespace GardaTia.DataExtraction
                     _smartFlash = new SmartFlashForm();
                     _smartFlash.SOLNAME = guId;
                     _smartFlash.ShowDialog();
-                    slideNoteText = _smartFlash.SOLDATA;
-                    slideNote.NoteText = slideNoteText;
+                    slideNote.NoteText = _smartFlash.SOLDATA;
                     _noteList.Add(slideNote);
                     _smartFlash.Dispose();
                     _smartFlash = null;

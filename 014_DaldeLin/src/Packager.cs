@@ -25,7 +25,7 @@ namespace DaldeLin
         string _activityName = string.Empty;
         string _activePresentationPath = string.Empty;
         KeyValuePair<ShockwaveFlashObjects.ShockwaveFlash, Microsoft.Office.Interop.PowerPoint.Shape> _activityToCustomize;
-        Presentation presentation1 = null;
+        Presentation presentation = null;
         string gShapeName = string.Empty;
         string gActivityName = string.Empty;
         string gPicName = string.Empty;
@@ -44,10 +44,10 @@ namespace DaldeLin
             ApplicationClass Application = null;
             try
             {
-                string zipFile = pptFolderPath + @"\" + pptFileName;
+                string pptFile = pptFolderPath + @"\" + pptFileName;
                 string outPath = zipFolderPath + @"\" + zipFileName;
 
-                if (File.Exists(zipFile))
+                if (File.Exists(pptFile))
                 {
                     // The presentation is only opened and customized when the flag is false;
                     // otherwise the folder is zipped as it stands.
@@ -55,8 +55,8 @@ namespace DaldeLin
                     {
                         _activePresentationPath = ActivePresentationPath;
                         Application = new ApplicationClass();
-                        presentation1 = Application.Presentations.OpenOld(zipFile, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse);
-                        foreach (Slide SlideEach in presentation1.Slides)
+                        presentation = Application.Presentations.OpenOld(pptFile, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse);
+                        foreach (Slide SlideEach in presentation.Slides)
                         {
                             int shpCount = SlideEach.Shapes.Count;
                             foreach (Microsoft.Office.Interop.PowerPoint.Shape shape in SlideEach.Shapes)
@@ -102,15 +102,15 @@ namespace DaldeLin
                         }
                         // Saving must happen before zipping so the embedded movie settings are
                         // part of the packed file.
-                        presentation1.Save();
-                        presentation1.Close();
+                        presentation.Save();
+                        presentation.Close();
                     }
                     // The archive path may lie inside the source folder; ZipDir then leaves the
                     // half-written zip out of its entries.
-                    ZipOutputStream zip1 = new ZipOutputStream(File.Create(outPath));
-                    status = ZipDir(zip1, pptFolderPath, outPath);
-                    zip1.Finish();
-                    zip1.Close();
+                    ZipOutputStream zipStream = new ZipOutputStream(File.Create(outPath));
+                    status = ZipDir(zipStream, pptFolderPath, outPath);
+                    zipStream.Finish();
+                    zipStream.Close();
                 }
                 else
                 {
@@ -144,7 +144,7 @@ namespace DaldeLin
             {
                 ShockwaveFlashObjects.ShockwaveFlash shckwav = shock;
                 shape = _shp;
-                Microsoft.Office.Interop.PowerPoint.Shape GrpShapetemp = null;
+                Microsoft.Office.Interop.PowerPoint.Shape shapeFromGroup = null;
                 Cursor.Current = Cursors.WaitCursor;
                 Clipboard.Clear();
                 try
@@ -156,11 +156,11 @@ namespace DaldeLin
                     // PowerPoint refuses Copy on a shape that is part of a group, so this message
                     // is matched to fall back to ungrouping the parent group and copying the
                     // tagged Flash control found there; any other COM error is rethrown.
-                    string temp = "cannot perform this action on part of a group shape";
-                    if (ex.Message.ToLower().Contains(temp.ToLower()))
+                    string partOfGrp = "cannot perform this action on part of a group shape";
+                    if (ex.Message.ToLower().Contains(partOfGrp.ToLower()))
                     {
-                        GrpShapetemp = selectShapeFrmGroup(shape.ParentGroup);
-                        GrpShapetemp.Copy();
+                        shapeFromGroup = selectShapeFrmGroup(shape.ParentGroup);
+                        shapeFromGroup.Copy();
                         // The shapes are grouped again, in the group's place and under its name,
                         // so the slide's shapes stay as they are while they are gone through.
                         gshpRange.Group().Name = gShapeName;
@@ -223,8 +223,7 @@ namespace DaldeLin
                 {
                     // A new GUID name keeps each extracted movie unique, so File.Copy never
                     // collides with an earlier activity's file in the same folder.
-                    Guid myUniqueId = Guid.NewGuid();
-                    string swfFileName = myUniqueId + ".swf";
+                    string swfFileName = Guid.NewGuid() + ".swf";
                     // The 7168-byte threshold on the clipboard shape data is what decides whether
                     // the extracted movie is copied into the folder and embedded; smaller payloads
                     // leave the control's movie setting untouched.
@@ -257,7 +256,7 @@ namespace DaldeLin
         /// </summary>
         private Microsoft.Office.Interop.PowerPoint.Shape selectShapeFrmGroup(Microsoft.Office.Interop.PowerPoint.Shape grpShape)
         {
-            Microsoft.Office.Interop.PowerPoint.Shape shps = null;
+            Microsoft.Office.Interop.PowerPoint.Shape flashShape = null;
             if (grpShape.Type == Microsoft.Office.Core.MsoShapeType.msoGroup && grpShape.Name.Contains("YBGroup"))
             {
                 gShapeName = grpShape.Name;
@@ -276,7 +275,7 @@ namespace DaldeLin
                             // last one wins; if none match, null is returned and the caller's Copy
                             // throws, which is logged by the outer handler.
                             if (shock.Base != null && shock.Base.ToLower().Equals("brilanix"))
-                                shps = singleShape;
+                                flashShape = singleShape;
                         }
                     }
                     else
@@ -287,7 +286,7 @@ namespace DaldeLin
                         }
                     }
                 }
-                return shps;
+                return flashShape;
             }
             else
                 return grpShape;
@@ -296,7 +295,7 @@ namespace DaldeLin
         /// Only files directly in the folder are packed, without subfolders, each stored under its
         /// bare file name with the current time.
         /// </summary>
-        private bool ZipDir(ZipOutputStream strmZipOutputStream, string SourceFolderPath, string zipFolderPath)
+        private bool ZipDir(ZipOutputStream strmZipOutputStream, string SourceFolderPath, string zipFilePath)
         {
 
             int sIndex = 0;
@@ -316,14 +315,14 @@ namespace DaldeLin
                 fileList = Directory.GetFiles(SourceFolderPath);
                 foreach (string file in fileList)
                 {
-                    if (string.Equals(Path.GetFullPath(file), Path.GetFullPath(zipFolderPath.Replace('\\', Path.DirectorySeparatorChar)), StringComparison.OrdinalIgnoreCase))
+                    if (string.Equals(Path.GetFullPath(file), Path.GetFullPath(zipFilePath.Replace('\\', Path.DirectorySeparatorChar)), StringComparison.OrdinalIgnoreCase))
                         continue;
                     fs = File.OpenRead(file);
                     // The whole file is loaded into memory to compute the CRC before writing the
                     // entry, so very large files need matching memory; a file over 2 GB fails the
                     // array allocation.
                     buffer = new byte[fs.Length];
-                    serverPathLength = zipFolderPath.Length;
+                    serverPathLength = zipFilePath.Length;
                     tempFileName = file;
                     fs.Read(buffer, 0, buffer.Length);
 
