@@ -4,13 +4,13 @@ using System.IO;
 using System.Text;
 using GardaTia.Resources;
 using GardaTia.Swf;
-using SFOPublisher.SFOData;
-using SFOPublisher.SFOIO;
-using SFOPublisher.SFOTags;
-using SFOPublisher.SFOUtility;
+using SWFPublisher.SWFData;
+using SWFPublisher.SWFIO;
+using SWFPublisher.SWFTags;
+using SWFPublisher.SWFUtility;
 using Xunit;
 
-namespace SFOPublisher.Tests
+namespace SWFPublisher.Tests
 {
     public class PublisherTests
     {
@@ -21,13 +21,13 @@ namespace SFOPublisher.Tests
             return Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ext);
         }
 
-        static SFO Read(string path, SFOManager manager)
+        static SWF Read(string path, SWFManager manager)
         {
             manager.ExportCharacterIDs = new ArrayList();
             manager.SWFTagsCollection = new ArrayList();
             manager.SWFSoundsTagsCollection = new ArrayList();
             using (Stream input = File.OpenRead(path))
-                return new SFOReader(input, manager).ReadSFO();
+                return new SWFReader(input, manager).ReadSWF();
         }
 
         [Fact]
@@ -41,9 +41,9 @@ namespace SFOPublisher.Tests
             swfManager.WriteXml(Path.GetFullPath(Template), data);
 
             Assert.Equal(xml, swfManager.ReadXml(swfManager.OutPutFile).OuterXml);
-            SFO movie = Read(swfManager.OutPutFile, new SFOManager());
+            SWF movie = Read(swfManager.OutPutFile, new SWFManager());
             Assert.Equal(new FileInfo(swfManager.OutPutFile).Length, movie.Header.FileSize);
-            Assert.Equal(0, ((SFOBaseTag)movie.Tags[movie.Tags.Count - 1]).TagCode);
+            Assert.Equal(0, ((SWFBaseTag)movie.Tags[movie.Tags.Count - 1]).TagCode);
         }
 
         [Fact]
@@ -51,33 +51,33 @@ namespace SFOPublisher.Tests
         {
             string image = TempFile(".jpg");
             File.WriteAllBytes(image, new byte[] { 0xFF, 0xD8, 1, 2, 3, 4, 5, 0xFF, 0xD9 });
-            SFOManager manager = new SFOManager();
+            SWFManager manager = new SWFManager();
             manager.FlashPath = Path.GetFullPath(Template);
             manager.PublishPath = TempFile(".swf");
             manager.ImagesCollection = new ArrayList { new DictionaryEntry("Background Image", image) };
 
             Assert.True(manager.Publish());
 
-            SFO before = Read(Template, new SFOManager());
-            SFOManager after = new SFOManager();
-            SFO published = Read(manager.PublishPath, after);
+            SWF before = Read(Template, new SWFManager());
+            SWFManager after = new SWFManager();
+            SWF published = Read(manager.PublishPath, after);
             Assert.Equal(new FileInfo(manager.PublishPath).Length, published.Header.FileSize);
             Assert.Equal(before.Tags.Count, published.Tags.Count);
-            SFOBaseTag replaced = (SFOBaseTag)((DictionaryEntry)after.SWFTagsCollection[0]).Value;
+            SWFBaseTag replaced = (SWFBaseTag)((DictionaryEntry)after.SWFTagsCollection[0]).Value;
             for (int i = 0; i < before.Tags.Count; i++)
             {
-                SFOBaseTag tag = (SFOBaseTag)published.Tags[i];
+                SWFBaseTag tag = (SWFBaseTag)published.Tags[i];
                 if (tag == replaced)
                     Assert.Equal(new byte[] { 0x7F, 5, 2 + 9, 0, 0, 0, 2, 0, 0xFF, 0xD8, 1, 2, 3, 4, 5, 0xFF, 0xD9 }, tag.Data);
                 else
-                    Assert.Equal(((SFOBaseTag)before.Tags[i]).Data, tag.Data);
+                    Assert.Equal(((SWFBaseTag)before.Tags[i]).Data, tag.Data);
             }
         }
 
         [Fact]
         public void PublishWithoutAnImagesCollectionWritesTheMovieUnchanged()
         {
-            SFOManager manager = new SFOManager();
+            SWFManager manager = new SWFManager();
             manager.FlashPath = Path.GetFullPath(Template);
             manager.PublishPath = TempFile(".swf");
 
@@ -107,7 +107,7 @@ namespace SFOPublisher.Tests
         [Fact]
         public void FindWordOfAWordNotThereLeavesTheCursorWhereItWas()
         {
-            SFOIMCoder coder = new SFOIMCoder(SFOIMCoder.LITTLE_ENDIAN, new byte[] { 1, 2, 3, 4 });
+            SWFIMCoder coder = new SWFIMCoder(SWFIMCoder.LITTLE_ENDIAN, new byte[] { 1, 2, 3, 4 });
             coder.readWord(1, false);
 
             Assert.False(coder.findWord(9, 1, 8));
@@ -119,7 +119,7 @@ namespace SFOPublisher.Tests
         public void ReaderRejectsAFileThatIsNotAMovie()
         {
             byte[] text = Encoding.ASCII.GetBytes("<Activity mode=\"Publish\" />");
-            Assert.Throws<InvalidDataException>(() => new SFOReader(new MemoryStream(text), new SFOManager()).ReadSFO());
+            Assert.Throws<InvalidDataException>(() => new SWFReader(new MemoryStream(text), new SWFManager()).ReadSWF());
         }
     }
 }

@@ -5,10 +5,10 @@ namespace GardaTia.Swf
 	using System.Text;
 	using System.Xml;
 	using GardaTia.Resources;
-	using SFOPublisher.SFOData;
-	using SFOPublisher.SFOIO;
-	using SFOPublisher.SFOTags;
-	using SFOPublisher.SFOUtility;
+	using SWFPublisher.SWFData;
+	using SWFPublisher.SWFIO;
+	using SWFPublisher.SWFTags;
+	using SWFPublisher.SWFUtility;
 
 	/// <summary>
 	/// Builds an activity's movie from its template and reads the activity back from a movie.
@@ -29,18 +29,18 @@ namespace GardaTia.Swf
 		{
 			byte[] text = Encoding.ASCII.GetBytes(File.ReadAllText(dataPath));
 
-			SFOManager manager = new SFOManager();
+			SWFManager manager = new SWFManager();
 			manager.FlashPath = swfPath;
 			manager.PublishPath = OutPutFile;
 			manager.ImagesCollection = ResourceHandler.Images;
 			manager.Publish();
 
-			SFO movie;
+			SWF movie;
 			using (Stream input = File.OpenRead(OutPutFile))
-				movie = new SFOReader(input, manager).ReadSFO();
-			foreach (SFOBaseTag tag in movie.Tags)
+				movie = new SWFReader(input, manager).ReadSWF();
+			foreach (SWFBaseTag tag in movie.Tags)
 			{
-				if (tag.TagCode != (int)SFOTagCodeEnum.DefineEditText)
+				if (tag.TagCode != (int)SWFTagCodeEnum.DefineEditText)
 					continue;
 				int start = Latin1.GetString(tag.Data).IndexOf("$$YB", StringComparison.Ordinal);
 				if (start < 0)
@@ -57,7 +57,7 @@ namespace GardaTia.Swf
 				tag.Data = record.ToArray();
 			}
 			using (Stream output = File.Create(OutPutFile))
-				new SFOWriter(output).Write(movie);
+				new SWFWriter(output).Write(movie);
 		}
 
 		/// <summary>

@@ -1,9 +1,9 @@
-namespace SFOPublisher.SFOTags 
+namespace SWFPublisher.SWFTags 
 {
 	/// <summary>
 	/// The values are the Flash file format tag codes the publisher handles.
 	/// </summary>
-	public enum SFOTagCodeEnum
+	public enum SWFTagCodeEnum
 	{
 		DefineBits = 6,
 		JpegTable = 8,

@@ -1,12 +1,12 @@
-namespace SFOPublisher.SFOIO 
+namespace SWFPublisher.SWFIO 
 {
 	using System;
 	using System.IO;
 	using System.Text;
 	using System.Collections;
-	using SFOPublisher.SFOData;
-	using SFOPublisher.SFOTags;
-	using SFOPublisher.SFOUtility;
+	using SWFPublisher.SWFData;
+	using SWFPublisher.SWFTags;
+	using SWFPublisher.SWFUtility;
 
 	/// <summary>
 	/// Reads an uncompressed ("FWS") movie: the header, then the tag records up to the End tag.
@@ -14,18 +14,18 @@ namespace SFOPublisher.SFOIO
 	/// ExportAssets, SWFTagsCollection with (id, tag) for the image tags and
 	/// SWFSoundsTagsCollection with (id, tag) for DefineSound.
 	/// </summary>
-	public class SFOReader
+	public class SWFReader
 	{
 		Stream stream;
-		SFOManager manager;
+		SWFManager manager;
 
-		public SFOReader(Stream stream, SFOManager manager)
+		public SWFReader(Stream stream, SWFManager manager)
 		{
 			this.stream = stream;
 			this.manager = manager;
 		}
 
-		public SFO ReadSFO()
+		public SWF ReadSWF()
 		{
 			MemoryStream memory = new MemoryStream();
 			stream.CopyTo(memory);
@@ -33,7 +33,7 @@ namespace SFOPublisher.SFOIO
 			if (bytes.Length < 8 || Encoding.ASCII.GetString(bytes, 0, 3) != "FWS")
 				throw new InvalidDataException("Not an uncompressed Flash movie.");
 
-			SFOIMCoder coder = new SFOIMCoder(SFOIMCoder.LITTLE_ENDIAN, bytes);
+			SWFIMCoder coder = new SWFIMCoder(SWFIMCoder.LITTLE_ENDIAN, bytes);
 			coder.setPointer(3 << 3);
 			byte version = (byte)coder.readWord(1, false);
 			uint fileSize = (uint)coder.readWord(4, false);
@@ -48,7 +48,7 @@ namespace SFOPublisher.SFOIO
 			ushort fps = (ushort)coder.readWord(2, false);
 			ushort frames = (ushort)coder.readWord(2, false);
 
-			SFO sfo = new SFO(new SFOHeader(Encoding.ASCII.GetChars(bytes, 0, 3), version, fileSize, rect, fps, frames));
+			SWF swf = new SWF(new SWFHeader(Encoding.ASCII.GetChars(bytes, 0, 3), version, fileSize, rect, fps, frames));
 			while (!coder.eof())
 			{
 				int start = coder.getPointer() >> 3;
@@ -64,13 +64,13 @@ namespace SFOPublisher.SFOIO
 				byte[] data = new byte[body - start + length];
 				coder.setPointer(start << 3);
 				coder.readBytes(data);
-				SFOBaseTag tag = new SFOBaseTag(data);
-				sfo.Tags.Add(tag);
+				SWFBaseTag tag = new SWFBaseTag(data);
+				swf.Tags.Add(tag);
 
 				coder.setPointer(body << 3);
-				switch ((SFOTagCodeEnum)code)
+				switch ((SWFTagCodeEnum)code)
 				{
-					case SFOTagCodeEnum.ExportAssets:
+					case SWFTagCodeEnum.ExportAssets:
 						int count = coder.readWord(2, false);
 						for (int i = 0; i < count; i++)
 						{
@@ -81,12 +81,12 @@ namespace SFOPublisher.SFOIO
 							coder.setPointer((nameEnd + 1) << 3);
 						}
 						break;
-					case SFOTagCodeEnum.DefineBits:
-					case SFOTagCodeEnum.DefineBitsJPEG2:
-					case SFOTagCodeEnum.DefineBitsJPEG3:
+					case SWFTagCodeEnum.DefineBits:
+					case SWFTagCodeEnum.DefineBitsJPEG2:
+					case SWFTagCodeEnum.DefineBitsJPEG3:
 						manager.SWFTagsCollection.Add(new DictionaryEntry(coder.readWord(2, false), tag));
 						break;
-					case SFOTagCodeEnum.DefineSound:
+					case SWFTagCodeEnum.DefineSound:
 						manager.SWFSoundsTagsCollection.Add(new DictionaryEntry(coder.readWord(2, false), tag));
 						break;
 				}
@@ -94,7 +94,7 @@ namespace SFOPublisher.SFOIO
 				if (code == 0)
 					break;
 			}
-			return sfo;
+			return swf;
 		}
 	}
 }

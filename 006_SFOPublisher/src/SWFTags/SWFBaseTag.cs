@@ -1,15 +1,15 @@
-namespace SFOPublisher.SFOTags 
+namespace SWFPublisher.SWFTags 
 {
 	using System;
 
 	/// <summary>
 	/// One tag record. Data is the whole record: the code and length header, then the body.
 	/// </summary>
-	public class SFOBaseTag
+	public class SWFBaseTag
 	{
 		public byte[] Data;
 
-		public SFOBaseTag(byte[] data)
+		public SWFBaseTag(byte[] data)
 		{
 			this.Data = data;
 		}

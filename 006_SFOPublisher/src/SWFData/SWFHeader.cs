@@ -1,12 +1,12 @@
-namespace SFOPublisher.SFOData 
+namespace SWFPublisher.SWFData 
 {
 	using System;
-	using SFOPublisher.SFOUtility;
+	using SWFPublisher.SWFUtility;
 
 	/// <summary>
 	/// Holds the movie header fields as read. Rect keeps the raw bytes of the frame rectangle.
 	/// </summary>
-	public class SFOHeader
+	public class SWFHeader
 	{
 		public char[] Signature;
 		public byte Version;
@@ -18,7 +18,7 @@ namespace SFOPublisher.SFOData
 		public ushort Fps;
 		public ushort Frames;
 
-		public SFOHeader(char[] sig, byte v, uint fs, byte[] ms, ushort fps, ushort fr)
+		public SWFHeader(char[] sig, byte v, uint fs, byte[] ms, ushort fps, ushort fr)
 		{
 			this.Signature = sig;
 			this.Version = v;

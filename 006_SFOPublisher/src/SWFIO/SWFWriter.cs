@@ -1,29 +1,29 @@
-namespace SFOPublisher.SFOIO 
+namespace SWFPublisher.SWFIO 
 {
 	using System;
 	using System.IO;
 	using System.Text;
-	using SFOPublisher.SFOData;
-	using SFOPublisher.SFOTags;
+	using SWFPublisher.SWFData;
+	using SWFPublisher.SWFTags;
 
 	/// <summary>
 	/// Writes a movie back: the header with the file length of what is written, then the tag
 	/// records as they are. The stream is left open.
 	/// </summary>
-	public class SFOWriter
+	public class SWFWriter
 	{
 		Stream stream;
 
-		public SFOWriter(Stream stream)
+		public SWFWriter(Stream stream)
 		{
 			this.stream = stream;
 		}
 
-		public void Write(SFO sfo)
+		public void Write(SWF swf)
 		{
-			SFOHeader header = sfo.Header;
+			SWFHeader header = swf.Header;
 			uint fileSize = (uint)(8 + header.Rect.Length + 4);
-			foreach (SFOBaseTag tag in sfo.Tags)
+			foreach (SWFBaseTag tag in swf.Tags)
 				fileSize += (uint)tag.Data.Length;
 
 			BinaryWriter writer = new BinaryWriter(stream);
@@ -33,7 +33,7 @@ namespace SFOPublisher.SFOIO
 			writer.Write(header.Rect);
 			writer.Write(header.Fps);
 			writer.Write(header.Frames);
-			foreach (SFOBaseTag tag in sfo.Tags)
+			foreach (SWFBaseTag tag in swf.Tags)
 				writer.Write(tag.Data);
 			writer.Flush();
 		}

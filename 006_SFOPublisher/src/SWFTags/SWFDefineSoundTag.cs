@@ -1,4 +1,4 @@
-namespace SFOPublisher.SFOTags 
+namespace SWFPublisher.SWFTags 
 {
 	using System;
 	using System.IO;
@@ -6,7 +6,7 @@ namespace SFOPublisher.SFOTags
 	/// <summary>
 	/// The sound of a DefineSound tag, read from a PCM wave file with the plain 44-byte header.
 	/// </summary>
-	public class SFODefineSoundTag
+	public class SWFDefineSoundTag
 	{
 		public int format = 3;
 		public int sampleRate;
@@ -14,7 +14,7 @@ namespace SFOPublisher.SFOTags
 		public uint samplesPerChannel;
 		public byte[] sound;
 
-		public SFODefineSoundTag(string path)
+		public SWFDefineSoundTag(string path)
 		{
 			byte[] wave = File.ReadAllBytes(path);
 			numberOfChannels = BitConverter.ToInt16(wave, 22);

@@ -1,21 +1,21 @@
-namespace SFOPublisher.SFOUtility
+namespace SWFPublisher.SWFUtility
 {
 	using System;
 	using System.IO;
 	using System.Collections;
 	using System.Xml;
 	using Microsoft.Win32;
-	using SFOPublisher;
-	using SFOPublisher.SFOIO;
-	using SFOPublisher.SFOTags;
-	using SFOPublisher.SFOData;
+	using SWFPublisher;
+	using SWFPublisher.SWFIO;
+	using SWFPublisher.SWFTags;
+	using SWFPublisher.SWFData;
 
 	/// <summary>
 	/// Replaces the pictures exported by a Flash movie with the images named in a product
 	/// description file. The reader fills the export and tag lists through this object while it
 	/// parses.
 	/// </summary>
-	public class SFOManager
+	public class SWFManager
 	{
 		#region Class Members
 
@@ -172,11 +172,11 @@ namespace SFOPublisher.SFOUtility
 			// The reader fills ObjCollExportCharacterIDs and ObjCollSWFTags while it parses, so
 			// ImportImages must run after this read and before the write.
 			BSRead = File.OpenRead( this.strFlashPath );
-			SFO SWFFileObject;
+			SWF SWFFileObject;
 			try
 			{
-				SFOReader sfoReader = new SFOReader(new BufferedStream(BSRead), this);
-				SWFFileObject = sfoReader.ReadSFO();
+				SWFReader swfReader = new SWFReader(new BufferedStream(BSRead), this);
+				SWFFileObject = swfReader.ReadSWF();
 			}
 			finally
 			{
@@ -195,7 +195,7 @@ namespace SFOPublisher.SFOUtility
 			Stream stream = File.OpenWrite( this.strPublishPath );
 			try
 			{
-				SFOWriter swfWrite = new SFOWriter(stream);
+				SWFWriter swfWrite = new SWFWriter(stream);
 				swfWrite.Write(SWFFileObject);
 			}
 			finally
@@ -371,7 +371,7 @@ namespace SFOPublisher.SFOUtility
 						{
 							if(Convert.ToString(dyTag.Key) == charid)
 							{
-								SFOBaseTag SWFTag = (SFOBaseTag)dyTag.Value;
+								SWFBaseTag SWFTag = (SWFBaseTag)dyTag.Value;
 								// Convert.ToUInt16 throws if the character id string is not a
 								// number from 0 to 65535.
 								UpdateSWFTagWithImage(SWFTag,strTempImgPath,Convert.ToUInt16(charid));
@@ -387,7 +387,7 @@ namespace SFOPublisher.SFOUtility
 		/// Replaces the tag body with a long-form tag header, the character id and the raw image
 		/// file bytes. A missing file leaves the tag unchanged and still returns true.
 		/// </summary>
-		private bool UpdateSWFTagWithImage(SFOBaseTag swftag,string imagename,UInt32 charid)
+		private bool UpdateSWFTagWithImage(SWFBaseTag swftag,string imagename,UInt32 charid)
 		{
 			if(!File.Exists(imagename))
 				return true;
@@ -440,14 +440,14 @@ namespace SFOPublisher.SFOUtility
 		/// Rebuilds a DefineSound body. It keeps the first two bytes of the existing data as the
 		/// tag header and looks the file up under WavesPath.
 		/// </summary>
-		private bool UpdateSWFTagWithSound(SFOBaseTag swftag,string imagename,UInt32 charid)
+		private bool UpdateSWFTagWithSound(SWFBaseTag swftag,string imagename,UInt32 charid)
 		{
 			if(!File.Exists(this.WavesPath + imagename))
 				return true;
 			
 			byte[] bytbuffer;
 
-			SFODefineSoundTag scRead = new SFODefineSoundTag(this.WavesPath + imagename);
+			SWFDefineSoundTag scRead = new SWFDefineSoundTag(this.WavesPath + imagename);
 			int LengthFor = Convert.ToInt32(9 + scRead.sound.Length);
 			bytbuffer = new byte[6 + LengthFor];
 

@@ -1,11 +1,11 @@
-namespace SFOPublisher.SFOUtility
+namespace SWFPublisher.SWFUtility
 {
 	using System;
 
 	/// <summary>
 	/// This class provides the functionality to read bytes, bits etc
 	/// </summary>
-	public class SFOIMCoder
+	public class SWFIMCoder
 	{
 		public const int LITTLE_ENDIAN = 0;
 		public const int BIG_ENDIAN = 1;
@@ -29,7 +29,7 @@ namespace SFOPublisher.SFOUtility
 		/// Minimalist constructor
 		/// </summary>
 		/// <param name="bytes">Byte array to Parse</param>
-		public SFOIMCoder(int order, byte [] bytes) 
+		public SWFIMCoder(int order, byte [] bytes) 
 		{
 			clearContext();
 			byteOrder=order;

@@ -1,4 +1,4 @@
-namespace SFOPublisher.SFOData 
+namespace SWFPublisher.SWFData 
 {
 	using System;
 	using System.Collections;
@@ -6,12 +6,12 @@ namespace SFOPublisher.SFOData
 	/// <summary>
 	/// A movie as read: its header and every tag record in file order, the End tag included.
 	/// </summary>
-	public class SFO
+	public class SWF
 	{
-		public SFOHeader Header;
+		public SWFHeader Header;
 		public ArrayList Tags = new ArrayList();
 
-		public SFO(SFOHeader header)
+		public SWF(SWFHeader header)
 		{
 			this.Header = header;
 		}
