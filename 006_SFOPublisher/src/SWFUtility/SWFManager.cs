@@ -355,15 +355,15 @@ namespace SWFPublisher.SWFUtility
 		/// </summary>
 		public bool ImportImages()
 		{
-			string strVideo;
+			string strImageName;
 			foreach(DictionaryEntry dyImage in ImagesCollection)
 			{
-				strVideo = Convert.ToString(dyImage.Key);
+				strImageName = Convert.ToString(dyImage.Key);
 				String strTempImgPath = Convert.ToString(dyImage.Value);
 				
 				foreach(DictionaryEntry dyCharID in ExportCharacterIDs)
 				{
-					if(Convert.ToString(dyCharID.Key) == strVideo)
+					if(Convert.ToString(dyCharID.Key) == strImageName)
 					{
 						string charid = Convert.ToString(dyCharID.Value);
 
@@ -440,15 +440,15 @@ namespace SWFPublisher.SWFUtility
 		/// Rebuilds a DefineSound body. It keeps the first two bytes of the existing data as the
 		/// tag header and looks the file up under WavesPath.
 		/// </summary>
-		private bool UpdateSWFTagWithSound(SWFBaseTag swftag,string imagename,UInt32 charid)
+		private bool UpdateSWFTagWithSound(SWFBaseTag swftag,string soundname,UInt32 charid)
 		{
-			if(!File.Exists(this.WavesPath + imagename))
+			if(!File.Exists(this.WavesPath + soundname))
 				return true;
 			
 			byte[] bytbuffer;
 
-			SWFDefineSoundTag scRead = new SWFDefineSoundTag(this.WavesPath + imagename);
-			int LengthFor = Convert.ToInt32(9 + scRead.sound.Length);
+			SWFDefineSoundTag scRead = new SWFDefineSoundTag(this.WavesPath + soundname);
+			int LengthFor = 9 + scRead.sound.Length;
 			bytbuffer = new byte[6 + LengthFor];
 
 			Stream stream = File.Create( appTempFilePath );
@@ -507,7 +507,7 @@ namespace SWFPublisher.SWFUtility
 			   bwrite.Write(scRead.samplesPerChannel);
 			if(scRead.sound != null)
 			{
-				bwrite.Write(Convert.ToInt16(Convert.ToInt32(scRead.sound.Length) >> 16));
+				bwrite.Write(Convert.ToInt16(scRead.sound.Length >> 16));
 				bwrite.Write(scRead.sound);
 			}
 
