@@ -67,7 +67,7 @@ namespace GardaTia.Resources
         private static string _currentActivity = string.Empty;
         private static ArrayList _images = new ArrayList();
         private static XmlNode _questionTemplate = null;
-        private static NativeWindow xlMain = null;
+        private static NativeWindow pptMainWindow = null;
 
 
         public static string InstalledYBVersion
@@ -264,13 +264,12 @@ namespace GardaTia.Resources
         {
             if (System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle == IntPtr.Zero && Application.OpenForms.Count > 0 && !Application.OpenForms[0].IsDisposed && Application.OpenForms[0].Visible)
                 return Application.OpenForms[0];
-            if (xlMain == null)
+            if (pptMainWindow == null)
             {
-                xlMain = new NativeWindow();
-                IntPtr winHandle = System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle;
-                xlMain.AssignHandle(winHandle);
+                pptMainWindow = new NativeWindow();
+                pptMainWindow.AssignHandle(System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle);
             }
-            return xlMain;
+            return pptMainWindow;
         }
     }
 }
