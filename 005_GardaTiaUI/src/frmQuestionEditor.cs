@@ -93,23 +93,19 @@ namespace GardaTia.UI
                 // This keeps the last template whose type begins with the first word of the
                 // selected item. For example, "Multiple Choice Question" matches any type starting
                 // with "Multiple".
-                foreach (var _node in this._questionTemplatesNode.ChildNodes)
+                foreach (XmlNode templateNode in this._questionTemplatesNode.ChildNodes)
                 {
-                    XmlNode temp = (XmlNode)_node;
-
-                    if (temp.Attributes["type"].Value.StartsWith(this.cmbQuestionType.SelectedItem.ToString().Split(" ".ToCharArray())[0]))
-                        _dummyNode = temp;
+                    if (templateNode.Attributes["type"].Value.StartsWith(this.cmbQuestionType.SelectedItem.ToString().Split(" ".ToCharArray())[0]))
+                        _dummyNode = templateNode;
                 }
 
                 // If no template matched, the first child becomes the template. If there are no
                 // children at all, _dummyNode stays null.
-                foreach (var _node in this._questionTemplatesNode.ChildNodes)
+                foreach (XmlNode templateNode in this._questionTemplatesNode.ChildNodes)
                 {
-                    XmlNode temp = (XmlNode)_node;
-
                     if (this._dummyNode == null)
                     {
-                        this._dummyNode = temp;
+                        this._dummyNode = templateNode;
                     }
                 }
                 // A new question still runs the check-and-write step on a type change, against the
@@ -496,7 +492,6 @@ namespace GardaTia.UI
         {
             if ((this._xmlData.Attributes["genre"].Value).ToLower().Equals("questionitem"))
             {
-                XmlNode node = this._xmlData.OwnerDocument.DocumentElement;
                 // Selecting the stored type may itself raise SelectedIndexChanged, so
                 // updateQuestion is set after this assignment.
                 this.cmbQuestionType.SelectedItem = this._xmlData.Attributes["type"].Value;
@@ -693,8 +688,7 @@ namespace GardaTia.UI
         /// </summary>
         private void GetQuestionDataFromXml(IQuestionType cntrl)
         {
-            string[] splitter = new string[] { "**||**" };
-            string[] splitter1 = new string[] { "$$||$$" };
+            string[] splitter = new string[] { "$$||$$" };
 
             cntrl.MarkCorrectAnswer = _markAnswer;
             // Without answer marking, the hint, lookup and feedback fields are hidden and the form
@@ -845,12 +839,11 @@ namespace GardaTia.UI
                         List<string> temp = new List<string>();
                         // Duplicate choices are dropped because each choice becomes a dictionary
                         // key below. Empty entries between separators are also removed.
-                        string[] splitData = this._xmlData.ChildNodes[1].Value.Split(splitter1, StringSplitOptions.RemoveEmptyEntries);
+                        string[] splitData = this._xmlData.ChildNodes[1].Value.Split(splitter, StringSplitOptions.RemoveEmptyEntries);
                         foreach (string item in splitData)
                         {
-                            string value = item;
-                            if (!temp.Contains(value))
-                                temp.Add(value);
+                            if (!temp.Contains(item))
+                                temp.Add(item);
                         }
                         cntrl.Choices = temp;
                     }
@@ -859,11 +852,10 @@ namespace GardaTia.UI
                     if (this._xmlData.ChildNodes[2].NodeType == XmlNodeType.CDATA)
                     {
                         List<string> temp = new List<string>();
-                        string[] splitData = this._xmlData.ChildNodes[2].Value.Split(splitter1, StringSplitOptions.RemoveEmptyEntries);
+                        string[] splitData = this._xmlData.ChildNodes[2].Value.Split(splitter, StringSplitOptions.RemoveEmptyEntries);
                         foreach (string item in splitData)
                         {
-                            string value = item;
-                            temp.Add(value);
+                            temp.Add(item);
                         }
                         cntrl.Answer = temp;
 
@@ -871,12 +863,10 @@ namespace GardaTia.UI
                         int i = 0;
                         foreach (string item in cntrl.Choices)
                         {
-                            string key = item;
-                            bool value = false;
                             // This assumes at least as many answer flags as choices remain after
                             // removing duplicates. Any flag other than "0" counts as correct.
-                            value = cntrl.Answer[i].Trim() == "0" ? false : true;
-                            optionsAndAnswers.Add(key, value);
+                            bool value = cntrl.Answer[i].Trim() == "0" ? false : true;
+                            optionsAndAnswers.Add(item, value);
                             i++;
                         }
                         cntrl.OptionsAndAnswers = optionsAndAnswers;
@@ -968,11 +958,10 @@ namespace GardaTia.UI
                             // Template choices keep duplicates. The dictionary is built only when
                             // the choice and flag counts are equal, which avoids the index check
                             // above.
-                            string[] splitData = this._dummyNode.ChildNodes[1].Value.Split(splitter1, StringSplitOptions.RemoveEmptyEntries);
+                            string[] splitData = this._dummyNode.ChildNodes[1].Value.Split(splitter, StringSplitOptions.RemoveEmptyEntries);
                             foreach (string item in splitData)
                             {
-                                string value = item;
-                                temp.Add(value);
+                                temp.Add(item);
                             }
                             cntrl.Choices = temp;
                         }
@@ -981,11 +970,10 @@ namespace GardaTia.UI
                         if (this._dummyNode.ChildNodes[2].NodeType == XmlNodeType.CDATA)
                         {
                             List<string> temp = new List<string>();
-                            string[] splitData = this._dummyNode.ChildNodes[2].Value.Split(splitter1, StringSplitOptions.RemoveEmptyEntries);
+                            string[] splitData = this._dummyNode.ChildNodes[2].Value.Split(splitter, StringSplitOptions.RemoveEmptyEntries);
                             foreach (string item in splitData)
                             {
-                                string value = item;
-                                temp.Add(value);
+                                temp.Add(item);
                             }
                             cntrl.Answer = temp;
 
@@ -997,10 +985,8 @@ namespace GardaTia.UI
                                 int i = 0;
                                 foreach (string item in cntrl.Choices)
                                 {
-                                    string key = item;
-                                    bool value = false;
-                                    value = cntrl.Answer[i].Trim() == "0" ? false : true;
-                                    optionsAndAnswers.Add(key, value);
+                                    bool value = cntrl.Answer[i].Trim() == "0" ? false : true;
+                                    optionsAndAnswers.Add(item, value);
                                     i++;
                                 }
                                 cntrl.OptionsAndAnswers = optionsAndAnswers;
@@ -1085,7 +1071,6 @@ namespace GardaTia.UI
             if (cmbQuestionType.SelectedItem != null)
                 xmlData.Attributes["type"].Value = cmbQuestionType.SelectedItem.ToString();
             string seperator = @"$$||$$";
-            string seperator1 = @"**||**";
             if (xmlData.ChildNodes.Count > 0)
                 if (xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
                 {
