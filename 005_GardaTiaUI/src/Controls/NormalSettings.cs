@@ -109,9 +109,7 @@ namespace GardaTia.UI.Controls
         /// <param name="xmlData">Setting section xml string.</param>
         private void Parse(XmlNode xmlData)
         {
-            XmlNode xmlNode = xmlData;
-
-            if (!xmlNode.Name.ToLower().Contains("setting"))
+            if (!xmlData.Name.ToLower().Contains("setting"))
             {
                 throw new ArgumentException("Not a valid xml string.");
             }
@@ -562,9 +560,7 @@ namespace GardaTia.UI.Controls
                                     // Entries are keyed by the item's "name" attribute. Every
                                     // parse adds another entry, so parsing the same section twice
                                     // adds the key twice.
-                                    DictionaryEntry Entry = new DictionaryEntry(xmlnode.Attributes["name"].Value, fullPath);
-
-                                    ResourceHandler.Images.Add(Entry);
+                                    ResourceHandler.Images.Add(new DictionaryEntry(xmlnode.Attributes["name"].Value, fullPath));
                                 }
                             }
                             else
@@ -591,9 +587,7 @@ namespace GardaTia.UI.Controls
                                         {
                                             fullPath = ResourceHandler.AppDataPath + @"\Images\" + fileName;
                                         }
-                                        DictionaryEntry Entry = new DictionaryEntry(xmlnode.Attributes["name"].Value, fullPath);
-
-                                        ResourceHandler.Images.Add(Entry);
+                                        ResourceHandler.Images.Add(new DictionaryEntry(xmlnode.Attributes["name"].Value, fullPath));
                                     }
                                 }
                             }
@@ -770,7 +764,7 @@ namespace GardaTia.UI.Controls
             try
             {
                 int incrementor = 1;
-                int Absent_ControlCounter = 0;
+                int indexGroupsPassed = 0;
                 ComboBoxControl comboctrl = sender as ComboBoxControl;
                 XmlNode xmlnode = comboctrl.XmlData;
                 // This updates the shared document, so the selection persists in the section XML
@@ -897,7 +891,7 @@ namespace GardaTia.UI.Controls
                         // combo and this selection.
                         foreach (XmlNode child in this.XmlData)
                         {
-                            // Absent_ControlCounter counts how many times "index" changes between
+                            // indexGroupsPassed counts how many times "index" changes between
                             // consecutive children, which is roughly the number of index groups
                             // passed so far. If the previous child has "index", the current one
                             // must have it too or this line throws. For example, indexes 1,1,2,2,3
@@ -908,7 +902,7 @@ namespace GardaTia.UI.Controls
                                 {
                                     if (prevXmlNode.Attributes["index"].Value != child.Attributes["index"].Value)
                                     {
-                                        Absent_ControlCounter += 1;
+                                        indexGroupsPassed += 1;
                                     }
                                 }
                             }
@@ -931,7 +925,7 @@ namespace GardaTia.UI.Controls
                                                     // passed. For example, SelectedIndex 1 with
                                                     // incrementor 1 gives 2, so building stops once
                                                     // three index groups have been passed.
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -973,7 +967,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         StringControl strctrl = new StringControl();
                                                         strctrl.Changed += new EventHandler(strctrl_Changed);
@@ -1011,7 +1005,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1041,7 +1035,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         FontDlg fontdlg = new FontDlg();
                                                         fontdlg.Changed += new EventHandler(fntdlg_Changed);
@@ -1077,7 +1071,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1108,7 +1102,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         ColorDlg clrdlg = new ColorDlg();
                                                         clrdlg.Changed += new EventHandler(clrdlg_Changed);
@@ -1144,7 +1138,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1174,7 +1168,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         StringControl strctrl = new StringControl();
                                                         strctrl.Changed += new EventHandler(intctrl_Changed);
@@ -1210,7 +1204,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1246,7 +1240,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         ComboBoxControl cmbctrl = new ComboBoxControl();
                                                         if (((XmlElement)child).HasAttribute("ShowAll") && child.Attributes["ShowAll"].Value == "true")
@@ -1284,7 +1278,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1307,9 +1301,7 @@ namespace GardaTia.UI.Controls
                                                             {
                                                                 fullPath = ResourceHandler.AppDataPath + @"\Images\" + fileName;
                                                             }
-                                                            DictionaryEntry Entry = new DictionaryEntry(child.Attributes["name"].Value, fullPath);
-
-                                                            ResourceHandler.Images.Add(Entry);
+                                                            ResourceHandler.Images.Add(new DictionaryEntry(child.Attributes["name"].Value, fullPath));
 
                                                             if (((XmlElement)child).HasAttribute("ShowAll") && child.Attributes["ShowAll"].Value == "true")
                                                             {
@@ -1334,7 +1326,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         ImageControl imagectrl = new ImageControl();
                                                         imagectrl.Changed += new EventHandler(imgcntrl_Changed);
@@ -1350,9 +1342,7 @@ namespace GardaTia.UI.Controls
                                                         {
                                                             fullPath = ResourceHandler.AppDataPath + @"\Images\" + fileName;
                                                         }
-                                                        DictionaryEntry Entry = new DictionaryEntry(child.Attributes["name"].Value, fullPath);
-
-                                                        ResourceHandler.Images.Add(Entry);
+                                                        ResourceHandler.Images.Add(new DictionaryEntry(child.Attributes["name"].Value, fullPath));
 
                                                         if (((XmlElement)child).HasAttribute("ShowAll") && child.Attributes["ShowAll"].Value == "true")
                                                         {
@@ -1385,7 +1375,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1415,7 +1405,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         BooleanControl boolctrl = new BooleanControl();
                                                         boolctrl.Changed += new EventHandler(boolctrl_Changed);
@@ -1451,7 +1441,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1483,7 +1473,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         SuperCombo sc = new SuperCombo();
                                                         sc.XmlData = child;
@@ -1518,7 +1508,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1548,7 +1538,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         TextBoxControl txtctrl = new TextBoxControl();
                                                         txtctrl.Changed += new EventHandler(txtctrl_Changed);
@@ -1584,7 +1574,7 @@ namespace GardaTia.UI.Controls
                                             {
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1614,7 +1604,7 @@ namespace GardaTia.UI.Controls
                                                 }
                                                 else
                                                 {
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         Choice chcctrl = new Choice();
                                                         chcctrl.Changed += new EventHandler(choicectrl_Changed);
@@ -1657,7 +1647,7 @@ namespace GardaTia.UI.Controls
                                                 if (((XmlElement)child).HasAttribute("display"))
                                                 {
                                                     
-                                                    if (comboctrl.SelectedIndex + incrementor > Absent_ControlCounter)
+                                                    if (comboctrl.SelectedIndex + incrementor > indexGroupsPassed)
                                                     {
                                                         if (child.Attributes["display"].Value == "true")
                                                         {
@@ -1777,17 +1767,15 @@ namespace GardaTia.UI.Controls
                                 temp = temp + comboctrl.SelectedIndex + 1;
                                 // The leading "//" makes this search the whole document, not just
                                 // the parent. The first Item named "Background Image" supplies the
-                                // key. If no such item exists, tmpNode is null and the next use
+                                // key. If no such item exists, backgroundNode is null and the next use
                                 // throws.
-                                XmlNode tmpNode = xmlnode.ParentNode.SelectSingleNode("//Item[@name='Background Image']");
+                                XmlNode backgroundNode = xmlnode.ParentNode.SelectSingleNode("//Item[@name='Background Image']");
                                 imageFullPath = comboctrl.SelectedValue + ".jpg";
                                 iFileName = imageFullPath;
                                 imageFullPath = ResourceHandler.CommonPath + @"\Activities\Assets\Themes\" + imageFullPath;
                                 // The theme image is registered under the background image's name.
                                 // Each theme selection adds another entry with that same key.
-                                DictionaryEntry Entry = new DictionaryEntry(tmpNode.Attributes["name"].Value, imageFullPath);
-
-                                ResourceHandler.Images.Add(Entry);
+                                ResourceHandler.Images.Add(new DictionaryEntry(backgroundNode.Attributes["name"].Value, imageFullPath));
 
                                 // Image.FromFile throws if the theme file does not exist, after
                                 // the entry above has already been added.
@@ -1826,22 +1814,21 @@ namespace GardaTia.UI.Controls
         /// not greater than 15. The result is Y 20. With no controls at all, y is this panel's Top
         /// + 5.
         /// </summary>
-        private Point GetLocation(NormalSettings currentTab)
+        private Point GetLocation(NormalSettings panel)
         {
             try
             {
                 Point location = new Point();
 
-                if (currentTab.Controls.Count <= 0)
+                if (panel.Controls.Count <= 0)
                 {
                     location.X = 0;
-                    location.Y = currentTab.Top + 5;
+                    location.Y = panel.Top + 5;
                 }
                 else
                 {
-                    Control tempControl = currentTab.Controls[currentTab.Controls.Count - 1];
                     int controlHeight = 0;
-                    foreach (Control ctrl in currentTab.Controls)
+                    foreach (Control ctrl in panel.Controls)
                         if (ctrl.Location.Y > controlHeight)
                             controlHeight = ctrl.Location.Y + ctrl.Height;
                     location.X = 0;
