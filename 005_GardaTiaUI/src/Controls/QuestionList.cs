@@ -554,7 +554,6 @@ namespace GardaTia.UI.Controls
 				fqe.QuestionTypes = _questionTypes;
 				if (((XmlElement)_xmlData).HasAttribute("questionDifficultyLevel"))
 				{
-                    qDiffLevel = null;
 					qDiffLevel = _xmlData.Attributes["questionDifficultyLevel"].Value.Split("|".ToCharArray());
 					totalDiffLevels = qDiffLevel.Length;
 					_questionDiffLevel = new List<string>();
@@ -568,9 +567,9 @@ namespace GardaTia.UI.Controls
 				// when there is no "hookId".
 				if (((XmlElement)_xmlData).HasAttribute("hookId"))
 				{
-					if (((XmlElement)_xmlData).Attributes["hookId"].Value == ((XmlElement)_xmlData).PreviousSibling.Attributes["hookId"].Value)
+					if (_xmlData.Attributes["hookId"].Value == _xmlData.PreviousSibling.Attributes["hookId"].Value)
 					{
-						_questionDiffLevel.RemoveRange(Convert.ToInt32(((XmlElement)_xmlData).PreviousSibling.Attributes["value"].Value), totalDiffLevels - Convert.ToInt32(((XmlElement)_xmlData).PreviousSibling.Attributes["value"].Value));
+						_questionDiffLevel.RemoveRange(Convert.ToInt32(_xmlData.PreviousSibling.Attributes["value"].Value), totalDiffLevels - Convert.ToInt32(_xmlData.PreviousSibling.Attributes["value"].Value));
 						fqe.QuestionDifficultyLevel = _questionDiffLevel;
 					}
 				}
@@ -718,7 +717,6 @@ namespace GardaTia.UI.Controls
 			fqe.QuestionTypes = _questionTypes;
 			if (((XmlElement)_xmlData).HasAttribute("questionDifficultyLevel"))
 			{
-				qDiffLevel = null;
 				qDiffLevel = _xmlData.Attributes["questionDifficultyLevel"].Value.Split("|".ToCharArray());
 			    totalDiffLevels = qDiffLevel.Length;
 				_questionDiffLevel = new List<string>();
@@ -728,9 +726,9 @@ namespace GardaTia.UI.Controls
 			}
 			if (((XmlElement)_xmlData).HasAttribute("hookId"))
 			{
-				if (((XmlElement)_xmlData).Attributes["hookId"].Value == ((XmlElement)_xmlData).PreviousSibling.Attributes["hookId"].Value)
+				if (_xmlData.Attributes["hookId"].Value == _xmlData.PreviousSibling.Attributes["hookId"].Value)
 				{
-					_questionDiffLevel.RemoveRange(Convert.ToInt32(((XmlElement)_xmlData).PreviousSibling.Attributes["value"].Value), totalDiffLevels - Convert.ToInt32(((XmlElement)_xmlData).PreviousSibling.Attributes["value"].Value));
+					_questionDiffLevel.RemoveRange(Convert.ToInt32(_xmlData.PreviousSibling.Attributes["value"].Value), totalDiffLevels - Convert.ToInt32(_xmlData.PreviousSibling.Attributes["value"].Value));
 					fqe.QuestionDifficultyLevel = _questionDiffLevel;
 				}
 			}
