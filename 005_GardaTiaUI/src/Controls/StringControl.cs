@@ -82,41 +82,40 @@ namespace GardaTia.UI.Controls
 
         private void Parse(XmlNode xmlData)
         {
-            XmlNode eldata = xmlData;
             // The node name must contain "item" in any case, so "MenuItem" is accepted.
-            if (!eldata.Name.ToLower().Contains("item"))
+            if (!xmlData.Name.ToLower().Contains("item"))
             {
                 throw new ArgumentException("Not a valid xml string.");
             }
 
             // Any other type leaves the label and text untouched.
-            if ((eldata.Attributes["type"].Value.ToLower() == "string") | ((eldata.Attributes["type"].Value.ToLower() == "number")))
+            if ((xmlData.Attributes["type"].Value.ToLower() == "string") | ((xmlData.Attributes["type"].Value.ToLower() == "number")))
             {
 
-                GroupName = eldata.Attributes["name"].Value;
-                if ((eldata.Attributes["type"].Value.ToLower() == "string"))
+                GroupName = xmlData.Attributes["name"].Value;
+                if ((xmlData.Attributes["type"].Value.ToLower() == "string"))
                 {
                     // String settings read their inner text, number settings read the "value"
                     // attribute, and both fall back to "defaultvalue" when empty.
-                    if (!string.IsNullOrEmpty(eldata.InnerText))
+                    if (!string.IsNullOrEmpty(xmlData.InnerText))
                     {
-                        DefaultValue = eldata.InnerText;
+                        DefaultValue = xmlData.InnerText;
                     }
                     else
                     {
-                        DefaultValue = eldata.Attributes["defaultvalue"].Value;
+                        DefaultValue = xmlData.Attributes["defaultvalue"].Value;
                     }
 
                 }
-                else if ((eldata.Attributes["type"].Value.ToLower() == "number"))
+                else if ((xmlData.Attributes["type"].Value.ToLower() == "number"))
                 {
-                    if (!string.IsNullOrEmpty(eldata.Attributes["value"].Value))
+                    if (!string.IsNullOrEmpty(xmlData.Attributes["value"].Value))
                     {
-                        DefaultValue = eldata.Attributes["value"].Value;
+                        DefaultValue = xmlData.Attributes["value"].Value;
                     }
                     else
                     {
-                        DefaultValue = eldata.Attributes["defaultvalue"].Value;
+                        DefaultValue = xmlData.Attributes["defaultvalue"].Value;
                     }
                 }
 
@@ -140,20 +139,20 @@ namespace GardaTia.UI.Controls
         {
 
             XmlNode cntrlNode = XmlData;
-            long tempI = 0;
+            long number = 0;
             if (cntrlNode.Attributes["type"].Value.ToLower() == "number")
             {
-                // If parsing fails, tempI stays 0, so empty or unparsable text is clamped as if it
+                // If parsing fails, number stays 0, so empty or unparsable text is clamped as if it
                 // were 0; empty text is stored as the minimum below.
-                long.TryParse(txtString.Text.Trim(), out tempI);
+                long.TryParse(txtString.Text.Trim(), out number);
                 // The stored "value" is clamped to min..max here, before the warning block below
                 // resets the text box to match.
-                if (tempI < long.Parse(cntrlNode.Attributes["min"].Value))
+                if (number < long.Parse(cntrlNode.Attributes["min"].Value))
                 {
                     cntrlNode.Attributes["value"].Value = cntrlNode.Attributes["min"].Value;
 
                 }
-                else if (tempI > long.Parse(cntrlNode.Attributes["max"].Value))
+                else if (number > long.Parse(cntrlNode.Attributes["max"].Value))
                 {
 
                     cntrlNode.Attributes["value"].Value = cntrlNode.Attributes["max"].Value;
@@ -230,8 +229,7 @@ namespace GardaTia.UI.Controls
 
         private void txtString_KeyPress(object sender, KeyPressEventArgs e)
         {
-            XmlNode strNode = _xmlData;
-            if (strNode.Attributes["type"].Value.ToLower() == "number")
+            if (_xmlData.Attributes["type"].Value.ToLower() == "number")
             {
                 // Limits number entry to 10 digits.
                 txtString.MaxLength = 10;
