@@ -25,7 +25,7 @@ namespace GardaTia.UI.Controls
 			// Texts are read by position, as the question editor writes them (child 3 for
 			// showLookup, 4 for showHint, 5 for showFeedback), and only when the node has more
 			// children than that index and its first child is CDATA.
-			frmQASettings x = new frmQASettings();
+			frmQASettings qaSettings = new frmQASettings();
 			
 			// Each flag attribute must be present whenever its child exists, since its Value is
 			// read without a null check.
@@ -33,31 +33,31 @@ namespace GardaTia.UI.Controls
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showFeedback"].Value.ToLower().Equals("true"))
 					{
-						x.ShowFeedback = true;
-						x.FeedbackText = _xmlData.ChildNodes[5].Value;
+						qaSettings.ShowFeedback = true;
+						qaSettings.FeedbackText = _xmlData.ChildNodes[5].Value;
 					}
 					
 			if(_xmlData.ChildNodes.Count>4)
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showHint"].Value.ToLower().Equals("true"))
 					{
-						x.ShowHint = true;
-						x.HintText = _xmlData.ChildNodes[4].Value;
+						qaSettings.ShowHint = true;
+						qaSettings.HintText = _xmlData.ChildNodes[4].Value;
 					}
 					
 			if(_xmlData.ChildNodes.Count>3)
 				if (_xmlData.ChildNodes[0].NodeType == XmlNodeType.CDATA)
 					if(_xmlData.Attributes["showLookup"].Value.ToLower().Equals("true"))
 					{
-						x.ShowLookup = true;
-						x.LookupText = _xmlData.ChildNodes[3].Value;
+						qaSettings.ShowLookup = true;
+						qaSettings.LookupText = _xmlData.ChildNodes[3].Value;
 					}
 					
-			if (x.ShowDialog() == DialogResult.OK)
+			if (qaSettings.ShowDialog() == DialogResult.OK)
 			{
 				// do nothing
 			}
-			x.Dispose();
+			qaSettings.Dispose();
 
         }
 

@@ -72,8 +72,8 @@ namespace GardaTia.UI.Controls
         /// </summary>
         private void staticFontDialog1_OkClick(object sender, EventArgs e)
 		{
-			FontDlg FD = (FontDlg)this.Tag;
-			FD.lblDispFont.Font = staticFontDialog1.SelectedFont;
+			FontDlg fontDlg = (FontDlg)this.Tag;
+			fontDlg.lblDispFont.Font = staticFontDialog1.SelectedFont;
 			Close();
 		}
 
@@ -88,8 +88,8 @@ namespace GardaTia.UI.Controls
 		/// </summary>
 		private void frmFontDialog_Load(object sender, EventArgs e)
 		{
-			FontDlg FD = (FontDlg)this.Tag;
-			staticFontDialog1.SelectedFont = FD.lblDispFont.Font;
+			FontDlg fontDlg = (FontDlg)this.Tag;
+			staticFontDialog1.SelectedFont = fontDlg.lblDispFont.Font;
 		}
     }
 }
