@@ -122,7 +122,7 @@ namespace GardaTia.UI.Controls
             currentTab.BackColor = Color.White;
 
             Label label;
-            int defaultvalue, mval; ;
+            int defaultvalue, mval;
             NumericUpDown updown;
             ImageControl imgctrl;
             ComboBoxControl combo;
@@ -519,8 +519,7 @@ namespace GardaTia.UI.Controls
         private void cmb_SelectedValueChanged(object sender, EventArgs e)
         {
             ComboBoxControl cmb = sender as ComboBoxControl;
-            XmlNode node = cmb.XmlData;
-            node.Attributes["value"].Value = cmb.SelectedValue;
+            cmb.XmlData.Attributes["value"].Value = cmb.SelectedValue;
 
             if (Changed != null)
             {

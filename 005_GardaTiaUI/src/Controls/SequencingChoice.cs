@@ -16,7 +16,7 @@ namespace GardaTia.UI.Controls
             InitializeComponent();
         }  
 
-        [Category("Brilanix Control"), ]
+        [Category("Brilanix Control")]
         public event EventHandler ChoiceChanged;
 
         public string Choice

@@ -19,7 +19,7 @@ namespace GardaTia.UI.Controls
             InitializeComponent();
         }
 
-        [Category("Brilanix Control"), ]
+        [Category("Brilanix Control")]
         public event EventHandler Changed;
 
 
