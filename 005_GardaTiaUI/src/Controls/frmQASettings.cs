@@ -167,9 +167,7 @@ namespace GardaTia.UI.Controls
 
         private void Chk_Changed(object sender, EventArgs e)
         {
-            CheckBox chk = sender as CheckBox;
-
-            AddRemoveInputControls(chk);
+            AddRemoveInputControls(sender as CheckBox);
         }
 
         /// <summary>
@@ -183,14 +181,10 @@ namespace GardaTia.UI.Controls
             Control txtToRemove = null;
             Control lnToRemove = null;
 
-            Control ctrl;
-
             if (chk.Checked)
             {
-                foreach (Control ctl in Controls)
+                foreach (Control ctrl in Controls)
                 {
-                    ctrl = ctl;
-
                     if (ctrl.Top > chk.Top)
                         ctrl.Top += 50;
                 }
@@ -225,10 +219,8 @@ namespace GardaTia.UI.Controls
             }
             else
             {
-                foreach (Control ctrls in Controls)
+                foreach (Control ctrl in Controls)
                 {
-                    ctrl = ctrls;
-
                     // Every other control reaches Tag.ToString() here, so each control on the form
                     // must have a non-null Tag or this throws.
                     if (ctrl is Label && ctrl.Tag.ToString().Equals(chk.Name))
@@ -245,10 +237,8 @@ namespace GardaTia.UI.Controls
 
                 Height -= 50;
 
-                foreach (Control ctl in Controls)
+                foreach (Control ctrl in Controls)
                 {
-                    ctrl = ctl;
-
                     if (ctrl.Top > chk.Top)
                         ctrl.Top -= 50;
                 }
