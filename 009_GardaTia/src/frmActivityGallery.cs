@@ -714,8 +714,8 @@ namespace GardaTia
                     {
                         // The first activity is preselected so the preview and OK are ready as
                         // soon as a category opens. This runs before the control is added, so only
-                        // earlier icons are reset by SelectAcitivity.
-                        SelectAcitivity(imgBox);
+                        // earlier icons are reset by SelectActivity.
+                        SelectActivity(imgBox);
                     }
                     
                 
@@ -956,7 +956,7 @@ namespace GardaTia
         /// The sender must be a PictureBox tagged with an Activities instance and hosted in a
         /// parent control, which receives the red selection colour.
         /// </summary>
-        private void SelectAcitivity(object sender)
+        private void SelectActivity(object sender)
         {
             try
             {
@@ -1015,7 +1015,7 @@ namespace GardaTia
         {
             try
             {
-                SelectAcitivity(sender);
+                SelectActivity(sender);
             }
             catch (Exception ex)
             {
