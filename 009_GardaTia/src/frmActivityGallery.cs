@@ -633,7 +633,7 @@ namespace GardaTia
                     imgBox.Tag = CategoryList[i];
                     // Wired to Click, so a single click on a category picture opens its
                     // activities.
-                    cat.Controls[0].Click += new EventHandler(CategoryCntrl_DoubleClick); 
+                    cat.Controls[0].Click += new EventHandler(CategoryPic_Click); 
                     imgBox.MouseEnter += new EventHandler(CategoryPic_MouseEnter);
                     imgBox.MouseLeave += new EventHandler(CategoryPic_MouseLeave);
 
@@ -764,7 +764,7 @@ namespace GardaTia
         /// clicked picture's Category. Categories sharing a name would have their activities
         /// combined. Each Activity element also needs a Keywords attribute here.
         /// </summary>
-        private void CategoryCntrl_DoubleClick(object sender, EventArgs e)
+        private void CategoryPic_Click(object sender, EventArgs e)
         {
             
             PictureBox imgBox = sender as PictureBox;

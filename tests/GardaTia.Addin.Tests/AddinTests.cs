@@ -46,7 +46,7 @@ namespace GardaTia.Addin.Tests
                     Panel panel = Setup.Field<Panel>(f, "pnlCategories");
                     categories = panel.Controls.Count;
                     PictureBox quiz = (PictureBox)panel.Controls[0].Controls[0];
-                    f.GetType().GetMethod("CategoryCntrl_DoubleClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(f, new object[] { quiz, EventArgs.Empty });
+                    f.GetType().GetMethod("CategoryPic_Click", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(f, new object[] { quiz, EventArgs.Empty });
                     f.BeginInvoke(new Action(Setup.Field<Button>(f, "btnOk").PerformClick));
                 }
                 else if (f is frmProperties)
@@ -177,7 +177,7 @@ namespace GardaTia.Addin.Tests
                     f.BeginInvoke(new Action(((QuaneFen.frmTrialBelrivo)f).CmdContinue.PerformClick));
                 else if (f is frmActivityGallery)
                 {
-                    Invoke(f, "CategoryCntrl_DoubleClick", Setup.Field<Panel>(f, "pnlCategories").Controls[0].Controls[0]);
+                    Invoke(f, "CategoryPic_Click", Setup.Field<Panel>(f, "pnlCategories").Controls[0].Controls[0]);
                     f.BeginInvoke(new Action(Setup.Field<Button>(f, "btnOk").PerformClick));
                 }
                 else if (f is frmProperties)
@@ -210,7 +210,7 @@ namespace GardaTia.Addin.Tests
                     f.BeginInvoke(new Action(((QuaneFen.frmTrialBelrivo)f).CmdContinue.PerformClick));
                 else if (f is frmActivityGallery)
                 {
-                    Invoke(f, "CategoryCntrl_DoubleClick", Setup.Field<Panel>(f, "pnlCategories").Controls[0].Controls[0]);
+                    Invoke(f, "CategoryPic_Click", Setup.Field<Panel>(f, "pnlCategories").Controls[0].Controls[0]);
                     Invoke(f, "AllActLabel_Click", new Label { Text = "Discussion" });
                     listed = Setup.Field<Panel>(f, "pnlActivities").Controls.Count;
                     tab = Setup.Field<Label[]>(f, "GalleryTitles")[0].ForeColor;
