@@ -106,7 +106,7 @@ namespace GardaTia
         private string _flashoutPutFile = string.Empty;
 
         // Instance of hashtable which stores the activity name as Key and keywords as the value
-        Hashtable hshtable = new Hashtable();
+        Hashtable activityKeywords = new Hashtable();
 
         
 
@@ -1240,7 +1240,7 @@ namespace GardaTia
 
         /// <summary>
         /// Flattens every activity of the loaded pack's categories into TotalActivitiesForSearch,
-        /// maps each name to its keywords in hshtable, and writes that table with BinaryFormatter
+        /// maps each name to its keywords in activityKeywords, and writes that table with BinaryFormatter
         /// to Activities.bin under common application data.
         /// </summary>
         private void SearchObjInit()
@@ -1274,10 +1274,10 @@ namespace GardaTia
                     // Activity names must be unique across all categories. Hashtable.Add throws on
                     // a repeated key, which ends the loop, skips writing the file and lands in the
                     // catch.
-                    hshtable.Add(TotalActivitiesForSearch[i].ActivityName, TotalActivitiesForSearch[i].Keywords);
+                    activityKeywords.Add(TotalActivitiesForSearch[i].ActivityName, TotalActivitiesForSearch[i].Keywords);
                 }
 
-                formatter.Serialize(stream, hshtable);
+                formatter.Serialize(stream, activityKeywords);
                 stream.Close();
             }
             catch (Exception ex)
@@ -1398,7 +1398,7 @@ namespace GardaTia
             
             try
             {
-                IDictionaryEnumerator myEnumerator = hshtable.GetEnumerator();
+                IDictionaryEnumerator myEnumerator = activityKeywords.GetEnumerator();
                 
                 while (myEnumerator.MoveNext())
                 {
