@@ -452,8 +452,8 @@ namespace GardaTia
                     CategoryInstance.Icon = CategoryNode.Attributes["icon"].Value;
                     CategoryList.Add(CategoryInstance);
                 }
-                XmlNode No = doc.SelectSingleNode("Pack");
-                EssentialPackDescription = No.Attributes["Description"].Value;
+                XmlNode PackNode = doc.SelectSingleNode("Pack");
+                EssentialPackDescription = PackNode.Attributes["Description"].Value;
                 lblPackDescription.Text = EssentialPackDescription;
                 szTextLabel = lblPackDescription.Size;
                 using (Graphics g = lblPackDescription.CreateGraphics())
