@@ -805,7 +805,7 @@ namespace GardaTia
             l.Font = new Font(lblSearch.Font.Name, 8, FontStyle.Bold);
             tooltip.SetToolTip(l, catIns.CategoryName);            
             // Placed right after the pack link: 3 + 200 = 203 px with PackLabel's usual width.
-            l.Location = new Point((int)PackLabel.Location.X + PackLabel.Width, 5);
+            l.Location = new Point(PackLabel.Location.X + PackLabel.Width, 5);
             l.Width = 180;
             l.Height = 20;            
             pnlNavigationLinks.Controls.Add(l);
@@ -1394,7 +1394,6 @@ namespace GardaTia
         private string CheckSearchStringInHash(string prmsSearchstring)
         {
             string strActivityName = string.Empty;
-            string strActivituNameWithSymbol = string.Empty;
             
             try
             {
@@ -1492,11 +1491,9 @@ namespace GardaTia
             string imagePath = commonPath + "\\Default Background\\" + OutPutFile + ".jpg";
             if (File.Exists(imagePath))
             {
-                DictionaryEntry entry1 = new DictionaryEntry("Background Image", imagePath);
-                ResourceHandler.Images.Add(entry1);
+                ResourceHandler.Images.Add(new DictionaryEntry("Background Image", imagePath));
             }
 
-            string _keyWValue = string.Empty;
             XmlDocument xMLDoc = new XmlDocument();
             XmlDocument xMLDoc1 = new XmlDocument();
 
