@@ -1494,25 +1494,25 @@ namespace GardaTia
                 ResourceHandler.Images.Add(new DictionaryEntry("Background Image", imagePath));
             }
 
-            XmlDocument xMLDoc = new XmlDocument();
-            XmlDocument xMLDoc1 = new XmlDocument();
+            XmlDocument templateDoc = new XmlDocument();
+            XmlDocument questionTemplateDoc = new XmlDocument();
 
             try
             {
                 Utils.DecryptXML(TemplatePath);
-                xMLDoc.Load(TemplatePath);
+                templateDoc.Load(TemplatePath);
                 // Only the first Activity element of the template is passed on.
-                frm.XmlData = xMLDoc.GetElementsByTagName("Activity")[0];
+                frm.XmlData = templateDoc.GetElementsByTagName("Activity")[0];
                 Utils.EncryptXML(TemplatePath);
 
 
                 // Reads the question template
                 Utils.DecryptXML(commonPath + "\\Info\\Question Template.xml");
-                xMLDoc1.Load(commonPath + "\\Info\\Question Template.xml");
+                questionTemplateDoc.Load(commonPath + "\\Info\\Question Template.xml");
 
                 // Stored on ResourceHandler rather than on the form, so it is available to any
                 // code that reads QuestionTemplate afterwards.
-                ResourceHandler.QuestionTemplate = xMLDoc1.DocumentElement;
+                ResourceHandler.QuestionTemplate = questionTemplateDoc.DocumentElement;
 
                 Utils.EncryptXML(commonPath + "\\Info\\Question Template.xml");
             }
