@@ -1297,7 +1297,7 @@ namespace GardaTia
         {
             // Does nothing for empty text. Otherwise it replaces the activity panel with one icon
             // per matching name and previews the first match.
-            string Name = string.Empty;
+            string matches = string.Empty;
             string[] searcharry = null;
 
             try
@@ -1307,12 +1307,12 @@ namespace GardaTia
                 {
 
                     pnlActivities.Controls.Clear();
-                    Name = CheckSearchStringInHash(txtSearchItem.Text);
-                    if (Name != "")
+                    matches = CheckSearchStringInHash(txtSearchItem.Text);
+                    if (matches != "")
                     {
                         // Splits on "$", so an activity name containing "$" would come back as two
                         // unmatched names.
-                        searcharry = Name.Split("$".ToCharArray());
+                        searcharry = matches.Split("$".ToCharArray());
                     }
                     else
                     {
