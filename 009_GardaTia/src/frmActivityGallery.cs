@@ -1106,8 +1106,8 @@ namespace GardaTia
                 Label L = sender as Label;
                 pnlActivities.Controls.Clear();
                 TotalActivities.Clear();
-                string temp = L.Text;
-                temp = temp.Trim();
+                string linkText = L.Text;
+                linkText = linkText.Trim();
                 // The tabs are the packs': the tab of the breadcrumb's pack stays lit, whichever of
                 // its categories is listed.
                 int pack = TotalPacks.FindIndex(p => p.PackName.Equals(PackLabel.Text));
@@ -1115,9 +1115,9 @@ namespace GardaTia
                 // a link's text does not affect the match.
                 for (i = 0; i < CategoryList.Count; i++)
                 {
-                    string tempString = CategoryList[i].CategoryName;
-                    tempString = tempString.Trim();
-                    if (temp.Equals(tempString))
+                    string categoryName = CategoryList[i].CategoryName;
+                    categoryName = categoryName.Trim();
+                    if (linkText.Equals(categoryName))
                     {
                         foreach (XmlNode Activity in ActivityListArray[i])
                         {
