@@ -30,7 +30,7 @@ namespace GardaTia
         private string _activityDescription = string.Empty;
         private int _slideNumber = 0;
         private string _presentationName = string.Empty;
-        private string temp = string.Empty;
+        private string previewMovie = string.Empty;
         private bool _CheckForClose = false;
         private string _packName = string.Empty;
         private string _swfname = string.Empty;
@@ -546,19 +546,19 @@ namespace GardaTia
                     swfFilePath = string.Join("\\", new string[] { PacksRecord.GetPackPath(_packName), "Binaries", _activityName + ".swf" });
 
                 // The live preview always rebuilds one shared "temp.swf".
-                temp = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName) + "\\temp.swf";
-                GardaTia.Swf.swfManager.OutPutFile = temp;
+                previewMovie = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName) + "\\temp.swf";
+                GardaTia.Swf.swfManager.OutPutFile = previewMovie;
                 GardaTia.Swf.swfManager.WriteXml(swfFilePath, tempXmlPath);
                 if (File.Exists(tempXmlPath))
                     File.Delete(tempXmlPath);
 
                 // The path is read back from swfManager, so the player loads whatever file it
                 // actually wrote.
-                temp = GardaTia.Swf.swfManager.OutPutFile;
+                previewMovie = GardaTia.Swf.swfManager.OutPutFile;
                 // The player is first given a blank movie, so that assigning a path that is
                 // identical to the last one, but rewritten on disk, still counts as a new movie.
                 axActivityPreview.Movie = " ";
-                axActivityPreview.Movie = temp;
+                axActivityPreview.Movie = previewMovie;
                 axActivityPreview.Play();
             }
             catch (Exception ex)
