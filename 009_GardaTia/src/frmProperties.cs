@@ -365,13 +365,13 @@ namespace GardaTia
         {
             XmlDocument opdoc = new XmlDocument();
             opdoc.Load(PacksRecord.GetPackPath(_packName) + "\\ActivityInfo.xml");
-            XmlNode tmp = opdoc.SelectSingleNode("/Pack/Category/Activity[@Name='" + _activityName + "']");
+            XmlNode activityNode = opdoc.SelectSingleNode("/Pack/Category/Activity[@Name='" + _activityName + "']");
 
             lblActivityName.Text = _activityName;
             // A Description in the pack's ActivityInfo.xml takes precedence over the one passed in
             // through ActivityDescription.
-            if (tmp != null && ((XmlElement)tmp).HasAttribute("Description"))
-                lblActivityDescription.Text = tmp.Attributes["Description"].Value;
+            if (activityNode != null && ((XmlElement)activityNode).HasAttribute("Description"))
+                lblActivityDescription.Text = activityNode.Attributes["Description"].Value;
             else
                 lblActivityDescription.Text = _activityDescription;
 
