@@ -223,8 +223,7 @@ namespace GardaTia
 
                 // Each confirmation stamps a fresh "solname", so every embedded file carries its
                 // own identifier.
-                string UID = Guid.NewGuid().ToString();
-                ((XmlElement)tcMain.XmlData).SetAttribute("solname", UID);
+                ((XmlElement)tcMain.XmlData).SetAttribute("solname", Guid.NewGuid().ToString());
 
                 // The settings travel as the UTF-8 bytes of the XML, the movie's text encoding,
                 // Base64-encoded and wrapped in "$$YB" and "YB$$" markers. For example, "<a/>"
