@@ -323,13 +323,13 @@ namespace GardaTia
             return isNum;
         }
         #region XML_Functions
-        private string read_valueXML(string prmsvalue)
+        private string read_valueXML(string prmsKey)
         {
             string strAppName = ResourceHandler.ApplicationName;
             // The settings file sits under the all-users application data folder in a subfolder
             // named after the application, so every user on the machine reads the same values.
             string FilePath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\\" + strAppName + "\\AssemblyInfo.xml";
-            string readSlides = string.Empty;
+            string settingValue = string.Empty;
             try
             {
                 lobjxmlDom = new XmlDocument();
@@ -344,37 +344,37 @@ namespace GardaTia
                     // Only the first "Assembly" element is read, and each setting is one attribute
                     // on it.
                     lobjxmlNode = lobjxmlDom.GetElementsByTagName("Assembly")[0];
-                    if (lobjxmlNode.Attributes[prmsvalue] != null)
+                    if (lobjxmlNode.Attributes[prmsKey] != null)
                     {
-                        _activitystr = lobjxmlNode.Attributes[prmsvalue].Value;
+                        _activitystr = lobjxmlNode.Attributes[prmsKey].Value;
                         // Values come back lower-cased and trimmed, for example "80% (default
                         // optimum size)". Any missing attribute, missing file or load error gives
                         // "" instead of an exception.
                         _activitystr = _activitystr.ToLower().Trim();
-                        readSlides = _activitystr;
+                        settingValue = _activitystr;
                     }
                     else
                     {
-                        readSlides = "";
+                        settingValue = "";
                     }
                 }
                 else
                 {
                     LogManager.Log("Readxml:Unable to load AssemblyInfo Xml file");
-                    readSlides = "";
+                    settingValue = "";
                 }
             }
             catch (Exception ex)
             {
                 LogManager.Log(ex);
-                readSlides = "";
+                settingValue = "";
             }
             finally
             {
                 lobjxmlDom = null;
                 lobjxmlNode = null;
             }
-            return readSlides;
+            return settingValue;
         }
         private Boolean save_valueXML(string prmsKey, string prmNewvalue)
         {
