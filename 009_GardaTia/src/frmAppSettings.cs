@@ -386,7 +386,6 @@ namespace GardaTia
                 lobjxmlDom = new XmlDocument();
                 lobjxmlDom.XmlResolver = null;
                 lobjxmlDom.Load(FilePath);
-                string _activitystr = string.Empty;
                 if (lobjxmlDom != null)
                 {
 
