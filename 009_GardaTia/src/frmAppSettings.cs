@@ -14,7 +14,7 @@ namespace GardaTia
     public class frmAppSettings : Form
     {
         #region Declarations
-        private const string _default_Slide_Size = "80";
+        private const string _default_Activity_Size = "80";
         private System.ComponentModel.IContainer components = null;
         private bool _showDefaultSize = false, _showCompleteMsg = false, _lockAspectRatio=false;
         private CheckBox chkBox_LockAspectRatio;
@@ -281,7 +281,7 @@ namespace GardaTia
             bool.TryParse(this.read_valueXML("LockAspectRatio"), out _lockAspectRatio);
 
             // ShowDefaultSize is true only when the stored size is exactly the default "80".
-            if (_activitySizeNumber.ToLower() == _default_Slide_Size.ToLower())
+            if (_activitySizeNumber.ToLower() == _default_Activity_Size.ToLower())
             {
                 _showDefaultSize = true;
             }
@@ -311,7 +311,7 @@ namespace GardaTia
                     return s;
                 }
             }
-            return _default_Slide_Size;
+            return _default_Activity_Size;
         }
         public static Boolean IsNumeric(object Expression)
         {
@@ -453,7 +453,7 @@ namespace GardaTia
             // The number is taken again from the new selection so ActivitySize and ShowDefaultSize
             // follow the saved choice.
             _activitySizeNumber = extractNumberFrmActivitySize(_activitySize);
-            if (_activitySizeNumber.ToLower() == _default_Slide_Size.ToLower())
+            if (_activitySizeNumber.ToLower() == _default_Activity_Size.ToLower())
             {
                 _showDefaultSize = true;
             }
