@@ -384,14 +384,14 @@ namespace GardaTia
                 lblPackDescription.Text = PackNode.Attributes["Description"].Value;
                 if (PackNode.HasChildNodes)
                 {
-                    XmlNodeList ActionNodes = PackNode.ChildNodes;
+                    XmlNodeList PackNodes = PackNode.ChildNodes;
                     Packs PackInstance;
-                    for (int i = 0; i < ActionNodes.Count; i++)
+                    for (int i = 0; i < PackNodes.Count; i++)
                     {
                         PackInstance = new Packs();
-                        PackInstance.PackName = ActionNodes[i].Attributes["Name"].Value;
-                        PackInstance.Path = ActionNodes[i].Attributes["Path"].Value;
-                        PackInstance.Description = ActionNodes[i].Attributes["Description"].Value;
+                        PackInstance.PackName = PackNodes[i].Attributes["Name"].Value;
+                        PackInstance.Path = PackNodes[i].Attributes["Path"].Value;
+                        PackInstance.Description = PackNodes[i].Attributes["Description"].Value;
                         TotalPacks.Add(PackInstance);
                     }
                 }
@@ -485,16 +485,16 @@ namespace GardaTia
                 TotalPackActivities.Clear();
                 if (PackNode.HasChildNodes)
                 {
-                    XmlNodeList ActionNodes = PackNode.ChildNodes;
+                    XmlNodeList ActivityNodes = PackNode.ChildNodes;
                     Activities ActivityInstance;
-                    for (int i = 0; i < ActionNodes.Count; i++)
+                    for (int i = 0; i < ActivityNodes.Count; i++)
                     {
                         ActivityInstance = new Activities();
-                        ActivityInstance.ActivityName = ActionNodes[i].Attributes["Name"].Value;
-                        ActivityInstance.Path = ActionNodes[i].Attributes["Path"].Value;
-                        ActivityInstance.Image = ActionNodes[i].Attributes["Image"].Value;
-                        ActivityInstance.SwfName = ActionNodes[i].Attributes["Swf"].Value;
-                        ActivityInstance.Description = ActionNodes[i].Attributes["Description"].Value;                        
+                        ActivityInstance.ActivityName = ActivityNodes[i].Attributes["Name"].Value;
+                        ActivityInstance.Path = ActivityNodes[i].Attributes["Path"].Value;
+                        ActivityInstance.Image = ActivityNodes[i].Attributes["Image"].Value;
+                        ActivityInstance.SwfName = ActivityNodes[i].Attributes["Swf"].Value;
+                        ActivityInstance.Description = ActivityNodes[i].Attributes["Description"].Value;                        
                         TotalPackActivities.Add(ActivityInstance);
                     }
                 }
