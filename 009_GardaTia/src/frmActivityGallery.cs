@@ -106,7 +106,7 @@ namespace GardaTia
         private string _flashoutPutFile = string.Empty;
 
         // Instance of hashtable which stores the activity name as Key and keywords as the value
-        Hashtable hshtable = new Hashtable();
+        Hashtable activityKeywords = new Hashtable();
 
         
 
@@ -384,14 +384,14 @@ namespace GardaTia
                 lblPackDescription.Text = PackNode.Attributes["Description"].Value;
                 if (PackNode.HasChildNodes)
                 {
-                    XmlNodeList ActionNodes = PackNode.ChildNodes;
+                    XmlNodeList PackNodes = PackNode.ChildNodes;
                     Packs PackInstance;
-                    for (int i = 0; i < ActionNodes.Count; i++)
+                    for (int i = 0; i < PackNodes.Count; i++)
                     {
                         PackInstance = new Packs();
-                        PackInstance.PackName = ActionNodes[i].Attributes["Name"].Value;
-                        PackInstance.Path = ActionNodes[i].Attributes["Path"].Value;
-                        PackInstance.Description = ActionNodes[i].Attributes["Description"].Value;
+                        PackInstance.PackName = PackNodes[i].Attributes["Name"].Value;
+                        PackInstance.Path = PackNodes[i].Attributes["Path"].Value;
+                        PackInstance.Description = PackNodes[i].Attributes["Description"].Value;
                         TotalPacks.Add(PackInstance);
                     }
                 }
@@ -452,8 +452,8 @@ namespace GardaTia
                     CategoryInstance.Icon = CategoryNode.Attributes["icon"].Value;
                     CategoryList.Add(CategoryInstance);
                 }
-                XmlNode No = doc.SelectSingleNode("Pack");
-                EssentialPackDescription = No.Attributes["Description"].Value;
+                XmlNode PackNode = doc.SelectSingleNode("Pack");
+                EssentialPackDescription = PackNode.Attributes["Description"].Value;
                 lblPackDescription.Text = EssentialPackDescription;
                 szTextLabel = lblPackDescription.Size;
                 using (Graphics g = lblPackDescription.CreateGraphics())
@@ -485,16 +485,16 @@ namespace GardaTia
                 TotalPackActivities.Clear();
                 if (PackNode.HasChildNodes)
                 {
-                    XmlNodeList ActionNodes = PackNode.ChildNodes;
+                    XmlNodeList ActivityNodes = PackNode.ChildNodes;
                     Activities ActivityInstance;
-                    for (int i = 0; i < ActionNodes.Count; i++)
+                    for (int i = 0; i < ActivityNodes.Count; i++)
                     {
                         ActivityInstance = new Activities();
-                        ActivityInstance.ActivityName = ActionNodes[i].Attributes["Name"].Value;
-                        ActivityInstance.Path = ActionNodes[i].Attributes["Path"].Value;
-                        ActivityInstance.Image = ActionNodes[i].Attributes["Image"].Value;
-                        ActivityInstance.SwfName = ActionNodes[i].Attributes["Swf"].Value;
-                        ActivityInstance.Description = ActionNodes[i].Attributes["Description"].Value;                        
+                        ActivityInstance.ActivityName = ActivityNodes[i].Attributes["Name"].Value;
+                        ActivityInstance.Path = ActivityNodes[i].Attributes["Path"].Value;
+                        ActivityInstance.Image = ActivityNodes[i].Attributes["Image"].Value;
+                        ActivityInstance.SwfName = ActivityNodes[i].Attributes["Swf"].Value;
+                        ActivityInstance.Description = ActivityNodes[i].Attributes["Description"].Value;                        
                         TotalPackActivities.Add(ActivityInstance);
                     }
                 }
@@ -633,7 +633,7 @@ namespace GardaTia
                     imgBox.Tag = CategoryList[i];
                     // Wired to Click, so a single click on a category picture opens its
                     // activities.
-                    cat.Controls[0].Click += new EventHandler(CategoryCntrl_DoubleClick); 
+                    cat.Controls[0].Click += new EventHandler(CategoryPic_Click); 
                     imgBox.MouseEnter += new EventHandler(CategoryPic_MouseEnter);
                     imgBox.MouseLeave += new EventHandler(CategoryPic_MouseLeave);
 
@@ -714,8 +714,8 @@ namespace GardaTia
                     {
                         // The first activity is preselected so the preview and OK are ready as
                         // soon as a category opens. This runs before the control is added, so only
-                        // earlier icons are reset by SelectAcitivity.
-                        SelectAcitivity(imgBox);
+                        // earlier icons are reset by SelectActivity.
+                        SelectActivity(imgBox);
                     }
                     
                 
@@ -764,7 +764,7 @@ namespace GardaTia
         /// clicked picture's Category. Categories sharing a name would have their activities
         /// combined. Each Activity element also needs a Keywords attribute here.
         /// </summary>
-        private void CategoryCntrl_DoubleClick(object sender, EventArgs e)
+        private void CategoryPic_Click(object sender, EventArgs e)
         {
             
             PictureBox imgBox = sender as PictureBox;
@@ -805,7 +805,7 @@ namespace GardaTia
             l.Font = new Font(lblSearch.Font.Name, 8, FontStyle.Bold);
             tooltip.SetToolTip(l, catIns.CategoryName);            
             // Placed right after the pack link: 3 + 200 = 203 px with PackLabel's usual width.
-            l.Location = new Point((int)PackLabel.Location.X + PackLabel.Width, 5);
+            l.Location = new Point(PackLabel.Location.X + PackLabel.Width, 5);
             l.Width = 180;
             l.Height = 20;            
             pnlNavigationLinks.Controls.Add(l);
@@ -956,7 +956,7 @@ namespace GardaTia
         /// The sender must be a PictureBox tagged with an Activities instance and hosted in a
         /// parent control, which receives the red selection colour.
         /// </summary>
-        private void SelectAcitivity(object sender)
+        private void SelectActivity(object sender)
         {
             try
             {
@@ -1015,7 +1015,7 @@ namespace GardaTia
         {
             try
             {
-                SelectAcitivity(sender);
+                SelectActivity(sender);
             }
             catch (Exception ex)
             {
@@ -1106,8 +1106,8 @@ namespace GardaTia
                 Label L = sender as Label;
                 pnlActivities.Controls.Clear();
                 TotalActivities.Clear();
-                string temp = L.Text;
-                temp = temp.Trim();
+                string linkText = L.Text;
+                linkText = linkText.Trim();
                 // The tabs are the packs': the tab of the breadcrumb's pack stays lit, whichever of
                 // its categories is listed.
                 int pack = TotalPacks.FindIndex(p => p.PackName.Equals(PackLabel.Text));
@@ -1115,9 +1115,9 @@ namespace GardaTia
                 // a link's text does not affect the match.
                 for (i = 0; i < CategoryList.Count; i++)
                 {
-                    string tempString = CategoryList[i].CategoryName;
-                    tempString = tempString.Trim();
-                    if (temp.Equals(tempString))
+                    string categoryName = CategoryList[i].CategoryName;
+                    categoryName = categoryName.Trim();
+                    if (linkText.Equals(categoryName))
                     {
                         foreach (XmlNode Activity in ActivityListArray[i])
                         {
@@ -1240,7 +1240,7 @@ namespace GardaTia
 
         /// <summary>
         /// Flattens every activity of the loaded pack's categories into TotalActivitiesForSearch,
-        /// maps each name to its keywords in hshtable, and writes that table with BinaryFormatter
+        /// maps each name to its keywords in activityKeywords, and writes that table with BinaryFormatter
         /// to Activities.bin under common application data.
         /// </summary>
         private void SearchObjInit()
@@ -1274,10 +1274,10 @@ namespace GardaTia
                     // Activity names must be unique across all categories. Hashtable.Add throws on
                     // a repeated key, which ends the loop, skips writing the file and lands in the
                     // catch.
-                    hshtable.Add(TotalActivitiesForSearch[i].ActivityName, TotalActivitiesForSearch[i].Keywords);
+                    activityKeywords.Add(TotalActivitiesForSearch[i].ActivityName, TotalActivitiesForSearch[i].Keywords);
                 }
 
-                formatter.Serialize(stream, hshtable);
+                formatter.Serialize(stream, activityKeywords);
                 stream.Close();
             }
             catch (Exception ex)
@@ -1297,7 +1297,7 @@ namespace GardaTia
         {
             // Does nothing for empty text. Otherwise it replaces the activity panel with one icon
             // per matching name and previews the first match.
-            string Name = string.Empty;
+            string matches = string.Empty;
             string[] searcharry = null;
 
             try
@@ -1307,12 +1307,12 @@ namespace GardaTia
                 {
 
                     pnlActivities.Controls.Clear();
-                    Name = CheckSearchStringInHash(txtSearchItem.Text);
-                    if (Name != "")
+                    matches = CheckSearchStringInHash(txtSearchItem.Text);
+                    if (matches != "")
                     {
                         // Splits on "$", so an activity name containing "$" would come back as two
                         // unmatched names.
-                        searcharry = Name.Split("$".ToCharArray());
+                        searcharry = matches.Split("$".ToCharArray());
                     }
                     else
                     {
@@ -1394,11 +1394,10 @@ namespace GardaTia
         private string CheckSearchStringInHash(string prmsSearchstring)
         {
             string strActivityName = string.Empty;
-            string strActivituNameWithSymbol = string.Empty;
             
             try
             {
-                IDictionaryEnumerator myEnumerator = hshtable.GetEnumerator();
+                IDictionaryEnumerator myEnumerator = activityKeywords.GetEnumerator();
                 
                 while (myEnumerator.MoveNext())
                 {
@@ -1492,30 +1491,28 @@ namespace GardaTia
             string imagePath = commonPath + "\\Default Background\\" + OutPutFile + ".jpg";
             if (File.Exists(imagePath))
             {
-                DictionaryEntry entry1 = new DictionaryEntry("Background Image", imagePath);
-                ResourceHandler.Images.Add(entry1);
+                ResourceHandler.Images.Add(new DictionaryEntry("Background Image", imagePath));
             }
 
-            string _keyWValue = string.Empty;
-            XmlDocument xMLDoc = new XmlDocument();
-            XmlDocument xMLDoc1 = new XmlDocument();
+            XmlDocument templateDoc = new XmlDocument();
+            XmlDocument questionTemplateDoc = new XmlDocument();
 
             try
             {
                 Utils.DecryptXML(TemplatePath);
-                xMLDoc.Load(TemplatePath);
+                templateDoc.Load(TemplatePath);
                 // Only the first Activity element of the template is passed on.
-                frm.XmlData = xMLDoc.GetElementsByTagName("Activity")[0];
+                frm.XmlData = templateDoc.GetElementsByTagName("Activity")[0];
                 Utils.EncryptXML(TemplatePath);
 
 
                 // Reads the question template
                 Utils.DecryptXML(commonPath + "\\Info\\Question Template.xml");
-                xMLDoc1.Load(commonPath + "\\Info\\Question Template.xml");
+                questionTemplateDoc.Load(commonPath + "\\Info\\Question Template.xml");
 
                 // Stored on ResourceHandler rather than on the form, so it is available to any
                 // code that reads QuestionTemplate afterwards.
-                ResourceHandler.QuestionTemplate = xMLDoc1.DocumentElement;
+                ResourceHandler.QuestionTemplate = questionTemplateDoc.DocumentElement;
 
                 Utils.EncryptXML(commonPath + "\\Info\\Question Template.xml");
             }

@@ -14,7 +14,7 @@ namespace GardaTia
     public class frmAppSettings : Form
     {
         #region Declarations
-        private const string _default_Slide_Size = "80";
+        private const string _default_Activity_Size = "80";
         private System.ComponentModel.IContainer components = null;
         private bool _showDefaultSize = false, _showCompleteMsg = false, _lockAspectRatio=false;
         private CheckBox chkBox_LockAspectRatio;
@@ -281,7 +281,7 @@ namespace GardaTia
             bool.TryParse(this.read_valueXML("LockAspectRatio"), out _lockAspectRatio);
 
             // ShowDefaultSize is true only when the stored size is exactly the default "80".
-            if (_activitySizeNumber.ToLower() == _default_Slide_Size.ToLower())
+            if (_activitySizeNumber.ToLower() == _default_Activity_Size.ToLower())
             {
                 _showDefaultSize = true;
             }
@@ -311,7 +311,7 @@ namespace GardaTia
                     return s;
                 }
             }
-            return _default_Slide_Size;
+            return _default_Activity_Size;
         }
         public static Boolean IsNumeric(object Expression)
         {
@@ -323,13 +323,13 @@ namespace GardaTia
             return isNum;
         }
         #region XML_Functions
-        private string read_valueXML(string prmsvalue)
+        private string read_valueXML(string prmsKey)
         {
             string strAppName = ResourceHandler.ApplicationName;
             // The settings file sits under the all-users application data folder in a subfolder
             // named after the application, so every user on the machine reads the same values.
             string FilePath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\\" + strAppName + "\\AssemblyInfo.xml";
-            string readSlides = string.Empty;
+            string settingValue = string.Empty;
             try
             {
                 lobjxmlDom = new XmlDocument();
@@ -344,37 +344,37 @@ namespace GardaTia
                     // Only the first "Assembly" element is read, and each setting is one attribute
                     // on it.
                     lobjxmlNode = lobjxmlDom.GetElementsByTagName("Assembly")[0];
-                    if (lobjxmlNode.Attributes[prmsvalue] != null)
+                    if (lobjxmlNode.Attributes[prmsKey] != null)
                     {
-                        _activitystr = lobjxmlNode.Attributes[prmsvalue].Value;
+                        _activitystr = lobjxmlNode.Attributes[prmsKey].Value;
                         // Values come back lower-cased and trimmed, for example "80% (default
                         // optimum size)". Any missing attribute, missing file or load error gives
                         // "" instead of an exception.
                         _activitystr = _activitystr.ToLower().Trim();
-                        readSlides = _activitystr;
+                        settingValue = _activitystr;
                     }
                     else
                     {
-                        readSlides = "";
+                        settingValue = "";
                     }
                 }
                 else
                 {
                     LogManager.Log("Readxml:Unable to load AssemblyInfo Xml file");
-                    readSlides = "";
+                    settingValue = "";
                 }
             }
             catch (Exception ex)
             {
                 LogManager.Log(ex);
-                readSlides = "";
+                settingValue = "";
             }
             finally
             {
                 lobjxmlDom = null;
                 lobjxmlNode = null;
             }
-            return readSlides;
+            return settingValue;
         }
         private Boolean save_valueXML(string prmsKey, string prmNewvalue)
         {
@@ -386,7 +386,6 @@ namespace GardaTia
                 lobjxmlDom = new XmlDocument();
                 lobjxmlDom.XmlResolver = null;
                 lobjxmlDom.Load(FilePath);
-                string _activitystr = string.Empty;
                 if (lobjxmlDom != null)
                 {
 
@@ -454,7 +453,7 @@ namespace GardaTia
             // The number is taken again from the new selection so ActivitySize and ShowDefaultSize
             // follow the saved choice.
             _activitySizeNumber = extractNumberFrmActivitySize(_activitySize);
-            if (_activitySizeNumber.ToLower() == _default_Slide_Size.ToLower())
+            if (_activitySizeNumber.ToLower() == _default_Activity_Size.ToLower())
             {
                 _showDefaultSize = true;
             }

@@ -30,7 +30,7 @@ namespace GardaTia
         private string _activityDescription = string.Empty;
         private int _slideNumber = 0;
         private string _presentationName = string.Empty;
-        private string temp = string.Empty;
+        private string previewMovie = string.Empty;
         private bool _CheckForClose = false;
         private string _packName = string.Empty;
         private string _swfname = string.Empty;
@@ -223,8 +223,7 @@ namespace GardaTia
 
                 // Each confirmation stamps a fresh "solname", so every embedded file carries its
                 // own identifier.
-                string UID = Guid.NewGuid().ToString();
-                ((XmlElement)tcMain.XmlData).SetAttribute("solname", UID);
+                ((XmlElement)tcMain.XmlData).SetAttribute("solname", Guid.NewGuid().ToString());
 
                 // The settings travel as the UTF-8 bytes of the XML, the movie's text encoding,
                 // Base64-encoded and wrapped in "$$YB" and "YB$$" markers. For example, "<a/>"
@@ -365,13 +364,13 @@ namespace GardaTia
         {
             XmlDocument opdoc = new XmlDocument();
             opdoc.Load(PacksRecord.GetPackPath(_packName) + "\\ActivityInfo.xml");
-            XmlNode tmp = opdoc.SelectSingleNode("/Pack/Category/Activity[@Name='" + _activityName + "']");
+            XmlNode activityNode = opdoc.SelectSingleNode("/Pack/Category/Activity[@Name='" + _activityName + "']");
 
             lblActivityName.Text = _activityName;
             // A Description in the pack's ActivityInfo.xml takes precedence over the one passed in
             // through ActivityDescription.
-            if (tmp != null && ((XmlElement)tmp).HasAttribute("Description"))
-                lblActivityDescription.Text = tmp.Attributes["Description"].Value;
+            if (activityNode != null && ((XmlElement)activityNode).HasAttribute("Description"))
+                lblActivityDescription.Text = activityNode.Attributes["Description"].Value;
             else
                 lblActivityDescription.Text = _activityDescription;
 
@@ -546,19 +545,19 @@ namespace GardaTia
                     swfFilePath = string.Join("\\", new string[] { PacksRecord.GetPackPath(_packName), "Binaries", _activityName + ".swf" });
 
                 // The live preview always rebuilds one shared "temp.swf".
-                temp = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName) + "\\temp.swf";
-                GardaTia.Swf.swfManager.OutPutFile = temp;
+                previewMovie = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), ResourceHandler.ApplicationName) + "\\temp.swf";
+                GardaTia.Swf.swfManager.OutPutFile = previewMovie;
                 GardaTia.Swf.swfManager.WriteXml(swfFilePath, tempXmlPath);
                 if (File.Exists(tempXmlPath))
                     File.Delete(tempXmlPath);
 
                 // The path is read back from swfManager, so the player loads whatever file it
                 // actually wrote.
-                temp = GardaTia.Swf.swfManager.OutPutFile;
+                previewMovie = GardaTia.Swf.swfManager.OutPutFile;
                 // The player is first given a blank movie, so that assigning a path that is
                 // identical to the last one, but rewritten on disk, still counts as a new movie.
                 axActivityPreview.Movie = " ";
-                axActivityPreview.Movie = temp;
+                axActivityPreview.Movie = previewMovie;
                 axActivityPreview.Play();
             }
             catch (Exception ex)
