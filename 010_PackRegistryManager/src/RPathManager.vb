@@ -88,10 +88,10 @@ Public Class RPathManager
 
         Dim lsPackPath As String = ""
         Try
-            Dim lsBelrivoRegKey As String = GetString("BELRIVO_REG_KEY") & "\" & packName
+            Dim lsPackRegKey As String = GetString("BELRIVO_REG_KEY") & "\" & packName
 
             Dim lRegistryKey As Microsoft.Win32.RegistryKey
-            lRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(lsBelrivoRegKey, False)
+            lRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(lsPackRegKey, False)
 
             'Check Belrivo properly installed or not
             If lRegistryKey Is Nothing Then Return False
@@ -112,7 +112,7 @@ Public Class RPathManager
     ''' <returns>String</returns>
     ''' <remarks></remarks>
     Public Shared Function GetPackMetaDataFilePath() As String
-        Dim lsBelrivoPath As String = ""
+        Dim lsPackMetaDataFilePath As String = ""
         Try
             Dim lsBelrivoRegKey As String = GetString("BELRIVO_REG_KEY") & "\" & ResourceHandler.ApplicationName
 
@@ -122,9 +122,9 @@ Public Class RPathManager
             'Check Belrivo properly installed or not
             If lRegistryKey Is Nothing Then Return False
 
-            lsBelrivoPath = CStr(lRegistryKey.GetValue("IMPackMetaDataPath"))
+            lsPackMetaDataFilePath = CStr(lRegistryKey.GetValue("IMPackMetaDataPath"))
             lRegistryKey.Close()
-            Return lsBelrivoPath
+            Return lsPackMetaDataFilePath
         Catch objException As Exception
             Register.LogException("RPathManager.GetPackMetaDataFilePath, " & objException.Source, objException.Message, False)
             Return False
@@ -522,11 +522,11 @@ Public Class RPathManager
         Dim lobjPacksNode As XmlNode
         Dim lnXNodeType As XmlNodeType
         Dim lobjRegKey As RegistryKey
-        Dim llsApp As String, lsMeta As String
+        Dim lsAppPath As String, lsMeta As String
         Try
             lobjRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Northwind Software\YawnBuster", True)
             lsMeta = CType(lobjRegKey.GetValue("IMPackMetaDataPath"), String)
-            llsApp = CType(lobjRegKey.GetValue("ApplicationPath"), String)
+            lsAppPath = CType(lobjRegKey.GetValue("ApplicationPath"), String)
             'Load XML document
             lobjXmlDoc.Load(lsMeta)
 
@@ -551,7 +551,7 @@ Public Class RPathManager
 
                             'create Path attribute
                             lobjAttribute = lobjXmlDoc.CreateNode(XmlNodeType.Attribute, "Path", "")
-                            lobjAttribute.Value = llsApp & "YawnBuster\Activities\" & PackName
+                            lobjAttribute.Value = lsAppPath & "YawnBuster\Activities\" & PackName
                             lobjNewPackNode.Attributes.SetNamedItem(lobjAttribute)
                             ' create Description attribute
                             lobjAttribute = lobjXmlDoc.CreateNode(XmlNodeType.Attribute, "Description", "")
