@@ -87,7 +87,7 @@ Public Class ActivationWizard
                 ' Style 36 is MsgBoxStyle.YesNo (4) plus MsgBoxStyle.Question (32), so only Yes or
                 ' No can come back.
                 nMessageBoxResult = MsgBox(Utils.GetString("NO_ACTIVATION_COMPLETED") _
-                                           , 36, Utils.GetString(1026))
+                                           , MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Utils.GetString(1026))
                 ' If Yes option is clicked
                 If nMessageBoxResult = MsgBoxResult.Yes Then
 
@@ -194,7 +194,7 @@ Public Class ActivationWizard
 
     Private Sub txtSerialkey_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtSerialkey.KeyUp
         ' Key code 13 is Enter, so pressing Enter in the serial key box acts like clicking Next.
-        If (e.KeyValue = 13) Then
+        If (e.KeyValue = Keys.Enter) Then
             gFormController.NavigateToNextFrame()
             btnNext2.Enabled = gFormController.IsNextButtonEnabled()
             btnBack2.Enabled = gFormController.IsPreviousButtonEnabled()
@@ -215,7 +215,7 @@ Public Class ActivationWizard
                         Me.Close()
                     Else
                         nMessageBoxResult = MsgBox(Utils.GetString("NO_PACK_ACTIVATED") _
-                            , 36, Utils.GetString(1026))
+                            , MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Utils.GetString(1026))
 
                         If nMessageBoxResult = MsgBoxResult.Yes Then
                             If gFormController.CurrentFrame = ActivationWizardHandler.Frame.SerialKey Then
