@@ -19,11 +19,11 @@ Public Class DeactivationWizard
         ' The controller is created here, not in New, so Closing has to allow for it still being
         ' Nothing.
         gFormController = New DeactivationWizardHandler(Me)
-        AddHandler Me.KeyDown, AddressOf ActivationWizard_KeyDown
+        AddHandler Me.KeyDown, AddressOf DeactivationWizard_KeyDown
         ' Setting SelectedIndex to 0 on an empty list throws ArgumentOutOfRangeException, hence
         ' the count check.
         If clbPackList.Items.Count <> 0 Then
-            CType(Me.clbPackList, ListBox).SelectedIndex = 0
+            Me.clbPackList.SelectedIndex = 0
         End If
         Me.hlpEditor.HelpNamespace = GetBelrivoPath() & GardaTia.Resources.ResourceHandler.ApplicationName & "\Help\" & GardaTia.Resources.ResourceHandler.GetString("Help_File")
     End Sub
@@ -135,7 +135,7 @@ Public Class DeactivationWizard
         Me.hlpEditor.HelpNamespace = filename
     End Sub
 
-    Private Sub ActivationWizard_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub DeactivationWizard_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyValue = CInt(Keys.F1) Then
             ' F1 opens the same Deactivation.htm topic as the Help button.
             Me.hlpEditor.SetShowHelp(Me, True)
